@@ -1,0 +1,67 @@
+Partial Class frm_stok_kart_kisa
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents PanelControl2 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents PanelControl3 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents SimpleButton2 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Label1 As DevExpress.XtraEditors.LabelControl
+
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents ds_tbStok As System.Data.DataSet
+    Friend WithEvents DataTable1 As System.Data.DataTable
+    Friend WithEvents DataColumn1 As System.Data.DataColumn
+    Friend WithEvents DataColumn2 As System.Data.DataColumn
+    Friend WithEvents DataColumn3 As System.Data.DataColumn
+    Friend WithEvents DataColumn4 As System.Data.DataColumn
+    Friend WithEvents DataColumn5 As System.Data.DataColumn
+    Friend WithEvents DataColumn6 As System.Data.DataColumn
+    Friend WithEvents DataColumn7 As System.Data.DataColumn
+    Friend WithEvents DataColumn8 As System.Data.DataColumn
+    Friend WithEvents DataColumn9 As System.Data.DataColumn
+    Friend WithEvents DataColumn10 As System.Data.DataColumn
+    Friend WithEvents DataColumn11 As System.Data.DataColumn
+    Friend WithEvents DataColumn12 As System.Data.DataColumn
+    Friend WithEvents DataColumn13 As System.Data.DataColumn
+    Friend WithEvents DataColumn14 As System.Data.DataColumn
+    Friend WithEvents DataColumn15 As System.Data.DataColumn
+    Friend WithEvents DataColumn16 As System.Data.DataColumn
+    Friend WithEvents DataColumn17 As System.Data.DataColumn
+    Friend WithEvents DataColumn18 As System.Data.DataColumn
+    Friend WithEvents DataColumn19 As System.Data.DataColumn
+    Friend WithEvents DataColumn20 As System.Data.DataColumn
+    Friend WithEvents DataColumn21 As System.Data.DataColumn
+    Friend WithEvents DataColumn22 As System.Data.DataColumn
+    Friend WithEvents DataColumn23 As System.Data.DataColumn
+    Friend WithEvents DataColumn24 As System.Data.DataColumn
+    Friend WithEvents DataColumn25 As System.Data.DataColumn
+    Friend WithEvents DataColumn26 As System.Data.DataColumn
+    Friend WithEvents DataColumn27 As System.Data.DataColumn
+    Friend WithEvents DataColumn28 As System.Data.DataColumn
+    Friend WithEvents DataColumn29 As System.Data.DataColumn
+    Friend WithEvents DataColumn30 As System.Data.DataColumn
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sKodu As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sBarkod As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents txt_sBirimCinsi1 As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sKisaAdi As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sAdi As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sOTVtipi As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents txt_OTVvar As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents txt_sKdvTipi As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents sec_sFiyatTipi3 As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents sec_sFiyatTipi2 As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents sec_sFiyatTipi1 As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents lbl_Sinif1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents sec_sFiyatTipiM As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents sec_sFiyatTipiA As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents lbl_sBarkod As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_sKodu As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_lFiyatM As DevExpress.XtraEditors.CalcEdit
+End Class

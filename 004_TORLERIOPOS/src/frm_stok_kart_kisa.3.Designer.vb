@@ -1,0 +1,53 @@
+Partial Class frm_stok_kart_kisa
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents txt_lFiyatA As DevExpress.XtraEditors.CalcEdit
+    Friend WithEvents txt_lFiyat3 As DevExpress.XtraEditors.CalcEdit
+    Friend WithEvents txt_lFiyat2 As DevExpress.XtraEditors.CalcEdit
+    Friend WithEvents txt_lFiyat1 As DevExpress.XtraEditors.CalcEdit
+    Friend WithEvents ContextMenu1 As System.Windows.Forms.ContextMenu
+    Friend WithEvents MenuItem13 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem14 As System.Windows.Forms.MenuItem
+    Friend WithEvents SimpleButton3 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents lbl_sKisaAdi As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_sRenk As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents LabelControl9 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_checkdigit As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_barcodestd As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SimpleButton4 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents lbl_sKod As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_Sinif_4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_Sinif_3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_Sinif_2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_Sinif_1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents btn_Vazgec As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_Kaydet As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl15 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SimpleButton5 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents txt_sAyrac As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents sec_sSinifKodu4 As DevExpress.XtraEditors.GridLookUpEdit
+    Friend WithEvents GridView11 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents sec_sSinifKodu3 As DevExpress.XtraEditors.GridLookUpEdit
+    Friend WithEvents GridView10 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents sec_sSinifKodu2 As DevExpress.XtraEditors.GridLookUpEdit
+    Friend WithEvents GridView9 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents sec_sSinifKodu1 As DevExpress.XtraEditors.GridLookUpEdit
+    Friend WithEvents GridLookUpEdit1View As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents sec_sKodlamaTipi As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents SimpleButton9 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton8 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton7 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton6 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents txt_nAgirlik As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents sec_sSinifKodu As DevExpress.XtraEditors.GridLookUpEdit
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents BarCodeControl1 As DevExpress.XtraEditors.BarCodeControl
+    Friend WithEvents CheckButton3 As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents CheckButton2 As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents CheckButton1 As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents sec_bYazdir As DevExpress.XtraEditors.CheckEdit
+End Class

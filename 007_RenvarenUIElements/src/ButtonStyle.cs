@@ -1,0 +1,6 @@
+using Renvaren.UIElements.Themes;
+using Renvaren.Drawing;
+using Renvaren.UIElements.Design.Behavior;
+namespace Renvaren.UIElements
+{
+}
