@@ -1,6 +1,6 @@
-Module Module1
+Public Module Module1
 
-    Private Enum stRegisterStatus
+    Public Enum stRegisterStatus
         stFileCouldNotBeLoadedIntoMemorySpace = 1
         stNotAValidActiveXComponent = 2
         stActiveXComponentRegistrationFailed = 3
@@ -10,13 +10,13 @@ Module Module1
         stNoFileProvided = 7
     End Enum
 
-    Private stFileCouldNotBeLoadedIntoMemorySpace As Integer
-    Private stNotAValidActiveXComponent As Integer
-    Private stActiveXComponentRegistrationFailed As Integer
-    Private stActiveXComponentRegistrationSuccessful As Integer
-    Private stActiveXComponentUnRegisterSuccessful As Integer
-    Private stActiveXComponentUnRegistrationFailed As Integer
-    Private stNoFileProvided As Integer
+    Private Const stFileCouldNotBeLoadedIntoMemorySpace As Integer = stRegisterStatus.stFileCouldNotBeLoadedIntoMemorySpace
+    Private Const stNotAValidActiveXComponent As Integer = stRegisterStatus.stNotAValidActiveXComponent
+    Private Const stActiveXComponentRegistrationFailed As Integer = stRegisterStatus.stActiveXComponentRegistrationFailed
+    Private Const stActiveXComponentRegistrationSuccessful As Integer = stRegisterStatus.stActiveXComponentRegistrationSuccessful
+    Private Const stActiveXComponentUnRegisterSuccessful As Integer = stRegisterStatus.stActiveXComponentUnRegisterSuccessful
+    Private Const stActiveXComponentUnRegistrationFailed As Integer = stRegisterStatus.stActiveXComponentUnRegistrationFailed
+    Private Const stNoFileProvided As Integer = stRegisterStatus.stNoFileProvided
 
     ''' <summary>
     ''' Zero means both "no status set yet" and the null handle or address that the Win32 calls

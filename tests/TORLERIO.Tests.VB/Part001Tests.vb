@@ -1,0 +1,25 @@
+Imports System.IO
+Imports BARKOD_DATABASE.Module1
+
+' 001 Module1.Register, run through the kernel32 stand-in (stubs/kernel32).
+Public Class Part001Tests
+
+    Private ReadOnly sKlasor As String = AppDomain.CurrentDomain.BaseDirectory
+
+    <Fact>
+    Public Sub Register_RunsDllRegisterServerOfTheLibrary()
+        Dim sDosya = Path.Combine(sKlasor, "libregtest.so")
+        File.Delete(sDosya & ".mark")
+        Assert.Equal(stRegisterStatus.stActiveXComponentRegistrationSuccessful, CType(Register(sDosya), stRegisterStatus))
+        Assert.True(File.Exists(sDosya & ".mark"))
+    End Sub
+
+    <Fact>
+    Public Sub Register_StopsAtTheFirstFailedStage()
+        Assert.Equal(stRegisterStatus.stNoFileProvided, CType(Register(""), stRegisterStatus))
+        Assert.Equal(stRegisterStatus.stFileCouldNotBeLoadedIntoMemorySpace, CType(Register(Path.Combine(sKlasor, "yok.so")), stRegisterStatus))
+        ' A library without DllRegisterServer: the kernel32 stand-in itself.
+        Assert.Equal(stRegisterStatus.stNotAValidActiveXComponent, CType(Register(Path.Combine(sKlasor, "libkernel32.so")), stRegisterStatus))
+    End Sub
+
+End Class
