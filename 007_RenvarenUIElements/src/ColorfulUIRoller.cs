@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using Renvaren.Drawing;
-using Native = Renvaren.Graphics.OpenGL.Native;
 
 namespace Renvaren.UIElements
 {

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Resources;
 using Renvaren.Drawing;
 using System.IO;
-using Native = Renvaren.Graphics.OpenGL.Native;
 
 namespace Renvaren.UIElements
 {

@@ -58,7 +58,7 @@ namespace Renvaren.UIElements
 				prop.SetValue(component, value, null);		
 		}
 
-		public static object InvokeMethod(object component, string methodName, Type[] parameterTypes, object[] parameters)
+		public static object InvokeMethod(object component, string methodName, Type[] parameterTypes, params object[] parameters)
 		{
 			if (component == null)
 				return null;
@@ -71,7 +71,7 @@ namespace Renvaren.UIElements
 			return null;
 		}
 				
-		public static object InvokeMethod(object component, string methodName, object[] parameters)
+		public static object InvokeMethod(object component, string methodName, params object[] parameters)
 		{
 			if (component == null)
 				return null;

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using Renvaren.Drawing;
 using Renvaren.UIElements.Themes;
 using Renvaren.UIElements.Internals;
-using Renvaren.UIElements.Internals.DrawObjects;
+using static Renvaren.UIElements.Internals.DrawObjects;
 using Renvaren.UIElements.Controls;
 
 namespace Renvaren.UIElements

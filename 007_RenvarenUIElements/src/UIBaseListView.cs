@@ -8,7 +8,7 @@ using System.Windows.Forms;
 using Renvaren.UIElements;
 using Renvaren.Drawing;
 using Renvaren.UIElements.Themes;
-using Renvaren.UIElements.Internals.DrawObjects;
+using static Renvaren.UIElements.Internals.DrawObjects;
 using Renvaren.UIElements.Binding;
 using Renvaren.UIElements.Design;
 using Renvaren.UIElements.Controls;

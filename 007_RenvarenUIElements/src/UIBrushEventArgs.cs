@@ -1,5 +1,4 @@
 using System;
-using Renvaren.Graphics;
 using System.Drawing.Drawing2D;
 using Renvaren.Controls;
 using System.Drawing.Imaging;

@@ -642,7 +642,7 @@ namespace Renvaren.UIElements
 		{
 			// A touch drag is never treated as a click inside a row; it falls through to the base
 			// handler after the active template is released.
-			if (e.HasTouchMove == false)
+			if (e.HasTouchMove == GestureDirection.None)
 			{
 				int iIndex = GetCellAtPoint(e.ContentLocation);
 				if (iIndex >= 0)

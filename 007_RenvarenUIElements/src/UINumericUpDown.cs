@@ -1492,7 +1492,7 @@ namespace Renvaren.UIElements
 			return true;
 		}
 
-		internal override void SetAppearanceStyle(UIElementAppearance p, Renvaren.UIElements.Themes.UIThemeStyle colors)
+		internal override void SetAppearanceStyle(UIElementAppearance p, UIThemeStyle colors)
 		{
 			if (m_plusButton != null)
 			{

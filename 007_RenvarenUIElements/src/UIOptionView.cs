@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.ComponentModel;
 using System.ComponentModel.Design;
-using Renvaren.UIElements.Internals.DrawObjects;
+using static Renvaren.UIElements.Internals.DrawObjects;
 using Renvaren.UIElements.Effects;
 using Renvaren.Drawing;
 using Renvaren.UIElements.Controls;
@@ -2189,8 +2189,8 @@ namespace Renvaren.UIElements
 
                 // Going back slides right and going forward slides left.
                 if (!h.DoAnimation(bBackDirection ?
-                        (IEffect)new MoveRightAnimationEffect() :
-                        (IEffect)new MoveLeftAnimationEffect(),
+                        (IAnimationEffect)new MoveRightAnimationEffect() :
+                        (IAnimationEffect)new MoveLeftAnimationEffect(),
                         (uint)this.m_animationDelay, new PositiveCubicFunc()))
                 {
                     // If the animation does not run, the view is repainted so the new page still
@@ -2211,8 +2211,8 @@ namespace Renvaren.UIElements
                 h.SaveBufferAsDestinationScene();
 
                 if (!h.DoAnimation(bBackDirection ?
-                        (IEffect)new MoveRightAnimationEffect() :
-                        (IEffect)new MoveLeftAnimationEffect(),
+                        (IAnimationEffect)new MoveRightAnimationEffect() :
+                        (IAnimationEffect)new MoveLeftAnimationEffect(),
                         (uint)this.m_animationDelay, new PositiveCubicFunc()))
                 {
                     this.Invalidate();
@@ -2359,7 +2359,7 @@ namespace Renvaren.UIElements
 
         private void DefineRowTemplate(Renvaren.UIElements.Themes.UIStyle element, Color bkgnd, Color border, Color textColor, Color subtitleText)
         {
-            Renvaren.UIElements.Themes.UIElementAppearance appearance = element.UIBaseAppearance;
+            UIElementAppearance appearance = element.UIBaseAppearance;
 
             // Row templates get a horizontal padding of 5, middle-left text and a corner radius of
             // 8.

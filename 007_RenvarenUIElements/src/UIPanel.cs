@@ -7,7 +7,7 @@ using Renvaren.UIElements.Controls;
 using Renvaren.UIElements.Themes;
 using Renvaren.UIElements.Design;
 using Renvaren.UIElements.Internals;
-using Renvaren.UIElements.Internals.DrawObjects;
+using static Renvaren.UIElements.Internals.DrawObjects;
 
 namespace Renvaren.UIElements
 {

@@ -7,7 +7,7 @@ using Renvaren.UIElements.Themes;
 using Renvaren.Drawing.TextLayout;
 using Renvaren.Drawing.Layout;
 using Renvaren.UIElements.Design;
-using Renvaren.UIElements.Internals.DrawObjects;
+using static Renvaren.UIElements.Internals.DrawObjects;
 using System.Security.Permissions;
 
 namespace Renvaren.UIElements

@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using System.ComponentModel;
 using Renvaren.Drawing;
 using Renvaren.UIElements.Internals;
+using Renvaren.UIElements.Themes;
 
 namespace Renvaren.UIElements {
     /// <summary>

@@ -1413,11 +1413,11 @@ namespace Renvaren.UIElements
 				m_buttons.SuspendChangeEvents = true;
 				foreach (UITextBoxButton btn in m_buttons)
 				{
-					// The button visibility rules are as the code tests them. Normal buttons are
+					// The button visibility rules are as the code tests them. Never buttons are
 					// hidden. WhileEditing buttons are hidden when the text is empty.
 					// UnlessEditing buttons are hidden when the text is not empty. The return
 					// value tells whether any button flipped its visibility.
-					if (btn.VisibleMode == UITextBoxButtonVisibleMode.Normal ||
+					if (btn.VisibleMode == UITextBoxButtonVisibleMode.Never ||
 						(btn.VisibleMode == UITextBoxButtonVisibleMode.WhileEditing && isEmpty != false) ||
 						(btn.VisibleMode == UITextBoxButtonVisibleMode.UnlessEditing && isEmpty != true))
 					{
@@ -1957,7 +1957,7 @@ namespace Renvaren.UIElements
 		/// <param name="e"></param>
 		protected internal override void OnClick(UIMouseEventArgs e)
 		{
-            if (e.HasTouchMove == false && !IsTextSelection && e.Button == MouseButtons.Left)
+            if (e.HasTouchMove == GestureDirection.None && !IsTextSelection && e.Button == MouseButtons.Left)
             {
                 int pos = GetCharIndexFromPoint(e.Location.X, e.Location.Y, false);
                 this.Select(pos, 0);

@@ -6,29 +6,6 @@ using System.Drawing;
 namespace Renvaren.UIElements
 {
 	/// <summary>
-	/// Specifies whether the button is visible or hidden.
-	/// </summary>
-	public enum UITextBoxButtonVisibleMode
-	{
-		/// <summary>
-		/// A button is invisible, if a textbox contains some text.
-		/// </summary>
-		TextBoxEmpty,
-		/// <summary>
-		/// A button is invisible, if a textbox contains some text and is enabled.
-		/// </summary>
-		EnabledTextBoxEmpty,
-		/// <summary>
-		/// A button is always visible.
-		/// </summary>
-		Always,
-		/// <summary>
-		/// A button is always hidden.
-		/// </summary>
-		Never
-	};
-
-	/// <summary>
 	/// Defines a button that can be used in UITextBox (see <see cref="UITextBox.Button"/> property).
 	/// </summary>
     [ToolboxItem(false)]

@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
-using Renvaren.Graphics;
 using Renvaren.UIElements.Design;
 
 namespace Renvaren.UIElements
@@ -252,7 +251,7 @@ namespace Renvaren.UIElements
 		///</returns>
 		protected internal override System.Drawing.Rectangle GetElementArea(UIElement ctrl)
 		{
-			Rectangle childArea = this.ChildrenArea;
+			Size childArea = this.ChildrenArea;
 
 			// A control that is not a child gets Rectangle.Empty, which ChildPositionChanged
 			// treats as "not handled".

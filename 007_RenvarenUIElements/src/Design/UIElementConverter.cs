@@ -53,7 +53,7 @@ namespace Renvaren.UIElements.Design
             if (component == null)
                 return false;
 
-            return Convert.ToBoolean(Renvaren.ReflectionHelper.GetProperty(component, "IsTemplate"));
+            return Convert.ToBoolean(ReflectionHelper.GetProperty(component, "IsTemplate"));
         }
     }
 }

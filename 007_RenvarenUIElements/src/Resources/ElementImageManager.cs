@@ -5,6 +5,7 @@ using System.Drawing;
 using Renvaren.ImageManager;
 
 namespace Renvaren.UIElements.Resources {
+	using ImageManager = Renvaren.ImageManager.ImageManager;
 	[DebuggerNonUserCodeAttribute()]
 	internal class ElementImageManager {
 		static ImageManager _imageManager;

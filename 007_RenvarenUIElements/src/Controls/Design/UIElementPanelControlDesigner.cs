@@ -16,7 +16,6 @@ namespace Renvaren.UIElements.Controls.Design
 	using Renvaren.UIElements.Design.Behavior;
 	using Renvaren.UIElements.Design.Binding;
 	using Renvaren.UIElements.Design.Theme;
-	using Renvaren.UIElements.Theme;
 
 	/// <summary>
 	/// Designer for the UIElementControl class.

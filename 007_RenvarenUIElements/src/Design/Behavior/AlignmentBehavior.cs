@@ -13,7 +13,7 @@ namespace Renvaren.UIElements.Design.Behavior
     /// Designer behavior for alignment handle glyphs: a left click on a sizeable handle cycles the
     /// alignment of every selected element along that edge's axis.
     /// </summary>
-    public class AlignmentBehavior : Behavior
+    public class AlignmentBehavior : System.Windows.Forms.Design.Behavior.Behavior
     {
 		IServiceProvider m_serviceProvider;
         BehaviorService m_behaviorService;
