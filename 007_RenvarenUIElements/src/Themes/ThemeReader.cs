@@ -435,7 +435,10 @@ namespace Renvaren.UIElements.Themes
 			}
 
 			if (!string.IsNullOrEmpty(str = reader.GetAttribute("ImageBrushProperties"))) {
-				brush.ImageBrushProperties.FromString(str);
+				// The properties are a value: they are read into a copy and assigned back.
+				ImageBrushProperties properties = brush.ImageBrushProperties;
+				properties.FromString(str);
+				brush.ImageBrushProperties = properties;
 			}
 		}
 
