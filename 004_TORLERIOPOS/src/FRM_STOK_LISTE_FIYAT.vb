@@ -17,6 +17,8 @@ Partial Public Class frm_stok_liste_fiyat
 
     Public connection
     Public sil As Boolean
+    Public islemstatus, market As Boolean
+    Private count As Object
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents Label2 As DevExpress.XtraEditors.LabelControl
     Friend WithEvents colSinif1 As DevExpress.XtraGrid.Columns.GridColumn
@@ -39,14 +41,14 @@ Partial Public Class frm_stok_liste_fiyat
     Friend WithEvents colFIYAT6 As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colFIYAT4 As DevExpress.XtraGrid.Columns.GridColumn
 
-    Private Sub frm_stok_liste_fiyat_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frm_stok_liste_fiyat_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' CreateSubKey builds any missing part of the path. This creates the key that Load later
         ' reads, under one subkey per form name.
         Dim setting As RegistryKey = Registry.CurrentUser.CreateSubKey("Software").CreateSubKey("FENNOVEL").CreateSubKey("Ara").CreateSubKey(Me.Name.ToString)
         setting.SetValue("Konum", sec_konum.Text)
         setting.SetValue("Kriter", sec_kriter.Text)
     End Sub
-    Private Sub frm_cari_faturalar_acik_Load(sender As Object, e As EventArgs)
+    Private Sub frm_cari_faturalar_acik_Load(sender As Object, e As EventArgs) Handles Me.Load
         colFIYAT1.Caption = sFiyat1Aciklama
         colFIYAT2.Caption = sFiyat2Aciklama
         colFIYAT3.Caption = sFiyat3Aciklama
@@ -162,6 +164,25 @@ Partial Public Class frm_stok_liste_fiyat
         txt_ara.Focus()
         txt_ara.SelectAll()
     End Sub
+    Private Sub MenuItem16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem16.Click
+        SimpleButton3.PerformClick()
+    End Sub
+    Private Sub SimpleButton3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton3.Click
+        Label2.Text = Sorgu_sDil("Lütfen Bekleyiniz...", sDil)
+        Label2.Refresh()
+        dataload(txt_ara.EditValue, sec_konum.Text, sec_kriter.Text)
+        Label2.Text = Sorgu_sDil("Tamamlandı...", sDil)
+    End Sub
+    Private Sub MenuItem19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem19.Click
+        MenuItem19.Checked = Not MenuItem19.Checked
+        GridView1.OptionsView.ShowAutoFilterRow = MenuItem19.Checked
+    End Sub
+    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
+        gorunum_kaydet()
+    End Sub
+    Private Sub SimpleButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton1.Click
+        gorunum_yazdir()
+    End Sub
     Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
         gorunum_yazdir()
     End Sub
@@ -213,6 +234,13 @@ Partial Public Class frm_stok_liste_fiyat
         sec_renk.DataSource = sorgu(sorgu_query("SELECT * FROM tbRenk")).Tables(0)
     End Sub
 
+    Private Sub dataload(ByVal ara As String, ByVal konum As String, ByVal kriter As String)
+        DataSet1 = stok(ara, konum, kriter)
+        GridControl1.DataSource = DataSet1.Tables(0)
+        GridControl1.DataMember = Nothing
+        GridControl1.Focus()
+    End Sub
+
     Private Function sorgu(ByVal query As String) As DataSet
         Dim connStr As New OleDbConnection()
         Dim da As New OleDbDataAdapter()
@@ -236,7 +264,7 @@ Partial Public Class frm_stok_liste_fiyat
     ''' "O'Neil" with "Başlar" gives " LIKE 'O''Neil%' ". An unknown rule returns an empty string,
     ''' so the caller's condition gets no operator at all.
     ''' </summary>
-    Private Function sorgu_kriter_string(ByVal deger As String, ByVal kriter As String) As String
+    Friend Shared Function sorgu_kriter_string(ByVal deger As String, ByVal kriter As String) As String
         Dim select_kriter As String = ""
         deger = Replace(deger, "'", "''")
         If kriter = "Başlar" Then

@@ -17,7 +17,7 @@ Partial Public Class frm_stok
     Public kod1, kod2, kod3, kod4, kod5, kod6, kod7, kod8, kod9, kod10, kayitno, aktif, gelismis, secenek As Object
     Public alternatif, sKdvTipi As String
     Public qkayitno, qstokkodu, qmalincinsi, qbarkod, qmuadilbarkod, qkod1, qkod2, qkod3, qkod4 As Object
-    Public qkod5, qkod6, qkod7, qkod8, qdepo, qgelismis As Object
+    Public qkod5, qkod6, qkod7, qkod8, qkod9, qkod10, qdepo, qgelismis As Object
     Public qalternatif As String
 
 #End Region
@@ -41,8 +41,8 @@ Partial Public Class frm_stok
         'stok envanterinden alternatif geliyorsa kriterler silinsin.
         If bAlternatif = True Then
             If sAlternatif <> "" Then
-                where += " AND stok.nStokID IN (Select nStokID from tbStokAlternatif where sModel " & sorgu_kriter_string(sAlternatif, qalternatif) & ")"
-                where += " OR stok.sModel IN (SELECT tbStokAlternatif.sModel FROM tbStokAlternatif INNER JOIN tbStok ON tbStokAlternatif.nStokID = tbStok.nStokID WHERE (tbStok.sModel  " & sorgu_kriter_string(sAlternatif, qalternatif) & "))"
+                where += " AND (stok.nStokID IN (Select nStokID from tbStokAlternatif where sModel " & sorgu_kriter_string(sAlternatif, qalternatif) & ")"
+                where += " OR stok.sModel IN (SELECT tbStokAlternatif.sModel FROM tbStokAlternatif INNER JOIN tbStok ON tbStokAlternatif.nStokID = tbStok.nStokID WHERE (tbStok.sModel  " & sorgu_kriter_string(sAlternatif, qalternatif) & ")))"
             End If
         Else
 
@@ -60,11 +60,11 @@ Partial Public Class frm_stok
                 okut = False
             End If
             If alternatif <> "" Then
-                where += " AND stok.nStokID IN (Select nStokID from tbStokAlternatif where sModel " & sorgu_kriter_string(alternatif, qalternatif) & ")"
-                where += " OR stok.sModel IN (SELECT tbStokAlternatif.sModel FROM tbStokAlternatif INNER JOIN tbStok ON tbStokAlternatif.nStokID = tbStok.nStokID WHERE (tbStok.sModel  " & sorgu_kriter_string(alternatif, qalternatif) & "))"
+                where += " AND (stok.nStokID IN (Select nStokID from tbStokAlternatif where sModel " & sorgu_kriter_string(alternatif, qalternatif) & ")"
+                where += " OR stok.sModel IN (SELECT tbStokAlternatif.sModel FROM tbStokAlternatif INNER JOIN tbStok ON tbStokAlternatif.nStokID = tbStok.nStokID WHERE (tbStok.sModel  " & sorgu_kriter_string(alternatif, qalternatif) & ")))"
             End If
-            If kod9 <> "" Then where += " AND (stok.srenk " & sorgu_kriter_string(kod1, qkod1) & " )"
-            If kod10 <> "" Then where += " AND (stok.sbeden " & sorgu_kriter_string(kod2, qkod2) & ")"
+            If kod9 <> "" Then where += " AND (stok.srenk " & sorgu_kriter_string(kod9, qkod9) & " )"
+            If kod10 <> "" Then where += " AND (stok.sbeden " & sorgu_kriter_string(kod10, qkod10) & ")"
 
             If kod1 <> "" Then
                 where += " AND Stok.nStokID IN ( SELECT     tbStok.nStokID" & _
@@ -165,11 +165,11 @@ Partial Public Class frm_stok
                 where += " AND (stok.nStokID " & sorgu_kriter_string(kayitno, qkayitno) & ")"
             End If
             If gelismis <> "" Then
-                where += " AND (stok.skodu " & sorgu_kriter_string(gelismis, qgelismis) & ") OR  (stok.saciklama " & sorgu_kriter_string(gelismis, qgelismis) _
+                where += " AND ((stok.skodu " & sorgu_kriter_string(gelismis, qgelismis) & ") OR  (stok.saciklama " & sorgu_kriter_string(gelismis, qgelismis) _
                   & ") OR  (stok.sOzelNot " & sorgu_kriter_string(gelismis, qgelismis) _
                   & ")OR  (stok.sKisaAdi " & sorgu_kriter_string(gelismis, qgelismis) _
                   & ") OR stok.nStokID IN (Select nStokID from tbStokBarkodu where sBarkod " & sorgu_kriter_string(gelismis, qgelismis) _
-                  & ")  OR (stok.srenk " & sorgu_kriter_string(gelismis, qgelismis) & ") OR (stok.sbeden " & sorgu_kriter_string(gelismis, qgelismis) & ") "
+                  & ")  OR (stok.srenk " & sorgu_kriter_string(gelismis, qgelismis) & ") OR (stok.sbeden " & sorgu_kriter_string(gelismis, qgelismis) & ")) "
 
             End If
             If muadilbarkod <> "" Then
@@ -227,7 +227,7 @@ Partial Public Class frm_stok
         cmd.CommandTimeout = 0
         baglanti.ConnectionString = connection
         da.SelectCommand = cmd
-        cmd.CommandText = sorgu_query("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT " & count & " * FROM (SELECT     nStokID, sKodu, sAciklama,(SELECT isnull(SUM(tbStokFisiDetayi.lGirisMiktar1 - tbStokFisiDetayi.lCikisMiktar1) , 0) FROM tbStokFisiDetayi WHERE Stok.nStokID = tbStokFisiDetayi.nStokID " & where_dep & ") AS Mevcut,ISNULL((SELECT isnull(lfiyat , 0) FROM tbstokfiyati WHERE nStokId = stok.NstokId AND sFiyatTipi = '" & KeyCode.sFiyat1 & "'),0) AS PESIN" & " FROM         tbStok stok " & where & ") AS T " & having & " ORDER BY sKodu")
+        cmd.CommandText = sorgu_query("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT " & count & " * FROM (SELECT     nStokID, sKodu, sAciklama, ISNULL(sModel, '') AS sModel, ISNULL(sRenk, '') AS sRenk, ISNULL(sBeden, '') AS sBeden, ISNULL(sKavala, '') AS sKavala,(SELECT isnull(SUM(tbStokFisiDetayi.lGirisMiktar1 - tbStokFisiDetayi.lCikisMiktar1) , 0) FROM tbStokFisiDetayi WHERE Stok.nStokID = tbStokFisiDetayi.nStokID " & where_dep & ") AS Mevcut,ISNULL((SELECT isnull(lfiyat , 0) FROM tbstokfiyati WHERE nStokId = stok.NstokId AND sFiyatTipi = '" & KeyCode.sFiyat1 & "'),0) AS PESIN" & " FROM         tbStok stok " & where & ") AS T " & having & " ORDER BY sKodu")
         cmd.Connection = baglanti
         baglanti.Open()
         Dim final As DataSet
@@ -357,5 +357,34 @@ Partial Public Class frm_stok
             GridView1.FocusedRowHandle = txt
             txt = Nothing
         End If
+    End Sub
+
+    Private Sub frm_stok_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        dataload()
+    End Sub
+
+    Private Sub dataload()
+        GridControl1.DataSource = stokAlternatif().Tables(0)
+        GridControl1.DataMember = Nothing
+    End Sub
+
+    Private Function sorgu_kriter_string(ByVal deger As String, ByVal kriter As String) As String
+        Return frm_stok_liste_fiyat.sorgu_kriter_string(deger, kriter)
+    End Function
+
+    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
+        analiz_envanter()
+    End Sub
+    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem2.Click
+        analiz_stok_hareket()
+    End Sub
+    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
+        stok_fiyat()
+    End Sub
+    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
+        analiz_stok_Alternatif()
+    End Sub
+    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+        Me.Close()
     End Sub
 End Class

@@ -114,7 +114,7 @@ Partial Public Class frm_stok_kart_kisa
         End If
     End Sub
 
-    Private Sub CheckButton4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckButton4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckButton4.CheckedChanged
         If CheckButton4.Checked = True Then
             CheckButton1.Checked = False
             CheckButton2.Checked = False
@@ -126,12 +126,12 @@ Partial Public Class frm_stok_kart_kisa
         End If
     End Sub
 
-    Private Sub SimpleButton12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SimpleButton12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton12.Click
         GroupControl2.Visible = True
         sec_nPersonelID.Focus()
     End Sub
 
-    Private Sub SimpleButton10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SimpleButton10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton10.Click
         GroupControl2.Visible = False
     End Sub
 
@@ -186,14 +186,14 @@ Partial Public Class frm_stok_kart_kisa
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sPzt_EgitimSaati2.Text
                     ' sGunCoklu, the joined day list, is stored as the description of every
                     ' session.
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             ElseIf dteAraTarih.DayOfWeek = System.DayOfWeek.Tuesday Then
                 If sec_bSal.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sSal_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sSal_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
 
@@ -201,35 +201,35 @@ Partial Public Class frm_stok_kart_kisa
                 If Sec_bCar.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCar_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCar_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             ElseIf dteAraTarih.DayOfWeek = System.DayOfWeek.Thursday Then
                 If Sec_bPer.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sPer_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sPer_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             ElseIf dteAraTarih.DayOfWeek = System.DayOfWeek.Friday Then
                 If Sec_bCum.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCum_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCum_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             ElseIf dteAraTarih.DayOfWeek = System.DayOfWeek.Saturday Then
                 If Sec_bCts.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCts_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sCts_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             ElseIf dteAraTarih.DayOfWeek = System.DayOfWeek.Sunday Then
                 If Sec_bPzr.Checked Then
                     dteBasTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sPzr_EgitimSaati1.Text
                     dteBitTarih = Microsoft.VisualBasic.Left(CStr(dteAraTarih), 10) & " " & txt_sPzr_EgitimSaati2.Text
-                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullaniciadi, Now, kullaniciadi)
+                    tbStokEgitimTakvimi_kaydet_yeni(nStokID, sec_sDepo.EditValue, sec_nPersonelID.EditValue, sec_sDepartmanKodu.EditValue, dteAraTarih, dteBasTarih, dteBitTarih, lMaliyet, lUcret, sGunCoklu, Now, kullanici, Now, kullanici)
                     nKalan = nKalan - 1
                 End If
             End If
@@ -326,7 +326,7 @@ Partial Public Class frm_stok_kart_kisa
         baglanti = Nothing
     End Sub
 
-    Private Sub SimpleButton11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SimpleButton11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton11.Click
         ' The name is the four class texts, the training date and the joined day list, separated
         ' by bars and cut to 60 characters.
         txt_sAdi.Text = Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Trim(sec_sSinifKodu1.Text) & "|" & Microsoft.VisualBasic.Trim(sec_sSinifKodu2.Text) & "|" & Microsoft.VisualBasic.Trim(sec_sSinifKodu3.Text) & "|" & Microsoft.VisualBasic.Trim(sec_sSinifKodu4.Text) & "|" & txt_dteEgitimTarihi.EditValue & "|" & sorgula_sGunHesapla(), 60)
@@ -344,7 +344,7 @@ Partial Public Class frm_stok_kart_kisa
     ''' <summary>
     ''' The time editors for a day can be edited only while that day is checked.
     ''' </summary>
-    Private Sub sec_bPzt_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub sec_bPzt_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles sec_bPzt.CheckStateChanged
         If sec_bPzt.Checked = True Then
             txt_sPzt_EgitimSaati1.Enabled = True
             txt_sPzt_EgitimSaati2.Enabled = True
@@ -354,7 +354,7 @@ Partial Public Class frm_stok_kart_kisa
         End If
     End Sub
 
-    Private Sub sec_bSal_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub sec_bSal_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles sec_bSal.CheckStateChanged
         If sec_bSal.Checked = True Then
             txt_sSal_EgitimSaati1.Enabled = True
             txt_sSal_EgitimSaati2.Enabled = True

@@ -1250,7 +1250,7 @@ Partial Class frm_stok_kart_kisa
         '
         'txt_sRenk
         '
-        Me.txt_sRenk.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
+        Me.txt_sRenk.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sRenk", True))
         Me.txt_sRenk.EnterMoveNextControl = True
         Me.txt_sRenk.Location = New System.Drawing.Point(246, 116)
         Me.txt_sRenk.Name = "txt_sRenk"
@@ -1580,7 +1580,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipiM
         '
-        Me.sec_sFiyatTipiM.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipiM.Enabled = False
         Me.sec_sFiyatTipiM.EnterMoveNextControl = True
         Me.sec_sFiyatTipiM.Location = New System.Drawing.Point(8, 296)
@@ -1603,7 +1602,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipiA
         '
-        Me.sec_sFiyatTipiA.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipiA.Enabled = False
         Me.sec_sFiyatTipiA.EnterMoveNextControl = True
         Me.sec_sFiyatTipiA.Location = New System.Drawing.Point(8, 276)
@@ -1626,7 +1624,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipi3
         '
-        Me.sec_sFiyatTipi3.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipi3.Enabled = False
         Me.sec_sFiyatTipi3.EnterMoveNextControl = True
         Me.sec_sFiyatTipi3.Location = New System.Drawing.Point(8, 236)
@@ -1655,7 +1652,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipi2
         '
-        Me.sec_sFiyatTipi2.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipi2.Enabled = False
         Me.sec_sFiyatTipi2.EnterMoveNextControl = True
         Me.sec_sFiyatTipi2.Location = New System.Drawing.Point(8, 216)
@@ -1684,7 +1680,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipi1
         '
-        Me.sec_sFiyatTipi1.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipi1.Enabled = False
         Me.sec_sFiyatTipi1.EnterMoveNextControl = True
         Me.sec_sFiyatTipi1.Location = New System.Drawing.Point(8, 196)
@@ -1943,7 +1938,6 @@ Partial Class frm_stok_kart_kisa
         '
         'sec_sFiyatTipi4
         '
-        Me.sec_sFiyatTipi4.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.ds_tbStok, "Table1.sBirimCinsi1", True))
         Me.sec_sFiyatTipi4.Enabled = False
         Me.sec_sFiyatTipi4.EnterMoveNextControl = True
         Me.sec_sFiyatTipi4.Location = New System.Drawing.Point(8, 256)

@@ -37,10 +37,10 @@ Partial Public Class frm_stok_liste_fiyat
                 sql_stok = sql_stok + " AND (tbStok.nStokID IN (Select nStokID from tbStokBarkodu where sBarkod " & sorgu_kriter_string(ara, ara_kriter) & ")) "
 
             ElseIf konum = "Gelişmiş" Then
-                sql_stok = sql_stok + " AND tbStok.nStokID IN (Select nStokID from tbStokBarkodu where sBarkod " & sorgu_kriter_string(ara, ara_kriter) & ") or " & _
+                sql_stok = sql_stok + " AND (tbStok.nStokID IN (Select nStokID from tbStokBarkodu where sBarkod " & sorgu_kriter_string(ara, ara_kriter) & ") or " & _
                                     "( tbStok.sKodu " & sorgu_kriter_string(ara, ara_kriter) & " ) or " & _
                                     "( tbStok.sAciklama " & sorgu_kriter_string(ara, ara_kriter) & " ) or " & _
-                                    "( tbStok.sKisaAdi " & sorgu_kriter_string(ara, ara_kriter) & " ) "
+                                    "( tbStok.sKisaAdi " & sorgu_kriter_string(ara, ara_kriter) & " )) "
             ElseIf konum = "Sınıf1" Then
                 sql_stok = sql_stok + "AND tbStok.nStokID IN (SELECT     tbStokSinifi.nStokID " & _
                                                             "FROM         tbStokSinifi INNER JOIN tbSSinif1 ON tbStokSinifi.sSinifKodu1 = tbSSinif1.sSinifKodu " & _
