@@ -383,7 +383,7 @@ Partial Public Class AppYazarKasa
                 ' A weighed-item code starts with the first two characters of sGramaj. For
                 ' example, with sGramaj "27", the code "2712345012345" becomes "12345".
                 If sStokKodu.Length > 5 Then
-                    If Trim(sStokKodu.Substring(0, 2)) = Left(sGramaj, 2) Then
+                    If Trim(sStokKodu.Substring(0, 2)) = Strings.Left(sGramaj, 2) Then
                         sStokKodu = Trim(sStokKodu.Substring(2, 5))
                         bGramajli = True
                     Else
@@ -395,14 +395,14 @@ Partial Public Class AppYazarKasa
 
                 nStokID = sorgu_nStokID(sStokKodu)
                 ' Only the last six digits of the stock id are kept: 1234567 becomes 234567.
-                nStokID = Right(nStokID.ToString, 6)
+                nStokID = Strings.Right(nStokID.ToString, 6)
                 sStokKodu = sStokKodu
 
                 sMiktar1 = Trim(sOkunanSatir.Substring(62, 6))
                 ' Quantity is read only when columns 62-67 end in "10". Otherwise nMiktar keeps
                 ' the previous line's value, which is 0 on the first line and makes the division
                 ' below throw.
-                If Right(sMiktar1, 2) = "10" Then
+                If Strings.Right(sMiktar1, 2) = "10" Then
                     If bGramajli = False Then
                         nMiktar = Trim(sOkunanSatir.Substring(60, 4))
                     Else

@@ -436,7 +436,7 @@ Partial Public Class AppYazarKasa
         Dim objPLU As System.IO.FileInfo
         Dim filevarmi As Boolean = False
         ' For register 3 this gives C:\persis\EanSatis3.txt.
-        dosya = "C:\persis\EanSatis" & kasa & ".txt"
+        dosya = yol("C:\persis\EanSatis" & kasa & ".txt")
 
         objEAN = New System.IO.FileInfo(dosya)
         If objEAN.Exists Then
@@ -445,7 +445,7 @@ Partial Public Class AppYazarKasa
         Else
             DevExpress.XtraEditors.XtraMessageBox.Show(KeyCode.Sorgu_sDil("Ean Satış Bilgisi Yok", KeyCode.sDil), KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
-        dosya = "C:\persis\PluSatis" & kasa & ".txt"
+        dosya = yol("C:\persis\PluSatis" & kasa & ".txt")
         objPLU = New System.IO.FileInfo(dosya)
         If objPLU.Exists Then
             SHARP_satisoku_PLU(dosya, kasa, sMagaza, nStatus, sKullanici, nIslem, sGramaj)
@@ -463,10 +463,10 @@ Partial Public Class AppYazarKasa
     Function HUGIN_GUNSONU(ByVal dosya As String, ByVal kasa As String, ByVal sMagaza As String, ByVal nStatus As Integer, ByVal sKullanici As String, ByVal nIslem As Integer, ByVal sGramaj As String) As Boolean
         Dim objEAN As System.IO.FileInfo
         Dim filevarmi As Boolean = False
-        dosya = "C:\HuginAlpha\EanSatis.txt"
+        dosya = yol("C:\HuginAlpha\EanSatis.txt")
         objEAN = New System.IO.FileInfo(dosya)
         If objEAN.Exists Then
-            HUGIN_satisoku_EAN(dosya, kasa, sMagaza, nStatus, sKullanici, nIslem, sGramaj)
+            SHARP_satisoku_EAN(dosya, kasa, sMagaza, nStatus, sKullanici, nIslem, sGramaj)
             filevarmi = True
         Else
             DevExpress.XtraEditors.XtraMessageBox.Show(KeyCode.Sorgu_sDil("Ean Satış Bilgisi Yok", KeyCode.sDil), KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -529,9 +529,8 @@ Partial Public Class AppYazarKasa
         fm2.GridView1.Columns.Clear()
         fm2.DataSet1 = intercirokdv()
 
-        ' The grid shows the "POS" table of the selection form's DataSet1, read after that dialog
-        ' has closed.
-        fm2.GridControl1.DataSource = fm.DataSet1.Tables("POS")
+        ' The grid shows the "POS" table of the VAT report.
+        fm2.GridControl1.DataSource = fm2.DataSet1.Tables("POS")
         fm2.Show()
 
     End Sub

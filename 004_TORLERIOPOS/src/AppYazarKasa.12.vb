@@ -17,7 +17,7 @@ Partial Public Class AppYazarKasa
             If sayi > 0 Then
                 cevap = XtraMessageBox.Show(KeyCode.Sorgu_sDil("Lütfen..! " & sayi & " Sayfa icin Yazıcıyı Hazırlayıp << EVET >> Tuşuna Basınız...", KeyCode.sDil), KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
                 If cevap = True Then
-                    Dim strYol As String = "c:\Formlar\database\zebra.bat"
+                    Dim strYol As String = yol("c:\Formlar\database\zebra.bat")
 
                     Dim fileInfo As FileInfo = New FileInfo(strYol)
 
@@ -52,10 +52,9 @@ Partial Public Class AppYazarKasa
                     Dim beklet1 As New TORLERIO_POS.brkdutil.WaitDlgFrm(sayi & " Urun Yazdiriliyor...")
                     Try
 
-                        exprocess.Start()
                         ' Blocks the form until the batch ends, so the wait dialog stays up for
                         ' the whole copy.
-                        exprocess.WaitForExit()
+                        If baslat(exprocess) Then exprocess.WaitForExit()
                         exprocess.Close()
                     Catch sysex As System.Exception
                         XtraMessageBox.Show("Islem Baslatilamiyor " & exprocess.StartInfo.FileName.ToString())

@@ -30,22 +30,22 @@ Partial Public Class AppYazarKasa
         If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then
             sSinir = "" 'TABLET GELDİGİ ZAMAN NETWORK A GÖRE DEGISIR
         End If
-        Dim sDosyaismi As String = "" & sPath & sSinir & sFile & "\posgenel\URUN.DAT"
-        Dim sDosyaismiBarkod As String = "" & sPath & sSinir & sFile & "\posgenel\BARKOD.IDX"
-        Dim sDosyaismiPLU As String = "" & sPath & sSinir & sFile & "\posgenel\PLUNO.IDX"
+        Dim sDosyaismi As String = yol("" & sPath & sSinir & sFile & "\posgenel\URUN.DAT")
+        Dim sDosyaismiBarkod As String = yol("" & sPath & sSinir & sFile & "\posgenel\BARKOD.IDX")
+        Dim sDosyaismiPLU As String = yol("" & sPath & sSinir & sFile & "\posgenel\PLUNO.IDX")
 
-        Dim sDosyaismi2 = "C:" & sFile & "\posgenel\" & sDepo & "\URUN.DAT"
-        Dim sDosyaismiBarkod2 = "C:" & sFile & "\posgenel\" & sDepo & "\BARKOD.IDX"
-        Dim sDosyaismiPLU2 = "C:" & sFile & "\posgenel\" & sDepo & "\PLUNO.IDX"
-        Dim sDosyaismiREYON2 = "C:" & sFile & "\posgenel\" & sDepo & "\REYON.DAT"
-        Dim sDosyaismiGRUP2 = "C:" & sFile & "\posgenel\" & sDepo & "\GRUP.DAT"
-        Dim sDosyaismiOZEL2 = "C:" & sFile & "\posgenel\" & sDepo & "\OZELKOD.DAT"
-        Dim sDosyaismiTOPTAN2 = "C:" & sFile & "\posgenel\" & sDepo & "\TOPTAN.DAT"
+        Dim sDosyaismi2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\URUN.DAT")
+        Dim sDosyaismiBarkod2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\BARKOD.IDX")
+        Dim sDosyaismiPLU2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\PLUNO.IDX")
+        Dim sDosyaismiREYON2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\REYON.DAT")
+        Dim sDosyaismiGRUP2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\GRUP.DAT")
+        Dim sDosyaismiOZEL2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\OZELKOD.DAT")
+        Dim sDosyaismiTOPTAN2 = yol("C:" & sFile & "\posgenel\" & sDepo & "\TOPTAN.DAT")
 
-        Dim sDosyaismiREYON = "" & sPath & sSinir & sFile & "\posgenel\REYON.DAT"
-        Dim sDosyaismiGRUP = "" & sPath & sSinir & sFile & "\posgenel\GRUP.DAT"
-        Dim sDosyaismiOZEL = "" & sPath & sSinir & sFile & "\posgenel\OZELKOD.DAT"
-        Dim sDosyaismiTOPTAN As String = "" & sPath & sSinir & sFile & "\posgenel\TOPTAN.DAT"
+        Dim sDosyaismiREYON = yol("" & sPath & sSinir & sFile & "\posgenel\REYON.DAT")
+        Dim sDosyaismiGRUP = yol("" & sPath & sSinir & sFile & "\posgenel\GRUP.DAT")
+        Dim sDosyaismiOZEL = yol("" & sPath & sSinir & sFile & "\posgenel\OZELKOD.DAT")
+        Dim sDosyaismiTOPTAN As String = yol("" & sPath & sSinir & sFile & "\posgenel\TOPTAN.DAT")
 
 
         ' Old local files are deleted first because AppendText would add to them rather than
@@ -190,9 +190,9 @@ Partial Public Class AppYazarKasa
                         sPlu = UCase(Strings.Right(RowDetail.Item("nStokID"), 6))
                         sPlu = sayiuzunlukkontrol(sPlu, 6, "0")
 
-                        ' FormatNumber follows the current culture. With "," as the decimal mark,
-                        ' 12.5 becomes "12,50" and then "1250".
-                        Dim sFiyatn As Object = sayiuzunlukkontrol(FormatNumber(sFiyat, 2).Replace(",", ""), 9, "0")
+                        ' Both separators are removed, so 12.5 becomes "1250" and 1234.5 becomes
+                        ' "123450" in any culture.
+                        Dim sFiyatn As Object = sayiuzunlukkontrol(FormatNumber(sFiyat, 2).Replace(".", "").Replace(",", ""), 9, "0")
 
 
                         sYenibarkod = degeruzunlukkontrol(Trim(sYenibarkod), 20)
@@ -200,7 +200,7 @@ Partial Public Class AppYazarKasa
 
                         ' Only the first row per PLU is written to URUN.DAT and TOPTAN.DAT. A
                         ' later row with the same PLU still goes into ds_Inter, carrying the SATIR
-                        ' of the most recently written line.
+                        ' of that PLU's line.
                         If Not comboxTexts.Items.Contains(sPlu) = True Then
                             sayi = sayi + 1
                             sSatir = sayiuzunlukkontrol(sayi, 6, "0")
@@ -220,7 +220,7 @@ Partial Public Class AppYazarKasa
                         sDataRow = ds_Inter.Tables.Item(0).NewRow
                         sDataRow("BARKOD") = sYenibarkod
                         sDataRow("PLU") = sPlu
-                        sDataRow("SATIR") = sSatir
+                        sDataRow("SATIR") = sayiuzunlukkontrol(comboxTexts.Items.IndexOf(sPlu) + 1, 6, "0")
                         ' The class code keeps its last 4 characters. Any error while reading it
                         ' leaves the field blank.
                         Try

@@ -12,7 +12,7 @@ Partial Public Class AppYazarKasa
         ' is deleted first, so the append below starts from an empty file.
         Dim vPath As New ComboBox, sSon As String = ""
         Dim sFilename As String, idx As String, TAKSIT As String, sTaksitLine As String = "", sKod As String
-        sFilename = String.Format("{0}:{1}\posgenel\URUNTKST.DAT", sPath, sFile)
+        sFilename = yol(String.Format("{0}:{1}\posgenel\URUNTKST.DAT", sPath, sFile))
         idx = String.Format("{0}:{1}\posgenel\BARKOD.IDX", sPath, sFile)
         TAKSIT = String.Format("{0}:{1}\posgenel\PLUNO.IDX", sPath, sFile)
         Dim fi As New FileInfo(sFilename)
@@ -79,7 +79,7 @@ Partial Public Class AppYazarKasa
 
                         ElseIf Len(sPLU) > 14 Then
                             sKod = sPLU
-                            sKod = Left(sKod, 13)
+                            sKod = Strings.Left(sKod, 13)
                             sKod = degeruzunlukkontrol(sKod, 20)
 
                             sBirimStr = "H"
@@ -107,16 +107,13 @@ Partial Public Class AppYazarKasa
                         ' Only the first two characters of sKdvTipi are used, with dots removed.
                         ' For example, "8.00" gives "8." and then "8" before it is brought to
                         ' width 2 with "0".
-                        sTaksitLine = sTaksitLine & sayiuzunlukkontrol(Replace(Left(m.Item("sKdvTipi"), 2), ".", ""), 2, "0")
+                        sTaksitLine = sTaksitLine & sayiuzunlukkontrol(Replace(Strings.Left(m.Item("sKdvTipi"), 2), ".", ""), 2, "0")
                         Dim sSAYAC
-                        sSAYAC = UCase(Right(m.Item("nStokID"), 6))
+                        sSAYAC = UCase(Strings.Right(m.Item("nStokID"), 6))
                         sSAYAC = sayiuzunlukkontrol(sSAYAC, 6, "0")
-                        ' FormatNumber gives two decimals in the current culture, and the commas
-                        ' are removed before the width-10 step. For example, 1234.5 becomes
-                        ' "1,234.50" and then "1234.50" where "," is the group separator. Under a
-                        ' culture that uses "," for decimals, the decimal mark is what gets
-                        ' removed instead.
-                        sMIKTAR = sayiuzunlukkontrol(FormatNumber(sMIKTAR, 2).Replace(",", ""), 10, "0")
+                        ' FormatNumber gives two decimals, and both separators are removed before
+                        ' the width-10 step, so 1234.5 becomes "123450" in any culture.
+                        sMIKTAR = sayiuzunlukkontrol(FormatNumber(sMIKTAR, 2).Replace(".", "").Replace(",", ""), 10, "0")
 
                         Dim s3, s4, s5, s6, BARKOD, KOD As String
                         s3 = ""
@@ -164,12 +161,12 @@ Partial Public Class AppYazarKasa
     Private Sub dosyaolusturINTER_IDX(ByVal islem As Integer, ByVal sPath As String, ByVal sFile As String, ByVal sDepo As String)
 
         Dim BARKOD As String, PLUNO As String, REYON As String, GRUP As String, OZELKOD As String
-        BARKOD = "C:" & sFile & "\posgenel\" & sDepo & "\BARKOD.IDX"
-        PLUNO = "C:" & sFile & "\posgenel\" & sDepo & "\PLUNO.IDX"
+        BARKOD = yol("C:" & sFile & "\posgenel\" & sDepo & "\BARKOD.IDX")
+        PLUNO = yol("C:" & sFile & "\posgenel\" & sDepo & "\PLUNO.IDX")
 
-        REYON = "C:" & sFile & "\posgenel\" & sDepo & "\REYON.DAT"
-        GRUP = "C:" & sFile & "\posgenel\" & sDepo & "\GRUP.DAT"
-        OZELKOD = "C:" & sFile & "\posgenel\" & sDepo & "\OZELKOD.DAT"
+        REYON = yol("C:" & sFile & "\posgenel\" & sDepo & "\REYON.DAT")
+        GRUP = yol("C:" & sFile & "\posgenel\" & sDepo & "\GRUP.DAT")
+        OZELKOD = yol("C:" & sFile & "\posgenel\" & sDepo & "\OZELKOD.DAT")
 
         Dim fi As New FileInfo(BARKOD)
         Dim vPath As New ComboBox
@@ -330,12 +327,12 @@ Partial Public Class AppYazarKasa
     Private Sub dosyaolusturWINCOR_IDX(ByVal islem As Integer, ByVal sPath As String, ByVal sFile As String, ByVal sDepo As String, Optional ByVal sEk As String = "")
 
         Dim BARKOD As String, PLUNO As String, REYON As String, GRUP As String, OZELKOD As String
-        BARKOD = "C:" & sFile & "\WNPOS\" & sDepo & "\muadil" & sEk & ".txt"
-        PLUNO = "C:" & sFile & "\WNPOS\" & sDepo & "\PLUNO.IDX"
+        BARKOD = yol("C:" & sFile & "\WNPOS\" & sDepo & "\muadil" & sEk & ".txt")
+        PLUNO = yol("C:" & sFile & "\WNPOS\" & sDepo & "\PLUNO.IDX")
 
-        REYON = "C:" & sFile & "\WNPOS\" & sDepo & "\REYON.DAT"
-        GRUP = "C:" & sFile & "\WNPOS\" & sDepo & "\GRUP.DAT"
-        OZELKOD = "C:" & sFile & "\WNPOS\" & sDepo & "\OZELKOD.DAT"
+        REYON = yol("C:" & sFile & "\WNPOS\" & sDepo & "\REYON.DAT")
+        GRUP = yol("C:" & sFile & "\WNPOS\" & sDepo & "\GRUP.DAT")
+        OZELKOD = yol("C:" & sFile & "\WNPOS\" & sDepo & "\OZELKOD.DAT")
 
         Dim fi As New FileInfo(BARKOD)
         Dim vPath As New ComboBox
@@ -476,14 +473,15 @@ Partial Public Class AppYazarKasa
     End Sub
 
     ''' <summary>
-    ''' Handles only islem 0 (BARKOD.IDX) and 1 (PLUNO.IDX), under sPath:sFile\posgenel\DATA. Both
+    ''' Handles only islem 0 (BARKOD.IDX) and 1 (PLUNO.IDX), under sPath[:]sFile\posgenel\DATA. Both
     ''' files are opened on every call, and only the selected one is rebuilt.
     ''' </summary>
     Private Sub dosyaolusturESCORT_IDX(ByVal islem As Integer, ByVal sPath As String, ByVal sFile As String)
 
-        Dim BARKOD As String, PLUNO As String
-        BARKOD = "" & sPath & ":" & sFile & "\posgenel\DATA\BARKOD.IDX"
-        PLUNO = "" & sPath & ":" & sFile & "\posgenel\DATA\PLUNO.IDX"
+        Dim BARKOD As String, PLUNO As String, sPath2 As String = ":"
+        If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then sPath2 = ""
+        BARKOD = yol("" & sPath & sPath2 & sFile & "\posgenel\DATA\BARKOD.IDX")
+        PLUNO = yol("" & sPath & sPath2 & sFile & "\posgenel\DATA\PLUNO.IDX")
 
         Dim fi As New FileInfo(BARKOD)
         Dim vPath As New ComboBox

@@ -13,7 +13,7 @@ Partial Public Class AppYazarKasa
     ''' <summary>
     ''' Rebuilds TEKURUN.DAT from dataset1.Tables(0). Each record is "1", the 6-digit pluno, the
     ''' 20-wide plu, the 20-wide name, the 9-digit price, the 2-digit VAT, the 4-wide unit and the
-    ''' weighed flag. BARKOD.IDX and PLUNO.IDX are recreated empty here.
+    ''' weighed flag. BARKOD.IDX and PLUNO.IDX are kept as they are.
     ''' </summary>
     Private Sub dosyaolusturINTER_degisen(ByVal sPath As String, ByVal sFile As String, ByVal sFiyattipi As Integer, ByVal sGramaj As String)
         Dim sdosyadi As String
@@ -43,9 +43,9 @@ Partial Public Class AppYazarKasa
         If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then
             barkodsatir = ""
         End If
-        sdosyadi = "" & sPath & barkodsatir & sFile & "\posgenel\TEKURUN.DAT"
-        Dim sdosyadibarkod As String = "" & sPath & barkodsatir & sFile & "\posgenel\BARKOD.IDX"
-        Dim sdosyadiplu As String = "" & sPath & barkodsatir & sFile & "\posgenel\PLUNO.IDX"
+        sdosyadi = yol("" & sPath & barkodsatir & sFile & "\posgenel\TEKURUN.DAT")
+        Dim sdosyadibarkod As String = yol("" & sPath & barkodsatir & sFile & "\posgenel\BARKOD.IDX")
+        Dim sdosyadiplu As String = yol("" & sPath & barkodsatir & sFile & "\posgenel\PLUNO.IDX")
 
 
         Dim oFI As System.IO.FileInfo
@@ -54,18 +54,6 @@ Partial Public Class AppYazarKasa
         ' runs.
         If oFI.Exists Then
             oFI.Delete()
-        End If
-
-        Dim oFIbarkod As System.IO.FileInfo
-        oFIbarkod = New System.IO.FileInfo(sdosyadibarkod)
-        If oFIbarkod.Exists Then
-            oFIbarkod.Delete()
-        End If
-
-        Dim oFIplu As System.IO.FileInfo
-        oFIplu = New System.IO.FileInfo(sdosyadiplu)
-        If oFIplu.Exists Then
-            oFIplu.Delete()
         End If
 
         StreamWriter1 = AppendText(sdosyadi)
@@ -148,7 +136,7 @@ Partial Public Class AppYazarKasa
                             tartilan = "E"
                         ElseIf Len(barkod) > 14 Then
                             plu = barkod
-                            plu = Left(plu, 13)
+                            plu = Strings.Left(plu, 13)
                             plu = degeruzunlukkontrol(plu, 20)
                             tartilan = "H"
                         ElseIf Len(barkod) = 6 Then
@@ -178,17 +166,16 @@ Partial Public Class AppYazarKasa
                         kdv = ""
                         ' Takes the first two characters of sKdvTipi and drops the dot. "18.00"
                         ' gives "18" and "8.00" gives "8" before widening to 2 digits.
-                        kdv = kdv & sayiuzunlukkontrol(Replace(Left(row("sKdvTipi"), 2), ".", ""), 2, "0")
+                        kdv = kdv & sayiuzunlukkontrol(Strings.Replace(Strings.Left(row("sKdvTipi"), 2), ".", ""), 2, "0")
 
                         ' Keeps only the last 6 characters of nStokID, so 1234567 gives "234567".
                         ' IDs sharing those digits collide.
-                        pluno = UCase(Right(row("nStokID"), 6))
+                        pluno = UCase(Strings.Right(row("nStokID"), 6))
                         pluno = sayiuzunlukkontrol(pluno, 6, "0")
 
-                        ' Amount in hundredths. With a comma decimal separator, 12.5 formats as
-                        ' "12,50" and becomes "1250". The result depends on the current culture's
-                        ' separators.
-                        price = sayiuzunlukkontrol(FormatNumber(fiyat, 2).Replace(",", ""), 9, "0")
+                        ' Amount in hundredths: both separators are removed, so 12.5 becomes
+                        ' "1250" and 1234.5 becomes "123450" in any culture.
+                        price = sayiuzunlukkontrol(FormatNumber(fiyat, 2).Replace(".", "").Replace(",", ""), 9, "0")
 
 
                         plu = degeruzunlukkontrol(Trim(plu), 20)
@@ -341,15 +328,15 @@ Partial Public Class AppYazarKasa
         If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then
             barkodsatir = ""
         End If
-        sdosyadi = "" & sPath & barkodsatir & sFile & "\posgenel\CARI.DAT"
-        sdosyadibarkod = "" & sPath & barkodsatir & sFile & "\posgenel\CARINO.IDX"
-        sdosyadiplu = "" & sPath & barkodsatir & sFile & "\posgenel\CARIKOD.IDX"
+        sdosyadi = yol("" & sPath & barkodsatir & sFile & "\posgenel\CARI.DAT")
+        sdosyadibarkod = yol("" & sPath & barkodsatir & sFile & "\posgenel\CARINO.IDX")
+        sdosyadiplu = yol("" & sPath & barkodsatir & sFile & "\posgenel\CARIKOD.IDX")
 
         ' The "Escort" register reads its files from posgenel\DATA.
         If sKasa = "Escort" Then
-            sdosyadi = "" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARI.DAT"
-            sdosyadibarkod = "" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARINO.IDX"
-            sdosyadiplu = "" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARIKOD.IDX"
+            sdosyadi = yol("" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARI.DAT")
+            sdosyadibarkod = yol("" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARINO.IDX")
+            sdosyadiplu = yol("" & sPath & barkodsatir & sFile & "\posgenel\DATA\CARIKOD.IDX")
         End If
 
         Dim oFI As System.IO.FileInfo
@@ -432,7 +419,7 @@ Partial Public Class AppYazarKasa
             firmaid = sayiuzunlukkontrol(firmadetay, 6, "0")
 
             ' Rows meeting this condition get no CARI.DAT line, no index row and no row number.
-            If sorgu_sayi(row("lKrediLimiti"), 0) > 0 And sorgu_sayi(row("sAdres1"), 0) >= row("lKrediLimiti") Then
+            If sorgu_sayi(row("lKrediLimiti"), 0) > 0 And sorgu_sayi(row("lBakiye"), 0) >= row("lKrediLimiti") Then
                 'Markette Acik Cari Bakiyesi Kadar Kredi Olan
             Else 'Fazlası Varsa Bunlara
 

@@ -29,9 +29,9 @@ Partial Public Class AppYazarKasa
             sPath_ = ""
 
         End If
-        Dim aPath As String = "" & sPath & sPath_ & sFile & "\posgenel\CARI.DAT"
-        Dim aPath_CARINO As String = "" & sPath & sPath_ & sFile & "\posgenel\CARINO.IDX"
-        Dim aPath_CARIKOD As String = "" & sPath & sPath_ & sFile & "\posgenel\CARIKOD.IDX"
+        Dim aPath As String = yol("" & sPath & sPath_ & sFile & "\posgenel\CARI.DAT")
+        Dim aPath_CARINO As String = yol("" & sPath & sPath_ & sFile & "\posgenel\CARINO.IDX")
+        Dim aPath_CARIKOD As String = yol("" & sPath & sPath_ & sFile & "\posgenel\CARIKOD.IDX")
 
         ' Existing files are deleted first because AppendText would otherwise add to the previous
         ' export.
@@ -119,7 +119,7 @@ Partial Public Class AppYazarKasa
 
             nox = sayiuzunlukkontrol(lCariKodu, 6, "0")
 
-            objWriter.WriteLine("" & 1 & "" & nox & "" & sCariKodu & "" & sCariAciklama20 & "" & sCariAdres & "" & sCariVergiDairesi & "" & sCariVergiNo & "" & sOzelIskoto & "" & sCariVadesi & "", sKasaerp)
+            objWriter.WriteLine("" & 1 & "" & nox & "" & sCariKodu & "" & sCariAciklama20 & "" & sCariAdres & "" & sCariVergiDairesi & "" & sCariVergiNo & "" & sOzelIskoto & "" & sCariVadesi & "" & sKasaerp)
 
 
             ' OleDb binds "?" by position, not by name, so the AddWithValue calls must stay in the
@@ -206,7 +206,7 @@ Partial Public Class AppYazarKasa
             sPath_ = ""
 
         End If
-        Dim aPath As String = "" & sPath & sPath_ & sFile & "\WNPOS\" & sDepo & "\cari.txt"
+        Dim aPath As String = yol("" & sPath & sPath_ & sFile & "\WNPOS\" & sDepo & "\cari.txt")
 
         Dim File As New System.IO.FileInfo(aPath)
         If File.Exists Then
@@ -303,7 +303,7 @@ Partial Public Class AppYazarKasa
         Dim lCariKodu As String = ""
         Dim sCariAciklama As String = ""
         Dim sNot As String = ""
-        Dim aPath As String = "" & sPath & ": " & sFile
+        Dim aPath As String = yol("" & sPath & ":" & sFile)
         Dim File As New System.IO.FileInfo(aPath)
         If File.Exists Then
             File.Delete()
@@ -421,7 +421,7 @@ Partial Public Class AppYazarKasa
                 command.Parameters.AddWithValue("@Id", row("nFirmaId"))
                 command.Parameters.AddWithValue("@Name", row("sAciklama").ToString)
                 command.Parameters.AddWithValue("@PhoneNumber", row("sEvTelefonu").ToString)
-                command.Parameters.AddWithValue("@Address", row("sAdres").ToString)
+                command.Parameters.AddWithValue("@Address", row("sAdres1").ToString)
                 command.Parameters.AddWithValue("@Note", row("sAciklama1").ToString)
                 command.Parameters.AddWithValue("@AccountOpeningDate", "" & row("dteKayitTarihi"))
                 command.ExecuteNonQuery()

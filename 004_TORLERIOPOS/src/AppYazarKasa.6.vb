@@ -36,9 +36,9 @@ Partial Public Class AppYazarKasa
         ' The caller passes a drive letter, so ":" is inserted to make "C:\...". Remote-desktop
         ' shares such as \\tsclient\C are already full paths, so they get no colon.
         If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then sPath2 = ""
-        sTempFile1 = "" & sPath & sPath2 & sFile & "\posgenel\DATA\" + urunfile + ""
-        sTempFile2 = "" & sPath & sPath2 & sFile & "\POSGENEL\DATA\BARKOD.IDX"
-        sTempFile3 = "" & sPath & sPath2 & sFile & "\POSGENEL\DATA\PLUNO.IDX"
+        sTempFile1 = yol("" & sPath & sPath2 & sFile & "\posgenel\DATA\" + urunfile + "")
+        sTempFile2 = yol("" & sPath & sPath2 & sFile & "\posgenel\DATA\BARKOD.IDX")
+        sTempFile3 = yol("" & sPath & sPath2 & sFile & "\posgenel\DATA\PLUNO.IDX")
         '-----------------Eski dosyaları sil----------------------
         fi1 = New FileInfo(sTempFile1)
         ' These files are opened with File.AppendText, which adds to an existing file, so the old
@@ -133,7 +133,7 @@ Partial Public Class AppYazarKasa
                             sPLU = sStokKodu
                             ' Codes of 15 or more digits keep only their first 13. A 14-digit code
                             ' falls through to the Else branch and is kept whole.
-                            sPLU = Left(sPLU, 13)
+                            sPLU = Strings.Left(sPLU, 13)
                             sPLU = degeruzunlukkontrol(sPLU, 20)
                             sIsPiece = "H"
 
@@ -169,10 +169,10 @@ Partial Public Class AppYazarKasa
 
                         ' The tax rate is the first two characters of sKdvTipi with any dot
                         ' removed, so "8.00" gives "8" and "18" gives "18", sized to 2 with "0".
-                        sKdvOran = sKdvOran & sayiuzunlukkontrol(Replace(Left(row("sKdvTipi"), 2), ".", ""), 2, "0") ''KDV oranını içeriyor
+                        sKdvOran = sKdvOran & sayiuzunlukkontrol(Replace(Strings.Left(row("sKdvTipi"), 2), ".", ""), 2, "0") ''KDV oranını içeriyor
 
                         ' The PLU number is the last 6 characters of nStokID, not the barcode.
-                        cinsi = UCase(Right(row("nStokID"), 6)) ''BAKİYE PLU
+                        cinsi = UCase(Strings.Right(row("nStokID"), 6)) ''BAKİYE PLU
                         cinsi = sayiuzunlukkontrol(cinsi, 6, "0")
 
                         ' FormatNumber rounds to 2 decimals and both separators are stripped, so
@@ -249,7 +249,7 @@ Partial Public Class AppYazarKasa
         End If
 
         '-----------------Eski dosyaları sil----------------------
-        Dim sTempFile1 As String = spath & path & sFile
+        Dim sTempFile1 As String = yol(spath & path & sFile)
         fi1 = New FileInfo(sTempFile1)
         If fi1.Exists Then
             fi1.Delete()
@@ -323,7 +323,7 @@ Partial Public Class AppYazarKasa
                                 sAciklama = sAciklama.Insert(sBoslukMevcut, " ")
                             Next bosluk2
                         Else
-                            sAciklama = Left(sAciklama, 28)
+                            sAciklama = Strings.Left(sAciklama, 28)
                         End If
                         sFiyat = degeruzunlukkontrol(FormatNumber(sFiyat, 2).Replace(".", "").Replace(",", ""), 8)
                         If bBarkodlu = False Then
@@ -365,7 +365,7 @@ Partial Public Class AppYazarKasa
         Dim row As DataRow
 
         '-----------------Eski dosyaları sil----------------------
-        Dim sTempFile1 As String = path & ":" & sFile
+        Dim sTempFile1 As String = yol(path & ":" & sFile)
         fi1 = New FileInfo(sTempFile1)
         If fi1.Exists Then
             fi1.Delete()
@@ -431,7 +431,7 @@ Partial Public Class AppYazarKasa
                                 sAciklama = sAciklama.Insert(sBoslukMevcut, " ")
                             Next bosluk2
                         Else
-                            sAciklama = Left(sAciklama, 28)
+                            sAciklama = Strings.Left(sAciklama, 28)
                         End If
 
                         ' The price is read from the column "FIYAT" & sFiyatTipi, for example

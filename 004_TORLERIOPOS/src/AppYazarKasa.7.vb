@@ -16,7 +16,7 @@ Partial Public Class AppYazarKasa
         If spath = "\\tsclient\C" Or spath = "\\tsclient\D" Or spath = "\\tsclient\E" Or spath = "\\tsclient\F" Then
             plu1 = ""
         End If
-        Dim sDosyaYolu As String = spath & plu1 & sFile
+        Dim sDosyaYolu As String = yol(spath & plu1 & sFile)
         Dim file As New IO.FileInfo(sDosyaYolu)
         ' The old file is deleted first, so AppendText starts an empty file and the output never
         ' mixes with an earlier run.
@@ -141,7 +141,7 @@ Partial Public Class AppYazarKasa
         Dim sira As Integer
         ' This format always puts a colon between path and sFile, with no remote-desktop path
         ' case.
-        Dim file1 As String = path & ":" & sFile
+        Dim file1 As String = yol(path & ":" & sFile)
         If file1 = "" Then
             file1 = "c:\terazi\terazi.plu"
         End If
@@ -247,7 +247,7 @@ Partial Public Class AppYazarKasa
         If spath = "\\tsclient\C" Or spath = "\\tsclient\D" Or spath = "\\tsclient\E" Or spath = "\\tsclient\F" Then
             plu1 = ""
         End If
-        Dim sDosyaYolu As String = spath & plu1 & sFile
+        Dim sDosyaYolu As String = yol(spath & plu1 & sFile)
         Dim file As New IO.FileInfo(sDosyaYolu)
         If file.Exists Then
             file.Delete()

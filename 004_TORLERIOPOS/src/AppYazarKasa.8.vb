@@ -16,7 +16,7 @@ Partial Public Class AppYazarKasa
         Dim path_ As String
         ' The path is joined to the file name with a colon, so it is taken as a drive letter: "C"
         ' and "terazi" give "C:terazi".
-        path_ = path & ":" & sFile
+        path_ = yol(path & ":" & sFile)
         Dim myFile As New FileInfo(path_)
         If myFile.Exists() Then
             myFile.Delete()
@@ -85,7 +85,7 @@ Partial Public Class AppYazarKasa
                                 sAciklama = sAciklama.Insert(sUdLen, " ")
                             Next
                         Else
-                            sAciklama = Left(sAciklama, 25)
+                            sAciklama = Strings.Left(sAciklama, 25)
                         End If
 
                         ' With two decimals and both separators stripped, the price is written in
@@ -118,7 +118,7 @@ Partial Public Class AppYazarKasa
 
         Dim sTerazifile As System.IO.StreamWriter
         Dim path_ As String
-        path_ = path & ":" & sFile
+        path_ = yol(path & ":" & sFile)
         Dim myFile As New FileInfo(path_)
         If myFile.Exists() Then
             myFile.Delete()
@@ -174,15 +174,15 @@ Partial Public Class AppYazarKasa
                                 sAciklama = sAciklama.Insert(sUdLen, " ")
                             Next
                         Else
-                            sAciklama = Left(sAciklama, 50)
+                            sAciklama = Strings.Left(sAciklama, 50)
                         End If
 
                         ' This first field is the last 9 characters of nStokID, not the product
                         ' barcode.
                         sBarkod = degeruzunlukkontrol(Microsoft.VisualBasic.Right(drow("nStokID"), 9), 9)
-                        ' After the width step, commas are removed and then dots become commas.
-                        ' With a "." decimal separator, "1,234.50" becomes "1234,50".
-                        Dim fiyat = sayiuzunlukkontrol_deger(FormatNumber(sFiyat, 2), 12, " ")
+                        ' After the width step, commas are removed and then dots become commas:
+                        ' the invariant "1,234.50" becomes "1234,50" in any culture.
+                        Dim fiyat = sayiuzunlukkontrol_deger(CDec(sFiyat).ToString("#,##0.00", Globalization.CultureInfo.InvariantCulture), 12, " ")
                         fiyat = fiyat.Replace(",", "")
                         fiyat = fiyat.Replace(".", ",")
 
@@ -209,7 +209,7 @@ Partial Public Class AppYazarKasa
         Dim sFiyat
         Dim sTerazifile As System.IO.StreamWriter
         Dim path_ As String
-        path_ = path & ":" & sFile
+        path_ = yol(path & ":" & sFile)
         Dim myFile As New FileInfo(path_)
         If myFile.Exists() Then
             myFile.Delete()
@@ -298,7 +298,7 @@ Partial Public Class AppYazarKasa
         XtraMessageBox.Show(Sorgu_sDil("Terazi Dosyası Oluşturuldu  : ", KeyCode.sDil) & path_, Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Information)
         ' The batch file is only built and run if the user answers Yes.
         If XtraMessageBox.Show(Sorgu_sDil("Teraziye Göndermek İstiyormusunuz..?", KeyCode.sDil), Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-            Dim batname = "C:\SM80\brkdtransfer.bat"
+            Dim batname = yol("C:\SM80\brkdtransfer.bat")
             Dim batfile As FileInfo = New FileInfo(batname)
             ' It is rewritten from scratch each time, so the item count it echoes matches this
             ' export.
@@ -319,7 +319,7 @@ Partial Public Class AppYazarKasa
             TerBatFile.Close()
             ' The batch file is started and left running; this method does not wait for it to
             ' finish.
-            System.Diagnostics.Process.Start(batname)
+            baslat(batname)
         End If
 
     End Sub

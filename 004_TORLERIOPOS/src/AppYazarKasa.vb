@@ -79,24 +79,24 @@ Partial Public Class AppYazarKasa
             sFark2 = ""
         End If
 
-        sDosyaAdi = "" + sPath + sFark2 + sFile + "\WNPOS\urun" + sEk + ".TXT"
-        sDosyaAdi_MUADIL = "" + sPath + sFark2 + sFile + "\WNPOS\muadil" + sEk + ".TXT"
-        sPlunoIDX = "" + sPath + sFark2 + sFile + "\WNPOS\PLUNO.IDX"
+        sDosyaAdi = yol("" + sPath + sFark2 + sFile + "\WNPOS\urun" + sEk + ".TXT")
+        sDosyaAdi_MUADIL = yol("" + sPath + sFark2 + sFile + "\WNPOS\muadil" + sEk + ".TXT")
+        sPlunoIDX = yol("" + sPath + sFark2 + sFile + "\WNPOS\PLUNO.IDX")
 
         ' The working copy is always built on the local C: drive, one folder per warehouse,
         ' whatever the target is.
-        sDosyaAdi_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\urun" + sEk + ".txt"
-        sDosyaAdi_MUADIL_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\muadil" + sEk + ".txt"
-        sPlunoIDX_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\PLUNO.IDX"
-        sWINCOR_REYON_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\REYON.DAT"
-        sWINCOR_GRUP_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\GRUP.DAT"
-        sWINCOR_OZELKOD_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\OZELKOD.DAT"
-        sWINCOR_TOPTAN_GER = "C:" + sFile + "\WNPOS\" + sDepo + "\TOPTAN.DAT"
+        sDosyaAdi_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\urun" + sEk + ".txt")
+        sDosyaAdi_MUADIL_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\muadil" + sEk + ".txt")
+        sPlunoIDX_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\PLUNO.IDX")
+        sWINCOR_REYON_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\REYON.DAT")
+        sWINCOR_GRUP_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\GRUP.DAT")
+        sWINCOR_OZELKOD_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\OZELKOD.DAT")
+        sWINCOR_TOPTAN_GER = yol("C:" + sFile + "\WNPOS\" + sDepo + "\TOPTAN.DAT")
 
-        sWINCOR_REYON_COP = "" + sPath + sFark2 + sFile + "\WNPOS\REYON.DAT"
-        sWINCOR_GRUP_COP = "" + sPath + sFark2 + sFile + "\WNPOS\GRUP.DAT"
-        sWINCOR_OZELKOD_COP = "" + sPath + sFark2 + sFile + "\WNPOS\OZELKOD.DAT"
-        sWINCOR_TOPTAN_COP = "" + sPath + sFark2 + sFile + "\WNPOS\TOPTAN.DAT"
+        sWINCOR_REYON_COP = yol("" + sPath + sFark2 + sFile + "\WNPOS\REYON.DAT")
+        sWINCOR_GRUP_COP = yol("" + sPath + sFark2 + sFile + "\WNPOS\GRUP.DAT")
+        sWINCOR_OZELKOD_COP = yol("" + sPath + sFark2 + sFile + "\WNPOS\OZELKOD.DAT")
+        sWINCOR_TOPTAN_COP = yol("" + sPath + sFark2 + sFile + "\WNPOS\TOPTAN.DAT")
 
         ' ilk olarak urun  dosyasini siliyoruz
         Dim di As New IO.FileInfo(sDosyaAdi_GER)
@@ -379,13 +379,13 @@ degeruzunlukkontrol("00B00", 28).ToString)
 
                         Dim dr_yeni As DataRow
                         ' ds_Inter was cleared before the loop and gets one row per exported
-                        ' barcode. Rows for a repeated PLU carry the SATIR last assigned.
+                        ' barcode. Rows for a repeated PLU carry the SATIR of that PLU's line.
                         dr_yeni = ds_Inter.Tables(0).NewRow
 
 
                         dr_yeni("BARKOD") = sGecici
                         dr_yeni("PLU") = sSatir6
-                        dr_yeni("SATIR") = sSatirIDX
+                        dr_yeni("SATIR") = sayiuzunlukkontrol(tekurunu.Items.IndexOf(sSatir6) + 1, 6, "0")
 
 
                         Try
@@ -443,6 +443,10 @@ degeruzunlukkontrol("00B00", 28).ToString)
         swTOPTAN.Close()
 
         dosyaolusturWINCOR_IDX(0, sPath, sFile, sDepo, sEk)
+        dosyaolusturWINCOR_IDX(1, sPath, sFile, sDepo, sEk)
+        dosyaolusturWINCOR_IDX(2, sPath, sFile, sDepo, sEk)
+        dosyaolusturWINCOR_IDX(3, sPath, sFile, sDepo, sEk)
+        dosyaolusturWINCOR_IDX(4, sPath, sFile, sDepo, sEk)
 
         Dim dinfo1 As New IO.FileInfo(sDosyaAdi_GER)
         Dim dinfo2 As New IO.FileInfo(sDosyaAdi_MUADIL_GER)
