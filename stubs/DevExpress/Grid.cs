@@ -41,6 +41,7 @@ namespace DevExpress.XtraGrid
         public object DataSource { get { return dataSource; } set { dataSource = value; mainView?.OnDataSourceChanged(); } }
         public string DataMember { get { return dataMember; } set { dataMember = value ?? ""; mainView?.OnDataSourceChanged(); } }
         public List<BaseView> ViewCollection { get; private set; }
+        public RepositoryItemCollection RepositoryItems { get; private set; } = new RepositoryItemCollection();
 
         public BaseView MainView
         {
@@ -62,6 +63,8 @@ namespace DevExpress.XtraGrid
         public void BeginInit() { }
         public void EndInit() { }
     }
+
+    public partial class RepositoryItemCollection : NotifyingCollection<DevExpress.XtraEditors.Repository.RepositoryItem> { }
 
     /// <summary>A total shown under a column or per group.</summary>
     public partial class GridSummaryItem
@@ -170,7 +173,20 @@ namespace DevExpress.XtraGrid.Columns
         public FormatInfo DisplayFormat { get; private set; }
         public GridColumnSummaryItemCollection Summary { get; private set; }
         public GridSummaryItem SummaryItem { get { if (Summary.Count == 0) Summary.Add(new GridColumnSummaryItem()); return Summary[0]; } }
-        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
+        DevExpress.XtraEditors.Repository.RepositoryItem columnEdit;
+        /// <summary>The editor of the column's cells; a lookup shows its DisplayMember for the cell value.</summary>
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit
+        {
+            get { return columnEdit; }
+            set
+            {
+                if (columnEdit != null) columnEdit.PropertiesChanged -= EditChanged;
+                columnEdit = value;
+                if (value != null) value.PropertiesChanged += EditChanged;
+                Changed();
+            }
+        }
+        void EditChanged(object sender, EventArgs e) { Changed(); }
         public int AbsoluteIndex { get { return View == null ? -1 : View.Columns.IndexOf(this); } }
         public void BestFit() { }
         public override string ToString() { return Caption; }
@@ -540,7 +556,17 @@ namespace DevExpress.XtraGrid.Views.Grid
                 foreach (var c in Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex))
                 {
                     Type t = view != null && view.Table.Columns.Contains(c.FieldName) ? view.Table.Columns[c.FieldName].DataType : typeof(object);
-                    DataGridViewColumn gc = t == typeof(bool) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                    DataGridViewColumn gc;
+                    var look = c.ColumnEdit as DevExpress.XtraEditors.Repository.RepositoryItemLookUpEditBase;
+                    var items = look == null || look.DataSource == null ? null : ListBindingHelper.GetList(look.DataSource, "");
+                    if (items != null)
+                        gc = new DataGridViewComboBoxColumn
+                        {
+                            DataSource = items, ValueMember = look.ValueMember,
+                            DisplayMember = string.IsNullOrEmpty(look.DisplayMember) ? look.ValueMember : look.DisplayMember,
+                            DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, FlatStyle = FlatStyle.Flat
+                        };
+                    else gc = t == typeof(bool) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
                     gc.DataPropertyName = c.FieldName;
                     gc.Name = c.FieldName;
                     gc.HeaderText = c.Caption;
@@ -681,6 +707,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         static string Clean(string s) { return (s ?? "").Replace('\t', ' ').Replace("\r", " ").Replace('\n', ' '); }
         public void ExportToXls(string filePath) { WriteTabSeparated(filePath); }
         public void ExportToText(string filePath) { WriteTabSeparated(filePath); }
+        public void ExportToPdf(string filePath) { DevExpress.XtraPrinting.PdfText.Write(filePath, TextTable()); }
 
         /// <summary>The rows as lines of text (for printing).</summary>
         internal List<string[]> TextTable()

@@ -39,12 +39,41 @@ namespace DevExpress.XtraBars
     }
     public partial class BarItems : NotifyingCollection<BarItem> { }
 
+    public enum BarDockStyle { None, Left, Top, Right, Bottom, Standalone }
+    public partial class LinkPersistInfo
+    {
+        public LinkPersistInfo(BarItem item) { Item = item; }
+        public LinkPersistInfo(BarItem item, bool beginGroup) { Item = item; BeginGroup = beginGroup; }
+        public BarItem Item { get; private set; }
+        public bool BeginGroup { get; set; }
+    }
+    public partial class LinksInfo : NotifyingCollection<LinkPersistInfo> { }
+
+    /// <summary>A tool bar: the items linked to it are shown, in link order.</summary>
+    public partial class Bar
+    {
+        public Bar() { LinksPersistInfo = new LinksInfo(); }
+        public string BarName { get; set; }
+        public string Text { get; set; }
+        public BarDockStyle DockStyle { get; set; }
+        public int DockCol { get; set; }
+        public int DockRow { get; set; }
+        public LinksInfo LinksPersistInfo { get; private set; }
+    }
+    public partial class Bars : NotifyingCollection<Bar> { }
+
     /// <summary>Holds the bar items of a form and shows them as a tool strip on Form.</summary>
     public partial class BarManager : Component, ISupportInitialize
     {
         Control form;
         readonly ToolStrip strip = new ToolStrip { Dock = DockStyle.Top };
-        public BarManager() { Items = new BarItems(); Items.Changed += (s, e) => Build(); }
+        public BarManager()
+        {
+            Items = new BarItems(); Items.Changed += (s, e) => Build();
+            Bars = new Bars(); Bars.Changed += (s, e) => { foreach (var b in Bars) { b.LinksPersistInfo.Changed -= Rebuild; b.LinksPersistInfo.Changed += Rebuild; } Build(); };
+        }
+        void Rebuild(object sender, EventArgs e) { Build(); }
+        public Bars Bars { get; private set; }
         public BarManager(IContainer container) : this() { container?.Add(this); }
         public BarItems Items { get; private set; }
         public int MaxItemId { get; set; }
@@ -56,7 +85,8 @@ namespace DevExpress.XtraBars
         void Build()
         {
             strip.Items.Clear();
-            foreach (var it in Items)
+            var links = Bars.SelectMany(b => b.LinksPersistInfo).ToList();
+            foreach (var it in links.Count > 0 ? links.Select(l => l.Item) : Items)
             {
                 var b = new ToolStripButton(it.Caption, it.Glyph) { Enabled = it.Enabled };
                 var item = it;
