@@ -13,7 +13,7 @@ namespace TORLERIO
         /// Returns only the operator-and-value tail of a condition; the caller prefixes the column
         /// name. Returns an empty string when kriter matches none of the nine labels.
         /// </summary>
-        private string sorgu_kriter_string(string deger, string kriter)
+        internal static string sorgu_kriter_string(string deger, string kriter)
         {
             string sonuc = "";
             if (deger != null)

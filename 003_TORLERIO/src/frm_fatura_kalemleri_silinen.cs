@@ -8,14 +8,14 @@ namespace TORLERIO
 		private void sec_resmi_CheckStateChanged(object sender, System.EventArgs e)
 		{
 			// Checking this box switches to connection_resmi and reloads with ara(); unchecking it
-			// returns to connection_orj and reloads.
+			// returns to connection_orj and reloads, unless the other box is the one now checked.
 			if (sec_resmi.Checked) {
 				connection = connection_resmi;
 				ara();
 				// Clearing the other box keeps the two official databases from being selected
 				// together. Setting it raises that box's own CheckStateChanged handler.
 				sec_resmi1.Checked = false;
-			} else if (!sec_resmi.Checked) {
+			} else if (!sec_resmi.Checked && !sec_resmi1.Checked) {
 				connection = connection_orj;
 				ara();
 			}
@@ -23,13 +23,13 @@ namespace TORLERIO
 
 		private void sec_resmi1_CheckStateChanged(object sender, System.EventArgs e)
 		{
-			// Mirror of sec_resmi: connection_resmi1 while checked, connection_orj when cleared,
-			// with a reload either way.
+			// Mirror of sec_resmi: connection_resmi1 while checked, connection_orj when cleared
+			// while sec_resmi is clear too, with a reload either way.
 			if (sec_resmi1.Checked) {
 				connection = connection_resmi1;
 				ara();
 				sec_resmi.Checked = false;
-			} else if (!sec_resmi1.Checked) {
+			} else if (!sec_resmi1.Checked && !sec_resmi.Checked) {
 				connection = connection_orj;
 				ara();
 			}

@@ -101,12 +101,12 @@ namespace TORLERIO
 
                 dr = GridView1.GetDataRow(GridView1.FocusedRowHandle);
                 frm.status = true;
-                frm.firmano = 100 ;
-                frm.donemno = 1;
+                frm.firmano = RuntimeHelpers.GetObjectValue(firmano);
+                frm.donemno = RuntimeHelpers.GetObjectValue(donemno);
                 frm.connection = RuntimeHelpers.GetObjectValue(connection);
                 frm.islemstatus = true;
-                frm.stokno = RuntimeHelpers.GetObjectValue(dr["nAlisverisID"]);
-                frm.fistipi = Strings.Trim(dr["sFisTipi"].ToString());
+                frm.stokno = RuntimeHelpers.GetObjectValue(dr["nFirmaID"]);
+                frm.fistipi = "";
 
                 frm.kullanici = kullanici;
                 status = KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name,  true, 0); 
@@ -116,7 +116,7 @@ namespace TORLERIO
                 dr = null;
             }
         }
-        private void analiz_Firma_karti()
+        internal void analiz_Firma_karti()
         {
             DataRow dr;
             bool status;
@@ -143,7 +143,7 @@ namespace TORLERIO
 
             }
         }
-        private void analiz_cari_hareket()
+        internal void analiz_cari_hareket()
         {
             DataRow dr;
             bool status;
@@ -304,7 +304,7 @@ namespace TORLERIO
                 frm.firmano = RuntimeHelpers.GetObjectValue(firmano);
                 frm.donemno = RuntimeHelpers.GetObjectValue(donemno);
                 frm.connection = RuntimeHelpers.GetObjectValue(connection);
-                frm.musterino = Conversions.ToString(dr["nMusteriID"]);
+                frm.musterino = Conversions.ToString(dr["nFirmaID"]);
                 frm.kullanici = Conversions.ToString(kullanici);
                 status = KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name, true, 0);
                 
@@ -327,7 +327,7 @@ namespace TORLERIO
                 frm.firmano = RuntimeHelpers.GetObjectValue(firmano);
                 frm.donemno = RuntimeHelpers.GetObjectValue(donemno);
                 frm.connection = RuntimeHelpers.GetObjectValue(connection);
-                frm.musterino = RuntimeHelpers.GetObjectValue(dr["nMusteriID"]);
+                frm.musterino = RuntimeHelpers.GetObjectValue(dr["nFirmaID"]);
                 frm.kullanici = kullanici;
                 status = KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name, true, 0);
                 
@@ -338,7 +338,7 @@ namespace TORLERIO
             }
         }
 
-        private void analiz_iletisim()
+        internal void analiz_iletisim()
         {
             DataRow dr;
             bool status;
@@ -375,8 +375,8 @@ namespace TORLERIO
                 frm.firmano = RuntimeHelpers.GetObjectValue(firmano);
                 frm.donemno = RuntimeHelpers.GetObjectValue(donemno);
                 frm.connection = RuntimeHelpers.GetObjectValue(connection);
-                frm.musterino = RuntimeHelpers.GetObjectValue(dr["lKodu"]);
-                frm.musteriID = RuntimeHelpers.GetObjectValue(dr["nMusteriID"]);
+                frm.musterino = RuntimeHelpers.GetObjectValue(dr["sKodu"]);
+                frm.musteriID = RuntimeHelpers.GetObjectValue(dr["nFirmaID"]);
                 frm.kullanici = kullanici;
                 status = KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name, true, 0);
                 
@@ -400,8 +400,8 @@ namespace TORLERIO
                 frm.firmano = RuntimeHelpers.GetObjectValue(firmano);
                 frm.donemno = RuntimeHelpers.GetObjectValue(donemno);
                 frm.connection = RuntimeHelpers.GetObjectValue(connection);
-                frm.musterino = RuntimeHelpers.GetObjectValue(dr["lKodu"]);
-                frm.musteriID = RuntimeHelpers.GetObjectValue(dr["nMusteriID"]);
+                frm.musterino = RuntimeHelpers.GetObjectValue(dr["sKodu"]);
+                frm.musteriID = RuntimeHelpers.GetObjectValue(dr["nFirmaID"]);
                 frm.kullanici = kullanici;
                 status = KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name, true, 0);
                 
@@ -511,7 +511,7 @@ namespace TORLERIO
                     tbFirma_kaydet_duzelt(Conversions.ToString(dr["nFirmaID"]),
                     dr["sKodu"].ToString(),
                     dr["sAciklama"].ToString(),
-                Conversions.ToLong(dr["nOzelIskontosu"]),
+                sorgu_sayi(dr["nOzelIskontosu"]),
                 Conversions.ToDecimal(dr["lKrediLimiti"]),
                 Conversions.ToDate(dr["dteMutabakatTarihi"]),
                 Conversions.ToLong(dr["nVadeGun"]),

@@ -6,7 +6,7 @@ using DevExpress.XtraEditors;
 
 namespace TORLERIO
 {
-    public partial class frm_musteri_karti : XtraForm
+    public partial class frm_stok_karlilik_analizli : XtraForm
     {
         /// <summary>
         /// Setting this property moves the MenuItem25_Click handler from the old menu item to the

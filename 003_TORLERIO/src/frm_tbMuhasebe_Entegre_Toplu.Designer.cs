@@ -88,10 +88,10 @@ namespace TORLERIO {
                         + (Conversions.ToString(lFisNo1) + (" AND " 
                         + (Conversions.ToString(lFisNo2) + "")))));
             kosul = (kosul + (" AND tbStokFisiMaster.dteFisTarihi BETWEEN \'" 
-                        + (Conversions.ToString(dteFisTarihi1) + ("\' AND \'" 
-                        + (Conversions.ToString(dteFisTarihi2) + "\'")))));
+                        + (dteFisTarihi1.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture) + ("\' AND \'" 
+                        + (dteFisTarihi2.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture) + "\'")))));
             if (!((Operators.CompareString(Strings.Trim(sFirmaKodu1), "", false) == 0) 
-                        && (Operators.CompareString(Strings.Trim(txt_sFirmaKodu2.Text), "", false) == 0))) {
+                        && (Operators.CompareString(Strings.Trim(sFirmaKodu2), "", false) == 0))) {
                 kosul = (kosul + (" and tbFirma.sKodu between \'" 
                                 + (SqlMetni(sFirmaKodu1) + ("\' and \'" 
                                 + (SqlMetni(sFirmaKodu2) + "\' ")))));
@@ -315,9 +315,9 @@ namespace TORLERIO {
                 object caFisNo = 0;
                 long current = 0;
                 foreach (DataRow row in dataset1.Tables[0].Rows) {
-                    if (Operators.ConditionalCompareObjectNotEqual(row["nGirisCikis"], caFisNo, false)) {
+                    if (Operators.ConditionalCompareObjectNotEqual(row["nStokFisiID"], caFisNo, false)) {
                         current = checked((current + 1));
-                        caFisNo = System.Runtime.CompilerServices.RuntimeHelpers.GetObjectValue(row["nGirisCikis"]);
+                        caFisNo = System.Runtime.CompilerServices.RuntimeHelpers.GetObjectValue(row["nStokFisiID"]);
                         row["lFisNo"] = current;
                     }
                     else {

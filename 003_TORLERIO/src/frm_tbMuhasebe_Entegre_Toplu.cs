@@ -38,7 +38,7 @@ namespace TORLERIO
             // The date, voucher number and lock flag are written into the SQL text, while the ?
             // markers bind positionally to the parameters added below. OleDb ignores the parameter
             // names, so the AddWithValue calls must stay in the same order as the markers.
-            cmd.CommandText = (KeyCode.sorgu_query("SET DATEFORMAT " + "DMY" + "  INSERT INTO tbMuhasebeFisiAciklamasi (dteFisTarihi, sMuhFisTipi, lFisno, sAciklama1, sAciklama2, sAciklama3, sAciklama4, sAciklama5,bKilitli) VALUES " + "    ('" + Conversions.ToString(dteFisTarihi) + "', ?, " + Conversions.ToString(lFisno) + ", ?, ?, ?, ?, ?," + Conversions.ToString(bKilitli) + ")"));
+            cmd.CommandText = (KeyCode.sorgu_query("SET DATEFORMAT " + "DMY" + "  INSERT INTO tbMuhasebeFisiAciklamasi (dteFisTarihi, sMuhFisTipi, lFisno, sAciklama1, sAciklama2, sAciklama3, sAciklama4, sAciklama5,bKilitli) VALUES " + "    ('" + dteFisTarihi.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture) + "', ?, " + Conversions.ToString(lFisno) + ", ?, ?, ?, ?, ?," + Conversions.ToString(bKilitli) + ")"));
             // Null strings are sent as empty strings, so a missing description line is stored as
             // '' and not as NULL.
             cmd.Parameters.AddWithValue("@sMuhFisTipi", sMuhFisTipi ?? "");
@@ -129,14 +129,12 @@ namespace TORLERIO
             {
             }
 
-            // Both BETWEEN ranges include their bounds. The dates are formatted with the current
-            // culture and read as day-month-year by SET DATEFORMAT DMY.
+            // Both BETWEEN ranges include their bounds. The dates are written day-month-year, as
+            // SET DATEFORMAT DMY reads them.
             strWhere = (strWhere + " AND tbStokFisiMaster.lFisNo BETWEEN " + Conversions.ToString(lFisNo1) + " AND " + Conversions.ToString(lFisNo2) + "");
-            strWhere = (strWhere + " AND tbStokFisiMaster.dteFisTarihi BETWEEN '" + Conversions.ToString(dteFisTarihi1) + "' AND '" + Conversions.ToString(dteFisTarihi2) + "'");
-            // The firm-code filter is skipped only when sFirmaKodu1 and the form's second code box
-            // are both blank. The upper bound that is bound below comes from sFirmaKodu2, not from
-            // that box.
-            if (Operators.CompareString(Strings.Trim(sFirmaKodu1), "", false) == 0 & Operators.CompareString(Strings.Trim(txt_sFirmaKodu2.Text), "", false) == 0)
+            strWhere = (strWhere + " AND tbStokFisiMaster.dteFisTarihi BETWEEN '" + dteFisTarihi1.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture) + "' AND '" + dteFisTarihi2.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture) + "'");
+            // The firm-code filter is skipped only when both firm codes are blank.
+            if (Operators.CompareString(Strings.Trim(sFirmaKodu1), "", false) == 0 & Operators.CompareString(Strings.Trim(sFirmaKodu2), "", false) == 0)
             {
             }
             else
