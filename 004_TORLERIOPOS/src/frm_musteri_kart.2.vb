@@ -35,6 +35,7 @@ Partial Public Class frm_musteri_kart
     Friend WithEvents GridControl6 As DevExpress.XtraGrid.GridControl
     Friend WithEvents ds_tbMusteriResim As System.Data.DataSet
     Friend WithEvents GridView6 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents ds_tbMusteriSinifi As System.Data.DataSet
 
     Private Sub tbMusteriCocugu_kaydet_yeni(ByVal nMusteriID As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sOzelNot As String)
         Dim cmd As New OleDb.OleDbCommand
@@ -346,7 +347,7 @@ Partial Public Class frm_musteri_kart
 
         kayit = sorgu_tbMusteriTablo_kontrol(nMusteriID, "tbMusteriNufusu")
         If kayit = 0 Then
-            tbMusteriNufusu_kaydet_yeni(nMusteriID, "", "", "", "", "", "", "01/01/1900", "", "", "", "", "", "", "", "", "", "", "", "", "", "")
+            tbMusteriNufusu_kaydet_yeni(nMusteriID, "", "", "", "", "", "", "01/01/1900", "", "", "", "", "", "", "", "", "", "", "", "", "")
         End If
         Dataload_tbMusteriNufusu(nMusteriID)
         ds_tbMusteriEkKart = Dataload_tbMusteriEkKart(nMusteriID)
@@ -406,5 +407,77 @@ Partial Public Class frm_musteri_kart
         Baglanti_.Close()
 
     End Sub
+
+    ''' <summary>
+    ''' Refills Table1 of a one-row section's data set (like Dataload_tbMusteriKefil1), so the
+    ''' controls bound to it keep their source.
+    ''' </summary>
+    Private Sub dataload_tablo(ByVal ds As DataSet, ByVal Tablo As String, ByVal nMusteriID As String)
+        If ds.Tables.Count > 0 Then ds.Tables(0).Clear()
+        Dim Baglanti_ As New OleDb.OleDbConnection
+        Dim cmd_ As New OleDb.OleDbCommand, da_ As New OleDb.OleDbDataAdapter
+        Baglanti_.ConnectionString = connection
+        da_.SelectCommand = cmd_
+        cmd_.CommandText = sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM " & Tablo & " WHERE nMusteriID = ?")
+        parametre_ekle(cmd_, nMusteriID)
+        cmd_.Connection = Baglanti_
+        Baglanti_.Open()
+        da_.Fill(ds, "Table1")
+        Baglanti_.Close()
+    End Sub
+
+    Sub Dataload_tbMusteriKefil2(ByVal nMusteriID As String)
+        dataload_tablo(ds_tbMusteriKefil2, "tbMusteriKefil2", nMusteriID)
+    End Sub
+
+    Sub Dataload_tbMusteriKredisi(ByVal nMusteriID As String)
+        dataload_tablo(ds_tbMusteriKredisi, "tbMusteriKredisi", nMusteriID)
+    End Sub
+
+    Sub Dataload_tbMusteriNufusu(ByVal nMusteriID As String)
+        dataload_tablo(ds_tbMusteriNufusu, "tbMusteriNufusu", nMusteriID)
+    End Sub
+
+    Sub Dataload_tbMusteriSinifi(ByVal nMusteriID As String)
+        dataload_tablo(ds_tbMusteriSinifi, "tbMusteriSinifi", nMusteriID)
+    End Sub
+
+    Function Dataload_tbMusteriKarti(ByVal nMusteriID As String) As DataSet
+        Return sorgu(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM tbMusteriKarti WHERE nMusteriID = ?"), nMusteriID)
+    End Function
+
+    Function Dataload_tbMusteriEkKart(ByVal nMusteriID As String) As DataSet
+        Return sorgu(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM tbMusteriEkKart WHERE nMusteriID = ?"), nMusteriID)
+    End Function
+
+    Function Dataload_tbMusteriCocugu(ByVal nMusteriID As String) As DataSet
+        Return sorgu(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM tbMusteriCocugu WHERE nMusteriID = ?"), nMusteriID)
+    End Function
+
+    Function Dataload_tbMusteriOzelNot(ByVal nMusteriID As String) As DataSet
+        Return sorgu(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM tbMusteriOzelNot WHERE nMusteriID = ?"), nMusteriID)
+    End Function
+
+    Function Dataload_tbMusteriResim(ByVal nMusteriID As String) As DataSet
+        Return sorgu(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT * FROM tbMusteriResim WHERE nMusteriID = ?"), nMusteriID)
+    End Function
+
+    Private Function sorgu(ByVal query As String, ByVal ParamArray degerler() As Object) As DataSet
+        Dim connStr As New OleDb.OleDbConnection()
+        Dim da As New OleDb.OleDbDataAdapter()
+        Dim cmd As New OleDb.OleDbCommand()
+        connStr.ConnectionString = connection
+        da.SelectCommand = cmd
+        cmd.CommandText = query
+        For Each deger In degerler
+            parametre_ekle(cmd, deger)
+        Next
+        cmd.Connection = connStr
+        connStr.Open()
+        Dim ds As New DataSet()
+        da.Fill(ds, "TABLE1")
+        connStr.Close()
+        Return ds
+    End Function
 
 End Class

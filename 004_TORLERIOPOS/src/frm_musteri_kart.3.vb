@@ -29,6 +29,40 @@ Partial Public Class frm_musteri_kart
     End Sub
 #End Region
 
+#Region "Kart"
+    Private Sub frm_musteri_kart_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' A new customer (nMusteriID 0) is saved first with empty fields; every section then loads
+        ' as for an existing one.
+        If Val(nMusteriID & "") = 0 Then nMusteriID = tbMusteri_kaydet_yeni(sDepo, lKodu, "", "", 0, 0, Today, 0, 0, "", "", "", 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 0, #1/1/1900#, #1/1/1900#, "", "", "", "", kullanici, Now, "", "", "", "", "", "", "", "")
+        dataload(nMusteriID)
+        GridControl2.DataSource = ds_tbMusteri.Tables(0)
+        GridControl7.DataSource = ds_tbMusteriKredisi.Tables(0)
+        GridControl8.DataSource = ds_tbMusteriKefil1.Tables(0)
+        GridControl9.DataSource = ds_tbMusteriKefil2.Tables(0)
+        GridControl10.DataSource = ds_tbMusteriNufusu.Tables(0)
+        GridControl11.DataSource = ds_tbMusteriSinifi.Tables(0)
+    End Sub
+
+    Private Sub BarButtonItem1_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem1.ItemClick
+        kaydet_tumu()
+    End Sub
+
+    ' Deletes the focused row of the list on the open page, after confirmation.
+    Private Sub BarButtonItem2_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem2.ItemClick
+        If XtraTabControl1.SelectedTabPage Is XtraTabPage7 Then
+            tbMuseriKarti_Satir_sil()
+        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage8 Then
+            tbMuseriEkKart_Satir_sil()
+        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage9 Then
+            tbMusteriCocugu_Satir_sil()
+        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage10 Then
+            tbMusteriOzelNot_Satir_sil()
+        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage11 Then
+            tbMusteriResim_Satir_sil()
+        End If
+    End Sub
+#End Region
+
 #Region "Sınıf"
     Private Sub BarButtonItem12_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem12.ItemClick
         tbSinif("tbMSinif")

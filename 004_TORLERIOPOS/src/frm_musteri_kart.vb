@@ -44,7 +44,7 @@ Partial Public Class frm_musteri_kart
     ''' <summary>
     ''' Inserts a new customer and returns the identity value the server generated for it.
     ''' </summary>
-    Private Function tbMusteri_kaydet_yeni(ByVal sMagaza As String, ByVal lKodu As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal lAylikGelir As Decimal, ByVal dteKartAcilisTarihi As Date, ByVal nIskontoPesin As Decimal, ByVal nIskontoKredili As Decimal, ByVal sUnvan As String, ByVal sVergiDairesi As String, ByVal sVergiNo As String, ByVal bYazismaEvAdresinemi As Integer, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsIl As String, ByVal sIsPostaKodu As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal sSigortaNo As String, ByVal bEvlimi As Long, ByVal dteEvlilikTarihi As Date, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sEhliyetNo As String, ByVal sKanGrubu As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As String, ByVal sAciklama1 As String, ByVal sAciklama2 As String, ByVal sAciklama3 As String, ByVal sAciklama4 As String, ByVal sAciklama5 As String, ByVal sGSM As String, ByVal sFax As String, ByVal sResimAdi As String) As Long
+    Private Function tbMusteri_kaydet_yeni(ByVal sMagaza As String, ByVal lKodu As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal lAylikGelir As Decimal, ByVal dteKartAcilisTarihi As Date, ByVal nIskontoPesin As Decimal, ByVal nIskontoKredili As Decimal, ByVal sUnvan As String, ByVal sVergiDairesi As String, ByVal sVergiNo As String, ByVal bYazismaEvAdresinemi As Integer, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsIl As String, ByVal sIsPostaKodu As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal sSigortaNo As String, ByVal bEvlimi As Long, ByVal dteEvlilikTarihi As Date, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sEhliyetNo As String, ByVal sKanGrubu As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date, ByVal sAciklama1 As String, ByVal sAciklama2 As String, ByVal sAciklama3 As String, ByVal sAciklama4 As String, ByVal sAciklama5 As String, ByVal sGSM As String, ByVal sFax As String, ByVal sResimAdi As String) As Long
         Dim a_kmt As New OleDb.OleDbCommand
         Dim a_bag As New OleDb.OleDbConnection
         Dim yeni_id As Object
@@ -117,7 +117,7 @@ Partial Public Class frm_musteri_kart
     ''' Updates the row whose nMusteriID matches. The WHERE placeholder comes last in the SQL, so
     ''' the id is bound last.
     ''' </summary>
-    Private Sub tbMusteri_kaydet_duzelt(ByVal nMusteriID As String, ByVal sMagaza As String, ByVal lKodu As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal lAylikGelir As Decimal, ByVal dteKartAcilisTarihi As Date, ByVal nIskontoPesin As Decimal, ByVal nIskontoKredili As Decimal, ByVal sUnvan As String, ByVal sVergiDairesi As String, ByVal sVergiNo As String, ByVal bYazismaEvAdresinemi As Integer, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsIl As String, ByVal sIsPostaKodu As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal sSigortaNo As String, ByVal bEvlimi As Long, ByVal dteEvlilikTarihi As Date, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sEhliyetNo As String, ByVal sKanGrubu As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As String, ByVal sAciklama1 As String, ByVal sAciklama2 As String, ByVal sAciklama3 As String, ByVal sAciklama4 As String, ByVal sAciklama5 As String, ByVal sGSM As String, ByVal sFax As String, ByVal sResimAdi As String)
+    Private Sub tbMusteri_kaydet_duzelt(ByVal nMusteriID As String, ByVal sMagaza As String, ByVal lKodu As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal lAylikGelir As Decimal, ByVal dteKartAcilisTarihi As Date, ByVal nIskontoPesin As Decimal, ByVal nIskontoKredili As Decimal, ByVal sUnvan As String, ByVal sVergiDairesi As String, ByVal sVergiNo As String, ByVal bYazismaEvAdresinemi As Integer, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsIl As String, ByVal sIsPostaKodu As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal sSigortaNo As String, ByVal bEvlimi As Long, ByVal dteEvlilikTarihi As Date, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sEhliyetNo As String, ByVal sKanGrubu As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date, ByVal sAciklama1 As String, ByVal sAciklama2 As String, ByVal sAciklama3 As String, ByVal sAciklama4 As String, ByVal sAciklama5 As String, ByVal sGSM As String, ByVal sFax As String, ByVal sResimAdi As String)
         Dim a_kmt As New OleDb.OleDbCommand
         Dim a_bag As New OleDb.OleDbConnection
         a_kmt.Connection = a_bag
@@ -125,7 +125,7 @@ Partial Public Class frm_musteri_kart
         If a_bag.State = ConnectionState.Closed Then a_bag.Open()
         ' The parameter calls below must follow this SET list one for one. Adding a column here
         ' means adding its parametre_ekle call at the same position.
-        a_kmt.CommandText = sorgu_query("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED UPDATE    tbMusteri SET              sMagaza = ?, lKodu = ?, sAdi = ?, sSoyadi = ?, nCinsiyet = ?, lAylikGelir = ?, dteKartAcilisTarihi = ?, nIskontoPesin = ?, nIskontoKredili = ?, sUnvan = ?, sVergiDairesi = ?, sVergiNo = ?, bYazismaEvAdresinemi = ?, sEmail = ?, sIsYeriAdi = ?, sIsAdresi1 = ?, sIsAdresi2 = ?, sIsSemt = ?, sIsIl = ?, sIsPostaKodu = ?, sIsTelefonu = ?, sEvAdresi1 = ?, sEvAdresi2 = ?, sEvSemt = ?, sEvPostaKodu = ?, sEvIl = ?, sEvTelefonu = ?, sSigortaNo = ?, bEvlimi = ?, dteEvlilikTarihi = ?, dteDogumTarihi = ?, sDogumYeri = ?, sEhliyetNo = ?, sKanGrubu = ?, sHitap = ?, sKullaniciAdi = ?, dteKayitTarihi = ?, sGSM = ?, sFax = ? Where nMusteriID = ?")
+        a_kmt.CommandText = sorgu_query("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED UPDATE    tbMusteri SET              sMagaza = ?, lKodu = ?, sAdi = ?, sSoyadi = ?, nCinsiyet = ?, lAylikGelir = ?, dteKartAcilisTarihi = ?, nIskontoPesin = ?, nIskontoKredili = ?, sUnvan = ?, sVergiDairesi = ?, sVergiNo = ?, bYazismaEvAdresinemi = ?, sEmail = ?, sIsYeriAdi = ?, sIsAdresi1 = ?, sIsAdresi2 = ?, sIsSemt = ?, sIsIl = ?, sIsPostaKodu = ?, sIsTelefonu = ?, sEvAdresi1 = ?, sEvAdresi2 = ?, sEvSemt = ?, sEvPostaKodu = ?, sEvIl = ?, sEvTelefonu = ?, sSigortaNo = ?, bEvlimi = ?, dteEvlilikTarihi = ?, dteDogumTarihi = ?, sDogumYeri = ?, sEhliyetNo = ?, sKanGrubu = ?, sHitap = ?, sKullaniciAdi = ?, dteKayitTarihi = ?, sAciklama1 = ?, sAciklama2 = ?, sAciklama3 = ?, sAciklama4 = ?, sAciklama5 = ?, sGSM = ?, sFax = ?, sResimAdi = ? Where nMusteriID = ?")
         parametre_ekle(a_kmt, sMagaza)
         parametre_ekle(a_kmt, lKodu)
         parametre_ekle(a_kmt, sAdi)
@@ -163,8 +163,14 @@ Partial Public Class frm_musteri_kart
         parametre_ekle(a_kmt, sHitap)
         parametre_ekle(a_kmt, sKullaniciAdi)
         parametre_ekle(a_kmt, dteKayitTarihi)
+        parametre_ekle(a_kmt, sAciklama1)
+        parametre_ekle(a_kmt, sAciklama2)
+        parametre_ekle(a_kmt, sAciklama3)
+        parametre_ekle(a_kmt, sAciklama4)
+        parametre_ekle(a_kmt, sAciklama5)
         parametre_ekle(a_kmt, sGSM)
         parametre_ekle(a_kmt, sFax)
+        parametre_ekle(a_kmt, sResimAdi)
         parametre_ekle(a_kmt, nMusteriID)
         a_kmt.ExecuteNonQuery()
 
@@ -221,6 +227,62 @@ Partial Public Class frm_musteri_kart
         a_kmt.ExecuteNonQuery()
 
         a_bag.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Runs one statement with its ? placeholders bound, in order, through parametre_ekle.
+    ''' </summary>
+    Private Sub kaydet_sorgu(ByVal query As String, ByVal ParamArray degerler() As Object)
+        Dim a_kmt As New OleDb.OleDbCommand
+        Dim a_bag As New OleDb.OleDbConnection
+        a_kmt.Connection = a_bag
+        a_bag.ConnectionString = connection
+        If a_bag.State = ConnectionState.Closed Then a_bag.Open()
+        a_kmt.CommandText = sorgu_query(query)
+        For Each deger In degerler
+            parametre_ekle(a_kmt, deger)
+        Next
+        a_kmt.ExecuteNonQuery()
+        a_bag.Close()
+    End Sub
+
+    Private Sub tbMusteriKredisi_kaydet_yeni(ByVal nMusteriID As String, ByVal lKrediLimiti As Decimal, ByVal dteKrediLimitiTarihi As Date, ByVal dteKrediAcilisTarihi As Date, ByVal dteSonKullanmaTarihi As Date, ByVal bOzelMusterimi As Integer, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED INSERT INTO tbMusteriKredisi (nMusteriID, lKrediLimiti, dteKrediLimitiTarihi, dteKrediAcilisTarihi, dteSonKullanmaTarihi, bOzelMusterimi, sKullaniciAdi, dteKayitTarihi) VALUES (?, ?, ?, ?, ?, ?, ?, ?)", nMusteriID, lKrediLimiti, dteKrediLimitiTarihi, dteKrediAcilisTarihi, dteSonKullanmaTarihi, bOzelMusterimi, sKullaniciAdi, dteKayitTarihi)
+    End Sub
+
+    Private Sub tbMusteriKredisi_kaydet_duzelt(ByVal nMusteriID As String, ByVal lKrediLimiti As Decimal, ByVal dteKrediLimitiTarihi As Date, ByVal dteKrediAcilisTarihi As Date, ByVal dteSonKullanmaTarihi As Date, ByVal bOzelMusterimi As Integer, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED UPDATE tbMusteriKredisi SET lKrediLimiti = ?, dteKrediLimitiTarihi = ?, dteKrediAcilisTarihi = ?, dteSonKullanmaTarihi = ?, bOzelMusterimi = ?, sKullaniciAdi = ?, dteKayitTarihi = ? Where nMusteriID = ?", lKrediLimiti, dteKrediLimitiTarihi, dteKrediAcilisTarihi, dteSonKullanmaTarihi, bOzelMusterimi, sKullaniciAdi, dteKayitTarihi, nMusteriID)
+    End Sub
+
+    ''' <summary>
+    ''' Both guarantors share these two routines; Tablo is tbMusteriKefil1 or tbMusteriKefil2.
+    ''' </summary>
+    Private Sub tbMusteriKefil_kaydet_yeni(ByVal Tablo As String, ByVal nMusteriID As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal sUnvan As String, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsPostaKodu As String, ByVal sIsIl As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal lAylikGelir As Decimal, ByVal sSigortaNo As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED INSERT INTO " & Tablo & " (nMusteriID, sAdi, sSoyadi, sUnvan, sEmail, sIsYeriAdi, sIsAdresi1, sIsAdresi2, sIsSemt, sIsPostaKodu, sIsIl, sIsTelefonu, sEvAdresi1, sEvAdresi2, sEvSemt, sEvPostaKodu, sEvIl, sEvTelefonu, lAylikGelir, sSigortaNo, sHitap, sKullaniciAdi, dteKayitTarihi) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", nMusteriID, sAdi, sSoyadi, sUnvan, sEmail, sIsYeriAdi, sIsAdresi1, sIsAdresi2, sIsSemt, sIsPostaKodu, sIsIl, sIsTelefonu, sEvAdresi1, sEvAdresi2, sEvSemt, sEvPostaKodu, sEvIl, sEvTelefonu, lAylikGelir, sSigortaNo, sHitap, sKullaniciAdi, dteKayitTarihi)
+    End Sub
+
+    Private Sub tbMusteriKefil_kaydet_duzelt(ByVal Tablo As String, ByVal nMusteriID As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal sUnvan As String, ByVal sEmail As String, ByVal sIsYeriAdi As String, ByVal sIsAdresi1 As String, ByVal sIsAdresi2 As String, ByVal sIsSemt As String, ByVal sIsPostaKodu As String, ByVal sIsIl As String, ByVal sIsTelefonu As String, ByVal sEvAdresi1 As String, ByVal sEvAdresi2 As String, ByVal sEvSemt As String, ByVal sEvPostaKodu As String, ByVal sEvIl As String, ByVal sEvTelefonu As String, ByVal lAylikGelir As Decimal, ByVal sSigortaNo As String, ByVal sHitap As String, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED UPDATE " & Tablo & " SET sAdi = ?, sSoyadi = ?, sUnvan = ?, sEmail = ?, sIsYeriAdi = ?, sIsAdresi1 = ?, sIsAdresi2 = ?, sIsSemt = ?, sIsPostaKodu = ?, sIsIl = ?, sIsTelefonu = ?, sEvAdresi1 = ?, sEvAdresi2 = ?, sEvSemt = ?, sEvPostaKodu = ?, sEvIl = ?, sEvTelefonu = ?, lAylikGelir = ?, sSigortaNo = ?, sHitap = ?, sKullaniciAdi = ?, dteKayitTarihi = ? Where nMusteriID = ?", sAdi, sSoyadi, sUnvan, sEmail, sIsYeriAdi, sIsAdresi1, sIsAdresi2, sIsSemt, sIsPostaKodu, sIsIl, sIsTelefonu, sEvAdresi1, sEvAdresi2, sEvSemt, sEvPostaKodu, sEvIl, sEvTelefonu, lAylikGelir, sSigortaNo, sHitap, sKullaniciAdi, dteKayitTarihi, nMusteriID)
+    End Sub
+
+    Private Sub tbMusteriNufusu_kaydet_yeni(ByVal nMusteriID As String, ByVal sDin As String, ByVal sKutukIl As String, ByVal sKutukIlce As String, ByVal sKutukMahalle As String, ByVal sKutukCiltNo As String, ByVal sKutukSiraNo As String, ByVal dteNufusCuzdanTarihi As Date, ByVal sCuzdanVerilenYer As String, ByVal sCuzdanVerNedeni As String, ByVal sCuzdanKayitNo As String, ByVal sAnneAdi As String, ByVal sBabaAdi As String, ByVal sAileAdresi1 As String, ByVal sAileAdresi2 As String, ByVal sAileSemt As String, ByVal sAilePostaKodu As String, ByVal sAileIl As String, ByVal sAileTelefonu As String, ByVal sHitapAnne As String, ByVal sHitapBaba As String)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED INSERT INTO tbMusteriNufusu (nMusteriID, sDin, sKutukIl, sKutukIlce, sKutukMahalle, sKutukCiltNo, sKutukSiraNo, dteNufusCuzdanTarihi, sCuzdanVerilenYer, sCuzdanVerNedeni, sCuzdanKayitNo, sAnneAdi, sBabaAdi, sAileAdresi1, sAileAdresi2, sAileSemt, sAilePostaKodu, sAileIl, sAileTelefonu, sHitapAnne, sHitapBaba) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", nMusteriID, sDin, sKutukIl, sKutukIlce, sKutukMahalle, sKutukCiltNo, sKutukSiraNo, dteNufusCuzdanTarihi, sCuzdanVerilenYer, sCuzdanVerNedeni, sCuzdanKayitNo, sAnneAdi, sBabaAdi, sAileAdresi1, sAileAdresi2, sAileSemt, sAilePostaKodu, sAileIl, sAileTelefonu, sHitapAnne, sHitapBaba)
+    End Sub
+
+    Private Sub tbMusteriNufusu_kaydet_duzelt(ByVal nMusteriID As String, ByVal sDin As String, ByVal sKutukIl As String, ByVal sKutukIlce As String, ByVal sKutukMahalle As String, ByVal sKutukCiltNo As String, ByVal sKutukSiraNo As String, ByVal dteNufusCuzdanTarihi As Date, ByVal sCuzdanVerilenYer As String, ByVal sCuzdanVerNedeni As String, ByVal sCuzdanKayitNo As String, ByVal sAnneAdi As String, ByVal sBabaAdi As String, ByVal sAileAdresi1 As String, ByVal sAileAdresi2 As String, ByVal sAileSemt As String, ByVal sAilePostaKodu As String, ByVal sAileIl As String, ByVal sAileTelefonu As String, ByVal sHitapAnne As String, ByVal sHitapBaba As String)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED UPDATE tbMusteriNufusu SET sDin = ?, sKutukIl = ?, sKutukIlce = ?, sKutukMahalle = ?, sKutukCiltNo = ?, sKutukSiraNo = ?, dteNufusCuzdanTarihi = ?, sCuzdanVerilenYer = ?, sCuzdanVerNedeni = ?, sCuzdanKayitNo = ?, sAnneAdi = ?, sBabaAdi = ?, sAileAdresi1 = ?, sAileAdresi2 = ?, sAileSemt = ?, sAilePostaKodu = ?, sAileIl = ?, sAileTelefonu = ?, sHitapAnne = ?, sHitapBaba = ? Where nMusteriID = ?", sDin, sKutukIl, sKutukIlce, sKutukMahalle, sKutukCiltNo, sKutukSiraNo, dteNufusCuzdanTarihi, sCuzdanVerilenYer, sCuzdanVerNedeni, sCuzdanKayitNo, sAnneAdi, sBabaAdi, sAileAdresi1, sAileAdresi2, sAileSemt, sAilePostaKodu, sAileIl, sAileTelefonu, sHitapAnne, sHitapBaba, nMusteriID)
+    End Sub
+
+    Private Sub tbMusteriKarti_kaydet_sil(ByVal nMusteriID As String, ByVal nKartNo As String, ByVal sAciklama As Object, ByVal dteSonKullanmaTarihi As Object, ByVal sKullaniciAdi As Object, ByVal dteKayitTarihi As Object)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED DELETE FROM tbMusteriKarti Where nMusteriID = ? and nKartNo = ?", nMusteriID, nKartNo)
+    End Sub
+
+    Private Sub tbMusteriEkKart_kaydet_sil(ByVal nEkKartID As Long, ByVal nMusteriID As String)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED DELETE FROM tbMusteriEkKart Where nEkKartID = ? and nMusteriID = ?", nEkKartID, nMusteriID)
+    End Sub
+
+    Private Sub tbMusteriOzelNot_kaydet_sil(ByVal nMusteriID As String, ByVal dteGirisTarihi As Date, ByVal sText As String, ByVal sKullaniciAdi As Object, ByVal dteKayitTarihi As Object)
+        kaydet_sorgu("SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED DELETE FROM tbMusteriOzelNot Where nMusteriID = ? and dteGirisTarihi = ? and sText = ?", nMusteriID, dteGirisTarihi, sText)
     End Sub
 
     ''' <summary>

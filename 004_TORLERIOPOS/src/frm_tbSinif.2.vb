@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Partial Public Class frm_tbSinif
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Sub BarButtonItem9_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs)
+    Private Sub BarButtonItem9_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem9.ItemClick
         ' Nothing is rebuilt unless the user answers Yes.
         If DevExpress.XtraEditors.XtraMessageBox.Show(KeyCode.Sorgu_sDil("Ürün Ağacını Oluşturmak İstediğinize Emin misiniz...?", KeyCode.sDil),
                                                       KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
