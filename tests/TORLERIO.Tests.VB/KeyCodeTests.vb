@@ -1,0 +1,19 @@
+Imports BARKOD_DATABASE
+
+' KeyCode.yetki_kontrol against tbKullaniciYetkisi (database started by stubs/SqlServer/start)
+Public Class KeyCodeTests
+
+    <Fact>
+    Public Sub YetkiKontrol_RefusesOnlyTheDeniedForm()
+        KeyCode.connection = "Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO;User ID=sa;Password=torlerio"
+        Dim kullanici As String = "test_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        KeyCode.sorgula_Decimal("INSERT INTO tbKullaniciYetkisi (sKullaniciAdi, sFormAdi, nIslem, bYetki) VALUES ('" & kullanici & "', 'frm_stok_envanter', 0, 0)")
+        Try
+            Assert.False(KeyCode.yetki_kontrol(kullanici.ToUpper(), "FRM_STOK_ENVANTER", False, 0))
+            Assert.True(KeyCode.yetki_kontrol(kullanici, "frm_stok_hareketleri", False, 0))
+        Finally
+            KeyCode.sorgula_Decimal("DELETE tbKullaniciYetkisi WHERE sKullaniciAdi = '" & kullanici & "'")
+        End Try
+    End Sub
+
+End Class
