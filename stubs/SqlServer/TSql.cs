@@ -183,11 +183,16 @@ namespace SqlServer
                         string name = IdText(target);
                         st.RemoveRange(k, 2);
                         st.Insert(0, new T(K.Id, (target.Text.StartsWith("#") ? "CREATE TEMP TABLE " : "CREATE TABLE ") + name + " AS"));
-                        after = "SELECT compat_ci('" + name.Replace("'", "''") + "')";
+                        after = "CALL compat_ci('" + name.Replace("'", "''") + "')";
                         break;
                     }
                 }
             }
+            // '' AS nX unioned with an int column: SQL Server converts it to 0 (n = integer, as the schema names it)
+            if (st.Any(x => x.Is("union")))
+                for (int k = 0; k + 2 < st.Count; k++)
+                    if (st[k].Kind == K.Str && st[k].Text == "''" && st[k + 1].Is("as") && Regex.IsMatch(st[k + 2].Text, "^n[A-Z]") && (st[k - 1].Is(",") || st[k - 1].Is("select")))
+                        st[k] = new T(K.Num, "0");
             Rewrite(st, 0, st.Count);
             output.Add(string.Join(" ", st.Select(Out)));
             if (after != null) output.Add(after);

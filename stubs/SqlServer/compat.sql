@@ -14,7 +14,7 @@ CREATE OR REPLACE FUNCTION newid() RETURNS uuid LANGUAGE sql AS 'SELECT gen_rand
 CREATE OR REPLACE FUNCTION len(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 
 -- SELECT ... INTO #temp: the new table's text columns become citext, so they compare as SQL Server's do
-CREATE OR REPLACE FUNCTION compat_ci(t regclass) RETURNS void LANGUAGE plpgsql AS $$
+CREATE OR REPLACE PROCEDURE compat_ci(t regclass) LANGUAGE plpgsql AS $$
 DECLARE c record;
 BEGIN
   FOR c IN SELECT attname FROM pg_attribute WHERE attrelid = t AND attnum > 0 AND NOT attisdropped
@@ -37,3 +37,11 @@ END $$;
 
 -- Names as the schema spells them (filled by start): result columns come back spelt so, not in lower case
 CREATE TABLE IF NOT EXISTS compat_names (name text PRIMARY KEY);
+
+-- number * CONVERT(char(1), flag): SQL Server converts the text to a number
+CREATE OR REPLACE FUNCTION compat_mul(numeric, bpchar) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT $1 * $2::numeric';
+DO $$ BEGIN
+  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '*' AND oprleft = 'numeric'::regtype AND oprright = 'bpchar'::regtype) THEN
+    CREATE OPERATOR * (LEFTARG = numeric, RIGHTARG = bpchar, FUNCTION = compat_mul);
+  END IF;
+END $$;
