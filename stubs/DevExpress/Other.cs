@@ -3,7 +3,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
-using System.Drawing.Printing;
 using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraEditors.Controls;
@@ -134,43 +133,45 @@ namespace DevExpress.XtraTab
 
 namespace DevExpress.XtraPrinting
 {
-    /// <summary>Prints the rows of the linked grid as a plain table, page after page.</summary>
+    /// <summary>Lays the rows of the linked grid out as a plain table on A4 pages (drawn into images for the preview).</summary>
     public partial class PrintingSystem : Component
     {
-        public PrintingSystem() { Document = new PrintDocument(); Document.PrintPage += PrintPage; Document.BeginPrint += (s, e) => next = 0; }
+        public PrintingSystem() { }
         public PrintingSystem(IContainer container) : this() { container?.Add(this); }
-        public PrintDocument Document { get; private set; }
         internal List<string[]> Rows = new List<string[]>();
-        int next;
 
-        /// <summary>A preview window of the document (Mono's PrintPreviewDialog).</summary>
+        /// <summary>A preview window showing the pages.</summary>
         public DevExpress.XtraPrinting.Preview.PrintPreviewRibbonFormEx PreviewRibbonFormEx
         {
-            get { return new DevExpress.XtraPrinting.Preview.PrintPreviewRibbonFormEx { Document = Document, Width = 800, Height = 600 }; }
+            get { return new DevExpress.XtraPrinting.Preview.PrintPreviewRibbonFormEx(RenderPages()); }
         }
         public DevExpress.XtraPrinting.Preview.PrintPreviewRibbonFormEx PreviewFormEx { get { return PreviewRibbonFormEx; } }
 
-        void PrintPage(object sender, PrintPageEventArgs e)
+        /// <summary>The pages at 100 dpi (A4 portrait), the first row of each page repeating the captions.</summary>
+        public List<Bitmap> RenderPages()
         {
-            var g = e.Graphics;
-            using (var font = new Font("Tahoma", 8f))
-            using (var bold = new Font("Tahoma", 8f, FontStyle.Bold))
+            var pages = new List<Bitmap>();
+            int next = 1;
+            do
             {
-                var area = e.MarginBounds;
-                int cols = Rows.Count == 0 ? 1 : Rows.Max(r => r.Length);
-                float w = area.Width / (float)Math.Max(1, cols), h = font.GetHeight(g) + 2, y = area.Top;
-                bool header = true;
-                while (y + h <= area.Bottom)
+                var bmp = new Bitmap(827, 1169);
+                using (var g = Graphics.FromImage(bmp))
+                using (var font = new Font("Tahoma", 8f))
+                using (var bold = new Font("Tahoma", 8f, FontStyle.Bold))
                 {
-                    string[] row = header ? (Rows.Count > 0 ? Rows[0] : new string[0]) : (next + 1 < Rows.Count ? Rows[next + 1] : null);
-                    if (row == null) break;
-                    for (int i = 0; i < row.Length; i++)
-                        g.DrawString(row[i], header ? bold : font, Brushes.Black, new RectangleF(area.Left + i * w, y, w - 2, h));
-                    y += h;
-                    if (header) { g.DrawLine(Pens.Black, area.Left, y, area.Right, y); header = false; } else next++;
+                    g.Clear(Color.White);
+                    var area = new Rectangle(50, 50, 727, 1069);
+                    int cols = Rows.Count == 0 ? 1 : Rows.Max(r => r.Length);
+                    float w = area.Width / (float)Math.Max(1, cols), h = font.GetHeight(g) + 3, y = area.Top;
+                    string[] header = Rows.Count > 0 ? Rows[0] : new string[0];
+                    for (int i = 0; i < header.Length; i++) g.DrawString(header[i], bold, Brushes.Black, new RectangleF(area.Left + i * w, y, w - 2, h));
+                    y += h; g.DrawLine(Pens.Black, area.Left, y, area.Right, y);
+                    for (; next < Rows.Count && y + h <= area.Bottom; next++, y += h)
+                        for (int i = 0; i < Rows[next].Length; i++) g.DrawString(Rows[next][i], font, Brushes.Black, new RectangleF(area.Left + i * w, y, w - 2, h));
                 }
-                e.HasMorePages = next + 1 < Rows.Count;
-            }
+                pages.Add(bmp);
+            } while (next < Rows.Count);
+            return pages;
         }
     }
 
@@ -196,7 +197,21 @@ namespace DevExpress.XtraPrinting
 
 namespace DevExpress.XtraPrinting.Preview
 {
-    public partial class PrintPreviewRibbonFormEx : PrintPreviewDialog { }
+    /// <summary>Print preview: the pages one under the other in a scrolling window.</summary>
+    public partial class PrintPreviewRibbonFormEx : DevExpress.XtraEditors.XtraForm
+    {
+        public PrintPreviewRibbonFormEx() : this(new List<Bitmap>()) { }
+        public PrintPreviewRibbonFormEx(List<Bitmap> pages)
+        {
+            Text = "Önizleme";
+            Size = new Size(880, 700);
+            var panel = new FlowLayoutPanel { Dock = DockStyle.Fill, AutoScroll = true, FlowDirection = FlowDirection.TopDown, WrapContents = false, BackColor = Color.Gray };
+            foreach (var p in pages) panel.Controls.Add(new PictureBox { Image = p, Size = p.Size, Margin = new Padding(10) });
+            Controls.Add(panel);
+            Pages = pages;
+        }
+        public List<Bitmap> Pages { get; private set; }
+    }
 }
 
 namespace DevExpress.XtraPrinting.BarCode
