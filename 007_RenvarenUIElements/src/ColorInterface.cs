@@ -22,7 +22,7 @@ namespace Renvaren.UIElements
 			m_colorPickerMode = mode;
 			// Only ColorSets gets the set list; every other mode, including UserDefined passed
 			// here, falls back to the basic colour list.
-			m_listView.DataSource = m_colorPickerMode == ColorPickerMode.BasicColors ? ColorList.DefaultColors : ColorList.DefaultColorSets;
+			m_listView.DataSource = m_colorPickerMode == ColorPickerMode.SimpleList ? ColorList.DefaultColors : ColorList.DefaultColorSets;
 		}
 		public ColorInterface(UIListView view, ColorList customData, Size colorBox)
 		{

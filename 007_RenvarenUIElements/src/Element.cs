@@ -38,13 +38,21 @@ namespace Renvaren.UIElements
 		/// Determines whether the brush sends the update notification after all the properties has been changed.
 		/// </summary>
 		NotSendNotifications = 0x10,
+		ImageShared = SharedImage,
+		ScaledSize = BorderScaled,
+		ScaledProperties = RepeatScaled,
+		IsLocked = NotSendNotifications,
+		/// <summary>
+		/// The border thickness is taken as it is, not scaled.
+		/// </summary>
+		FixedBorder = BorderScaled,
 	}
 
 	/// <summary>
 	/// Internal state flags of an option item.
 	/// </summary>
 	[Flags]
-	internal enum InternalOptionItemFlags : ushort
+	internal enum InternalOptionItemFlags : uint
 	{
 		/// <summary>
 		/// Each value is a single bit stored in a ushort, so all flags must stay within 16 bits.
@@ -63,6 +71,17 @@ namespace Renvaren.UIElements
 		WrapLabel			= 0x0800,
 		AutoHeight			= 0x1000,
 		UserDefinedHeight	= 0x2000,
+		HasButton			= 0x0100,
+		AvailableControlToRecalculate = 0x4000,
+		IsSelected			= 0x8000,
+		Initialized			= 0x10000,
+		Invalidated			= 0x20000,
+		SelectedLayoutChanged = 0x40000,
+		HasHeight			= UserDefinedHeight,
+		FixedHeight			= UserDefinedHeight,
+		RecalculateAutoSize	= AutoHeight,
+		MustRecalcControl	= RecalculateCtrl,
+		DisplayCheckBox		= HasButton,
 	}
 
 	/// <summary>
@@ -102,7 +121,16 @@ namespace Renvaren.UIElements
 		/// <summary>
 		/// The element is moveable and sizeable.
 		/// </summary>
-		MoveableAndSizeable		= 0x000F
+		MoveableAndSizeable		= 0x000F,
+		HSizeable = HorizontalSizeable,
+		VSizeable = VerticalSizeable,
+		SizeableHorizontal = HorizontalSizeable,
+		SizeChangeable = Sizeable,
+		Movable = Moveable,
+		KeepPosition = 0x0010,
+		SizeFixed = 0x0020,
+		SizeIsProportional = 0x0040,
+		RelativeSize = 0x0080,
 	}
 	#endregion
 }
@@ -216,6 +244,12 @@ namespace Renvaren.UIElements {
 		/// Element should be animated from top to bottom and back from bottom to top.
 		/// </summary>
 		FromUpToDownToUp = 0x0080,
+		FromTopToBottom = FromUpToDown,
+		FromBottomToTop = FromDownToUp,
+		BounceFromLeftToRight = FromLeftToRightToLeft,
+		BounceFromRightToLeft = FromRightToLeftToRight,
+		BounceFromTopToBottom = FromUpToDownToUp,
+		BounceFromBottomToTop = FromDownToUpToDown,
 	}
 
 	/// <summary>
@@ -228,6 +262,7 @@ namespace Renvaren.UIElements {
 		/// Does not change element's appearence, only raises the Click event when clicked.
 		/// </summary>
 		Custom				= 0,
+		None				= Custom,
 		/// <summary>
 		/// Changes element's appearence so that it looks like three dimensional button.
 		/// </summary>
@@ -329,6 +364,7 @@ namespace Renvaren.UIElements {
 		/// Gets or sets the border thickness in pixel.
         /// </summary>
         BorderThickness = 0x40,
+        FillColor = BackColor | Gradiend,
         /// <summary>
 		/// All properties.
         /// </summary>
@@ -736,7 +772,8 @@ namespace Renvaren.UIElements {
 		Normal,
 		Pressed,
 		Disabled,
-		Focused
+		Focused,
+		Count
 	}
 	#endregion
 }
@@ -764,6 +801,7 @@ namespace Renvaren.UIElements
 		/// Custom button. Initial use is <c>Root</c> direcory button in <see cref="UIOpenFileDialog"/> and <see cref="UISaveFileDialog"/> dialogs.
 		/// </summary>
 		ButtonCustom2 = 3,
+		ButtonNone = 4,
 	}
 
     /// <summary>
@@ -782,7 +820,8 @@ namespace Renvaren.UIElements
         /// <summary>
         /// Determines if form should resize when location is set.
         /// </summary>
-        FitFormToOptionViewArea
+        FitFormToOptionViewArea,
+        FitFormToAvailableArea = FitFormToOptionViewArea
     }
 
 	#endregion
@@ -850,6 +889,7 @@ namespace Renvaren.UIElements
 		/// Value (GridLine) is calculated in relative percent units (positioned to the left edge (vertical), or the top edge (horizontal)).
 		/// </summary>
 		Percentage,
+		Relative = Percentage,
 		/// <summary>
 		/// Value is calculated in absolute pixel units. If the value is minus, it is calculated in positive pixel units (positioned to the right edge (vertical), or the bottom edge (horizontal)).
 		/// </summary>
@@ -1009,6 +1049,7 @@ namespace Renvaren.UIElements
         /// The image is displayed in original size.
         /// </summary>
         Normal,
+        Default = Normal,
         /// <summary>
         /// The image is mentioned in left over area.
         /// </summary>
@@ -1094,6 +1135,7 @@ namespace Renvaren.UIElements
         /// Items are centered.
         /// </summary>
         CenteredItems = 3,
+        List = 4,
     }
     /// <summary>
 	/// Specifies how the label and the text of an option item are arranged.
@@ -1104,6 +1146,7 @@ namespace Renvaren.UIElements
         /// Default arrangement.
         /// </summary>
         Default = 0,
+        Unspecified = Default,
         /// <summary>
         /// Only the text is shown.
         /// </summary>
@@ -1270,6 +1313,8 @@ namespace Renvaren.UIElements
         /// End type.
         /// </summary>
         End = 0x0004,
+        EndNoMomentum = End,
+        Land = End,
     }
 }
 namespace Renvaren.UIElements
@@ -1300,6 +1345,9 @@ namespace Renvaren.UIElements
         EnableScroll		= 0x0800,
         SpinningMode		= 0x1000,
         IgnoreClick			= 0x2000,
+        USteps				= 0x4000,
+        Friction			= 0x8000,
+        NoFocusableChildren	= 0x10000,
         /// <summary>
         /// Uses a high bit well apart from the low behaviour flags.
         /// </summary>

@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Globalization;
-using System.Windows.Forms;
 
 namespace Renvaren.UIElements
 {
@@ -113,18 +112,27 @@ namespace Renvaren.UIElements
 			}
 			else
 			{
-				Rectangle to = new Rectangle(r.Location, image.Size);
+				Rectangle to = new Rectangle(r.Location, image.Size), from = new Rectangle(Point.Empty, image.Size);
 				if (layout == ImageLayout.Stretch)
 					to = r;
 				else if (layout == ImageLayout.Center)
 					to.Offset((r.Width - image.Width) / 2, (r.Height - image.Height) / 2);
-				else if (layout == ImageLayout.Zoom)
+				else if (layout == ImageLayout.Fit)
 				{
+					// the whole image, keeping its proportions
 					float f = Math.Min((float)r.Width / image.Width, (float)r.Height / image.Height);
 					to.Size = new Size((int)(image.Width * f), (int)(image.Height * f));
 					to.Offset((r.Width - to.Width) / 2, (r.Height - to.Height) / 2);
 				}
-				g.DrawImage(image, to, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, ia);
+				else if (layout == ImageLayout.Fill)
+				{
+					// the area covered, keeping the proportions: the middle of the image is taken
+					float f = Math.Max((float)r.Width / image.Width, (float)r.Height / image.Height);
+					from.Size = new Size((int)(r.Width / f), (int)(r.Height / f));
+					from.Offset((image.Width - from.Width) / 2, (image.Height - from.Height) / 2);
+					to = r;
+				}
+				g.DrawImage(image, to, from.X, from.Y, from.Width, from.Height, GraphicsUnit.Pixel, ia);
 			}
 			if (ia != null) ia.Dispose();
 		}

@@ -32,5 +32,6 @@ namespace Renvaren.UIElements
 		/// Next free bit is 0x10.
 		/// </summary>
 		AutoCheck = 0x08,
+		Check = 0x10,
 	} 
 }

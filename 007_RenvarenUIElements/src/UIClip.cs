@@ -8,7 +8,7 @@ namespace Renvaren.UIElements
 	/// </summary>
 	public class UIClip
 	{
-		public static readonly UIClip Empty = new UIClip(null, Rectangle.Empty);
+		public static readonly UIClip Empty = new UIClip((Region)null, Rectangle.Empty);
 
 		Region m_region;
 		Rectangle m_rect;

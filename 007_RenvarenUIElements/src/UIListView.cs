@@ -22,6 +22,7 @@ namespace Renvaren.UIElements
 		{
 			Normal,
 			Selected,
+			ItemTemplate = Normal,
 		}
 
 		// fields

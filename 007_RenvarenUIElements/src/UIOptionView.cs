@@ -972,7 +972,7 @@ namespace Renvaren.UIElements
                             item.m_height = item.m_textHeight = item.m_labelWidth = item.m_labelHeight = 0;
                         }
 
-                        if (item.HasFlags(OptionItemFlags.AutoHeight))
+                        if ((item.m_flags & InternalOptionItemFlags.AutoHeight) != 0)
                         {
                             if (item.m_height == 0)
                             {

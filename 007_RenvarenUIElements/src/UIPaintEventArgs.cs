@@ -33,7 +33,7 @@ namespace Renvaren.UIElements
 		UIPaintEventArgs(Graphics g, Rectangle clip)
 		{
 			m_graphics = g;
-			m_clip = new UIClip(null, clip);
+			m_clip = new UIClip((Region)null, clip);
 			g.SetClip(clip);
 		}
 

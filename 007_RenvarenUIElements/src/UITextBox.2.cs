@@ -21,7 +21,7 @@ namespace Renvaren.UIElements
 	/// <summary>
 	/// Chooses when the text is selected; members run from Never to Always.
 	/// </summary>
-	public enum UITextBoxSelectionMode { Never, AutoOff, DoubleClick, Always }
+	public enum UITextBoxSelectionMode { Never, AutoOff, DoubleClick, Always, None = Never }
 	/// <summary>
 	/// Numeric is listed as a fourth casing mode beside the case conversions.
 	/// </summary>

@@ -22,8 +22,9 @@ namespace Renvaren.UIElements.Controls
 		KeyDown = 0x00000008,
 		ScrollDCDisabled = 0x00000010,
 		/// <summary>
-		/// Next free bit is 0x40.
+		/// Next free bit is 0x80.
 		/// </summary>
 		TouchMoveTested = 0x00000020,
+		InBackBufferPaint = 0x00000040,
 	}
 }

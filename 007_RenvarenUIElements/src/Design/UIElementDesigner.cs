@@ -1176,7 +1176,8 @@ namespace Renvaren.UIElements.Design
 		public enum ConvertTemplateBoundsType
 		{
 			FromTemplateToParent,
-			FromParentToTemplate
+			FromParentToTemplate,
+			LayoutToDesigner = FromTemplateToParent
 		}
 
 		/// <summary>

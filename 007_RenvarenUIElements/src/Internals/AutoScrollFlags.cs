@@ -21,6 +21,10 @@ namespace Renvaren.UIElements.Internals
 		/// whether either state is set.
 		/// </summary>
 		THREAD_MOVE_MASK = THREAD_FINISHING | THREAD_MOVE,
+		MAIN_MOVE_MASK = THREAD_MOVE_MASK,
+		THREAD_SCROLL_PAGE = THREAD_MOVE,
+		IGNORE_TOUCH_MOVE = 256,
+		IS_AT_FINISH = 512,
 		HorizontalTouch = 16,
 		VerticalTouch = 32,
 		/// <summary>

@@ -24,6 +24,7 @@ namespace Renvaren.UIElements.Internals
 			Focused				= 0x03,
 			StateMask			= 0x03,
 			BorderDone			= 0x04,
+			DeferBkgndDraw		= 0x08,
 			DisposeForeBrush	= 0x10,
 			ExternBorderDraw	= 0x20,
 			FontChanged			= 0x40,
@@ -31,6 +32,9 @@ namespace Renvaren.UIElements.Internals
 			HasRoundClip		= 0x100,
 			PanoramaView		= 0x200,
 			NeedClipRoundedArea	= 0x400,
+			PaintOnContainer	= 0x800,
+			PaintedBackground	= 0x1000,
+			pathUpdated			= BkgndChanged,
 			DrawChanged			= FontChanged | BkgndChanged
 		}
 

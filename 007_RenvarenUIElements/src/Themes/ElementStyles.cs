@@ -25,6 +25,8 @@ namespace Renvaren.UIElements.Themes
 	{
 		Empty = 0,
 		HasUnknownStyles = 1,
+		SomeUnknownProperty = HasUnknownStyles,
+		UnknownProperties = HasUnknownStyles,
 	}
 
 	 
@@ -43,7 +45,8 @@ namespace Renvaren.UIElements.Themes
 		CheckBoxOn, CheckBoxOff, CheckBoxDisabled, CheckBoxIndeterminated,
 		RadioBoxOn, RadioBoxOff, RadioBoxDisabled,
 		SwitchOn, SwitchOff,
-		Count
+		Count,
+		Last = Count
 	}
 	 
 }
