@@ -212,7 +212,7 @@ namespace SqlServer
                 T t = st[k];
                 if (t.Kind != K.Id || t.Quoted) continue;
                 if (t.Is("isnull") && k + 1 < to && st[k + 1].Is("(")) t.Text = "COALESCE";
-                else if (t.Text.Equals("@@identity", StringComparison.OrdinalIgnoreCase)) t.Text = "lastval()";
+                else if (t.Text.Equals("@@identity", StringComparison.OrdinalIgnoreCase)) t.Text = "compat_identity()";
                 else if (t.Is("convert") && k + 1 < to && st[k + 1].Is("("))
                 {
                     int close = Close(st, k + 1);

@@ -45,3 +45,7 @@ DO $$ BEGIN
     CREATE OPERATOR * (LEFTARG = numeric, RIGHTARG = bpchar, FUNCTION = compat_mul);
   END IF;
 END $$;
+
+-- @@IDENTITY: the last identity value made on this connection, NULL before any
+CREATE OR REPLACE FUNCTION compat_identity() RETURNS bigint LANGUAGE plpgsql AS
+  'BEGIN RETURN lastval(); EXCEPTION WHEN object_not_in_prerequisite_state THEN RETURN NULL; END';
