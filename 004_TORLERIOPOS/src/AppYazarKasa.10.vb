@@ -160,9 +160,8 @@ Partial Public Class AppYazarKasa
             nKDVOrani = Trim(sOkunanSatir.Substring(60, 12))
             nKDVOrani = nKDVOrani / 100
             ' The amount field is in hundredths: "12345" becomes 123.45, and with 3 in columns
-            ' 51-59 the unit price is 41.15. A zero in columns 51-59 makes this Decimal division
-            ' throw.
-            nBirimFiyati = nKDVOrani / nTutar
+            ' 51-59 the unit price is 41.15. An empty quantity counts as one piece.
+            nBirimFiyati = If(nTutar = 0, nKDVOrani, nKDVOrani / nTutar)
             nBirimF = nBirimFiyati
             nTutarNet = nKDVOrani
 
@@ -399,9 +398,9 @@ Partial Public Class AppYazarKasa
                 sStokKodu = sStokKodu
 
                 sMiktar1 = Trim(sOkunanSatir.Substring(62, 6))
-                ' Quantity is read only when columns 62-67 end in "10". Otherwise nMiktar keeps
-                ' the previous line's value, which is 0 on the first line and makes the division
-                ' below throw.
+                ' Quantity is read only when columns 62-67 end in "10". Otherwise the line is
+                ' one piece.
+                nMiktar = 1
                 If Strings.Right(sMiktar1, 2) = "10" Then
                     If bGramajli = False Then
                         nMiktar = Trim(sOkunanSatir.Substring(60, 4))

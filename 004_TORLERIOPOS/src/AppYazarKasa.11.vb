@@ -167,15 +167,16 @@ Partial Public Class AppYazarKasa
                     xbarkod = Trim(nArtikel.Substring(0, 14))
                     xgramaj = sGramaj
                     ' Picks the stock code from the first three barcode characters. A prefix equal
-                    ' to sGramaj gives 5 characters from offset 3, 100 gives 8 characters from
-                    ' offset 6, and other prefixes give 13 characters from offset 1. Comparing
+                    ' to sGramaj gives 5 characters from offset 3, 500 gives 6 characters from
+                    ' offset 7, 100 gives 8 characters from offset 6, and other prefixes give 13
+                    ' characters from offset 1. Comparing
                     ' with 100 and 500 converts the prefix to a number, and And evaluates every
                     ' part, so a non-numeric prefix throws and the line is reported and skipped.
                     If Trim(xbarkod.Substring(0, 3)) <> xgramaj And Trim(xbarkod.Substring(0, 3)) <> 100 And Trim(xbarkod.Substring(0, 3)) <> 500 Then
                         sBarkod = Trim(xbarkod.Substring(1, 13))
                     ElseIf Trim(xbarkod.Substring(0, 3)) = xgramaj Then
                         sBarkod = Trim(xbarkod.Substring(3, 5))
-                    ElseIf Trim(xbarkod.Substring(0, 3)) = 5 Then
+                    ElseIf Trim(xbarkod.Substring(0, 3)) = 500 Then
                         sBarkod = Trim(xbarkod.Substring(7, 6))
                     ElseIf Trim(xbarkod.Substring(0, 3)) = 100 Then
                         sBarkod = Trim(xbarkod.Substring(6, 8))
@@ -195,13 +196,12 @@ Partial Public Class AppYazarKasa
                     nadet = Trim(nArtikel.Substring(62, 8))
                     nadet &= "."
                     nadet &= Trim(nArtikel.Substring(70, 2))
-                    ' CDec parses with the current culture, so the "." joined above has to be its
-                    ' decimal separator.
-                    nsutar = CDec(nsutar)
+                    ' The "." joined above is read as the decimal point whatever the culture.
+                    nsutar = Decimal.Parse(nsutar, Globalization.CultureInfo.InvariantCulture)
                     ' Quantity is derived by dividing the line amount by the unit price, e.g.
                     ' amount 25.00 and price 12.500 give 2, and dTutar comes back to 25. A zero
                     ' price throws here, and the line is reported and skipped.
-                    nadet = CDec(nadet) / nsutar
+                    nadet = Decimal.Parse(nadet, Globalization.CultureInfo.InvariantCulture) / nsutar
                     dTutar = CDec(nsutar) * CDec(nadet)
                     ccm = nadet
                     tbm = dTutar
@@ -392,9 +392,9 @@ Partial Public Class AppYazarKasa
                         nadet = Trim(nArtikel.Substring(51, 8))
                         nadet &= "."
                         nadet &= Trim(nArtikel.Substring(59, 2))
-                        nsutar = CDec(nsutar)
+                        nsutar = Decimal.Parse(nsutar, Globalization.CultureInfo.InvariantCulture)
                         ' Same derivation as the EAN file: quantity = line amount / unit price.
-                        nadet = CDec(nadet) / nsutar
+                        nadet = Decimal.Parse(nadet, Globalization.CultureInfo.InvariantCulture) / nsutar
                         dTutar = CDec(nsutar) * CDec(nadet)
                         ccm = nadet
                         tbm = dTutar

@@ -322,9 +322,9 @@ Partial Public Class AppYazarKasa
 
             lCariKodu = degeruzunlukkontrol(Trim(row("sKodu").ToString), 20)
             sCariAciklama = degeruzunlukkontrol(Trim(row("sAciklama")).ToString, 60)
-            ' Removing commas keeps the balance from splitting the comma-separated line. With
-            ' en-US settings, 1234.5 formats as "1,234.50" and is written as "1234.50".
-            sNot = sayiuzunlukkontrol_deger(FormatNumber(sorgu_sayi(row("lBakiye"), 0L), 2).Replace(",", ""), 10, " ")
+            ' Removing commas keeps the balance from splitting the comma-separated line: the
+            ' invariant "1,234.50" is written as "1234.50" in any culture.
+            sNot = sayiuzunlukkontrol_deger(sorgu_sayi(row("lBakiye"), 0L).ToString("#,##0.00", Globalization.CultureInfo.InvariantCulture).Replace(",", ""), 10, " ")
 
 
             objWriter.WriteLine("" & lCariKodu & "," & sCariAciklama & "," & sNot & "")

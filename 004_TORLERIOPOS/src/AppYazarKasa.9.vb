@@ -391,10 +391,6 @@ Partial Public Class AppYazarKasa
                         varsatirsinir = True
                         dToplam_Ara_Decimal = dToplam_Decimal
 
-                        If kasa = "escort" Then
-                            dToplam_Ara_Decimal = dToplam_Decimal / 100
-                        End If
-
                         nSayac_Adet = nSayac_Adet + 1
                         dSecSayac = CStr(nSayac_Adet)
                         dBarkodCode_ = "TOP"
@@ -449,9 +445,6 @@ Partial Public Class AppYazarKasa
                     ' running total for the payment lines.
                     If varsatirsinir = True Then
                         dToplam_Ara_Decimal = dToplam_Decimal
-                        If kasa = "escort" Then
-                            dToplam_Ara_Decimal = dToplam_Decimal / 100
-                        End If
 
                     Else
                         dToplam_Ara_Decimal = CDec(Trim(aData.Substring(30, 10)))
@@ -468,14 +461,14 @@ Partial Public Class AppYazarKasa
                         intersatiskayit_toplam_degistir(dDuzeltmeTipi, dIslemTipi, dTarih, dKasaID, dZNo, dZKPrint, dToplam_Ara_Decimal, sKullanici, varsatirsinir)
                     End If
                 ElseIf Data = 9 Then
-                    ' Column 12 holds a single-character payment code, and the amount is negated
-                    ' for returns.
+                    ' Column 12 holds a single-character payment code, and the amount and the
+                    ' receipt total are negative for returns.
                     dBarkodCode_ = Trim(aData.Substring(11, 1))
                     dIndirimTutar_ = CDec(Trim(aData.Substring(30, 10)))
 
                     If dIslemTipi = 1 Then
                         dIndirimTutar_ = -dIndirimTutar_
-                        dToplam_Ara_Decimal = -dToplam_Ara_Decimal
+                        dToplam_Ara_Decimal = -Math.Abs(dToplam_Ara_Decimal)
                     End If
 
                     If kasa = "escort" Then
@@ -505,13 +498,13 @@ Partial Public Class AppYazarKasa
                         dIndirimTutar_ = dToplam_Decimal
                     Else
                         dIndirimTutar_ = CDec(Trim(aData.Substring(30, 10)))
-                    End If
-                    If kasa = "escort" Then
-                        dIndirimTutar_ = dIndirimTutar_ / 100
+                        If kasa = "escort" Then
+                            dIndirimTutar_ = dIndirimTutar_ / 100
+                        End If
                     End If
                     If dIslemTipi = 1 Then
                         dIndirimTutar_ = -dIndirimTutar_
-                        dToplam_Ara_Decimal = -dToplam_Ara_Decimal
+                        dToplam_Ara_Decimal = -Math.Abs(dToplam_Ara_Decimal)
                     End If
 
                     nSayac_Adet = nSayac_Adet + 1

@@ -2,6 +2,8 @@ Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Views.Grid
 
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("TORLERIO.Tests.VB")>
+
 Partial Public Class AppYazarKasa
 
     Public kullanici As Object = ""

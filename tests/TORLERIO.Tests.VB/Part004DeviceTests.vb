@@ -1,0 +1,158 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports BARKOD_DATABASE
+Imports DevExpress.XtraEditors
+Imports TORLERIO_POS
+
+' 004 AppYazarKasa: each export run from the device screen on stock and firms put into the database
+' (PostgreSQL through the SQL Server stand-in: bash stubs/SqlServer/start; X display: xvfb-run -a).
+<Collection("Veritabani")>
+Public Class Part004DeviceTests
+    Implements IDisposable
+
+    Friend Const sBaglanti As String = "Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO;User ID=sa;Password=torlerio"
+    Private ReadOnly sKok As String = Path.Combine(Path.GetTempPath(), "torlerio-kasa-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly ekran As New AppYazarKasa()
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("tr-TR")
+        AppYazarKasa.sSurucu = sKok
+        AppYazarKasa.connection = sBaglanti
+        KeyCode.connection = sBaglanti
+        XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
+        calistir("TRUNCATE tbStok, tbStokBarkodu, tbStokFiyati, tbFirma, tbFirmaHareketi, tbFirmaIletisimi, BTBLINTERPOSIDX")
+        ' A weighed item with a 5-digit code, one with an EAN-13 over 1000 and one with an EAN-8.
+        stok(1001, "ELMA", "Elma Starking", "KG", "8", "12345", 12.5D)
+        stok(1002, "CAY", "Çay Rize", "ADET", "18", "8690000000028", 1234.5D)
+        stok(1003, "SU", "Su", "ADET", "8", "86900010", 2D)
+        ekran.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ekran.Close()
+        XtraMessageBox.TestAnswer = Nothing
+        If Directory.Exists(sKok) Then Directory.Delete(sKok, True)
+    End Sub
+
+    Friend Shared Sub calistir(ByVal sql As String, ByVal ParamArray degerler() As Object)
+        Using baglanti As New SqlServer.OleDbConnection(sBaglanti)
+            baglanti.Open()
+            Dim komut As New SqlServer.OleDbCommand(sql, baglanti)
+            For Each deger In degerler
+                komut.Parameters.AddWithValue("@p", deger)
+            Next
+            komut.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Sub stok(ByVal nStokID As Integer, ByVal sKodu As String, ByVal sAciklama As String, ByVal sBirim As String, ByVal sKdv As String, ByVal sBarkod As String, ByVal lFiyat As Decimal)
+        calistir("INSERT INTO tbStok (nStokID, sKodu, sAciklama, nStokTipi, sBirimCinsi1, sKdvTipi, sAlisKdvTipi) VALUES (?, ?, ?, 0, ?, ?, ?)", nStokID, sKodu, sAciklama, sBirim, sKdv, sKdv)
+        calistir("INSERT INTO tbStokBarkodu (nStokID, sBarkod, nKisim) VALUES (?, ?, 0)", nStokID, sBarkod)
+        calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (?, '1', ?)", nStokID, lFiyat)
+    End Sub
+
+    ' Runs a job the way the screen does: choose it, fill the fields, press Çalıştır.
+    Private Sub calistir_ekran(ByVal sCihaz As String, ByVal sFile As String, Optional ByVal sPath As String = "C")
+        ekran.cmb_cihaz.Text = sCihaz
+        ekran.txt_sPath.Text = sPath
+        ekran.txt_sFile.Text = sFile
+        ekran.txt_sFiyatTipi.Text = "1"
+        ekran.txt_sGramaj.Text = "27"
+        ekran.txt_sDepo.Text = "D1"
+        ekran.btn_Calistir.PerformClick()
+        Assert.Equal("İşlem Tamamlandı", ekran.lbl_durum.Text)
+    End Sub
+
+    Private Function oku(ByVal sYol As String) As String()
+        Return File.ReadAllLines(Path.Combine(sKok, sYol))
+    End Function
+
+    <Fact>
+    Public Sub INTER_WritesProductAndIndexFilesOnTheRegister()
+        calistir_ekran("INTER", "\KASA")
+        Assert.Equal(New String() {
+            "10010012712345             ELMA STARKING       00000125008KG  E",
+            "10010028690000000028       CAY RIZE            00012345018ADETH",
+            "100100386900010            SU                  00000020008ADETH"}, oku("C/KASA/posgenel/URUN.DAT"))
+        Assert.Equal(New String() {"2712345             000001", "8690000000028       000002", "86900010            000003"}, oku("C/KASA/posgenel/BARKOD.IDX"))
+        Assert.Equal(New String() {"001001000001", "001002000002", "001003000003"}, oku("C/KASA/posgenel/PLUNO.IDX"))
+        Assert.Equal("2712345,08,0000001250", oku("C/KASA/posgenel/TOPTAN.DAT")(0))
+    End Sub
+
+    <Fact>
+    Public Sub WINCOR_WritesProductMuadilAndPluFiles()
+        calistir_ekran("WINCOR", "\KASA")
+        Dim urun = oku("C/KASA/WNPOS/urun.TXT")
+        Assert.Equal(3, urun.Length)
+        Assert.All(urun, Sub(s) Assert.Equal(417, s.Length))
+        Assert.StartsWith("1002                          CAY RIZE                                ADETADET", urun(1))
+        Assert.Equal("      123450", urun(1).Substring(162, 12))
+        Assert.Equal(New String() {"1001                          2712345                       ", "1002                          8690000000028                 ", "1003                          86900010                      "}, oku("C/KASA/WNPOS/muadil.TXT"))
+        Assert.Equal("1001                          000001", oku("C/KASA/WNPOS/PLUNO.IDX")(0))
+    End Sub
+
+    <Fact>
+    Public Sub ESCORT_WritesOneLinePerBarcodeAndItsIndexes()
+        calistir_ekran("ESCORT", "\KASA", "\\tsclient\D")
+        Assert.Equal("10010028690000000028       CAY RIZE            00012345018ADETH000000", oku("tsclient/D/KASA/posgenel/DATA/URUN.DAT")(1))
+        Assert.Equal("8690000000028       000002", oku("tsclient/D/KASA/posgenel/DATA/BARKOD.IDX")(1))
+        Assert.Equal(3, oku("tsclient/D/KASA/posgenel/DATA/PLUNO.IDX").Length)
+    End Sub
+
+    <Theory>
+    <InlineData("CAS LP1", "1   " & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "1250    " & vbTab & "0  " & vbTab & "0   " & vbTab & "012345" & vbTab & "27" & vbTab & "0  " & vbTab)>
+    <InlineData("Dibal", "0001" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "0  " & vbTab & "0   " & vbTab & "012345" & vbTab & "27" & vbTab & "0  " & vbTab)>
+    <InlineData("CAS LP-15R", "   1ELMA STARKING                                           00012500  0   0123450 000")>
+    <InlineData("Olivetti LP-15", "   1" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "  0" & vbTab & "   0" & vbTab & "012345" & vbTab & "00" & vbTab & "  0" & vbTab)>
+    <InlineData("Ishida", "2712345000000  ELMA STARKING           00001250")>
+    <InlineData("Toledo", "2712345000000  ELMA STARKING           00001250 12345")>
+    <InlineData("Bizerba", "2712345000000  ELMA STARKING           00001250")>
+    <InlineData("Avery Berkel", "1001     :2712345        :ELMA STARKING                                     :       12,50")>
+    <InlineData("DIGI SM-80", "WHFA00001" & vbTab & "B1250" & vbTab & "C17" & vbTab & "E5" & vbTab & "F27123450000001" & vbTab & "G997" & vbTab & "H000" & vbTab & "K000" & vbTab & "Q7400" & vbTab)>
+    Public Sub Scales_WriteTheWeighedItemInTheirLayout(ByVal sCihaz As String, ByVal sSatir As String)
+        calistir_ekran(sCihaz, "\terazi\plu.txt")
+        Dim satirlar = oku("C/terazi/plu.txt")
+        Assert.Equal(sSatir, satirlar(0))
+        If sCihaz = "DIGI SM-80" Then
+            Assert.Equal("WHHA00001" & vbTab & "B1" & vbTab & "C7" & vbTab & "DELMA STARKING  " & vbTab, satirlar(1))
+            Assert.Contains("FIS3D S3 02:01 terazi", File.ReadAllText(Path.Combine(sKok, "C/SM80/brkdtransfer.bat")))
+        End If
+    End Sub
+
+    <Fact>
+    Public Sub INTERCustomers_SkipAccountsAtTheirCreditLimitAndIndexTheRest()
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, sVergiDairesi, sVergiNo, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (7, 'C001', 'Ali Veli Ltd', 'Atatürk Cad. 5', 'Kadıköy', '1234567890', 5, 0, 30)")
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (12, 'C002', 'Ayşe Kaya', 'İnönü Sok. 3', 0, 100, 0)")
+        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (12, 150, 0)")
+        calistir_ekran("INTER Cariler", "\KASA")
+        Dim cari = oku("C/KASA/posgenel/CARI.DAT")
+        Assert.Equal(1, cari.Length)
+        Assert.Equal("1000007C001                Ali Veli Ltd        Ataturk Cad. 5" & Space(46) & "Kadikoy        1234567890     0530C" & Space(19), cari(0))
+        Assert.Equal(New String() {"C001                000001"}, oku("C/KASA/posgenel/CARIKOD.IDX"))
+        Assert.Equal(New String() {"000007000001"}, oku("C/KASA/posgenel/CARINO.IDX"))
+    End Sub
+
+    <Fact>
+    Public Sub OtherCustomerExports_WriteTheirFilesAndSambaPosRows()
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun, dteKayitTarihi) VALUES (7, 'C001', 'Ali Veli Ltd', 'Atatürk Cad. 5', 5, 0, 30, '2026-12-01')")
+        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (7, 1500, 250.5)")
+        calistir("INSERT INTO tbFirmaIletisimi (nFirmaID, sIletisimAraci, sIletisimAdresi) VALUES (7, 'Telefon', '2165550000')")
+        calistir_ekran("INTER Cariler 2", "\KASA")
+        Assert.Equal(161, oku("C/KASA/posgenel/CARI.DAT")(0).Length)
+        calistir_ekran("WINCOR Cariler", "\KASA")
+        Dim wincor = oku("C/KASA/WNPOS/cari.txt")(0)
+        Assert.Equal(400, wincor.Length)
+        Assert.StartsWith("A7                   Ali Veli Ltd", wincor)
+        calistir_ekran("Business Mobile Cariler", "\bm\cariler.csv")
+        Assert.Equal("C001                ,Ali Veli Ltd" & Space(48) & ",   1249.50", oku("C/bm/cariler.csv")(0))
+        Using baglanti As New SqlServer.OleDbConnection("Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=SambaData2;User ID=sa;Password=torlerio")
+            baglanti.Open()
+            Dim sil As New SqlServer.OleDbCommand("DELETE FROM Customers WHERE Id = 7", baglanti)
+            sil.ExecuteNonQuery()
+            calistir_ekran("SambaPos Müşteriler", "Data Source=localhost")
+            Assert.Equal("2165550000", New SqlServer.OleDbCommand("SELECT PhoneNumber FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
+            Assert.Equal("Atatürk Cad. 5", New SqlServer.OleDbCommand("SELECT Address FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
+        End Using
+    End Sub
+
+End Class
