@@ -34,8 +34,10 @@ namespace DevExpress.XtraGrid
             Size = new Size(400, 200);
             Controls.Add(Footer);
             Controls.Add(FilterBox);
-            MainView = new GridView();
+            FilterBox.TextChanged += (s, e) => (mainView as GridView)?.ApplyFindText(FilterBox.Text);
+            MainView = defaultView = new GridView();
         }
+        readonly BaseView defaultView;
 
         [AttributeProvider(typeof(IListSource))]
         public object DataSource { get { return dataSource; } set { dataSource = value; mainView?.OnDataSourceChanged(); } }
@@ -50,6 +52,7 @@ namespace DevExpress.XtraGrid
             {
                 if (mainView == value) return;
                 if (mainView != null && mainView.Display != null) Controls.Remove(mainView.Display);
+                if (mainView == defaultView) ViewCollection.Remove(defaultView);
                 mainView = value;
                 if (value == null) return;
                 if (!ViewCollection.Contains(value)) ViewCollection.Add(value);
@@ -393,6 +396,24 @@ namespace DevExpress.XtraGrid.Views.Grid
             ApplySort();
             focused = RowCount > 0 ? 0 : GridControl.InvalidRowHandle;
             Bind();
+        }
+
+        /// <summary>The auto filter line: keeps the rows where a shown column contains the text.</summary>
+        internal void ApplyFindText(string text)
+        {
+            if (view == null) return;
+            string baseFilter = GridControl?.DataSource is DataView dv ? dv.RowFilter : "";
+            var cols = Columns.Where(c => c.Visible && view.Table.Columns.Contains(c.FieldName)).ToList();
+            string f = "";
+            if (!string.IsNullOrEmpty(text) && cols.Count > 0)
+            {
+                string like = text.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]");
+                f = "(" + string.Join(" OR ", cols.Select(c => "CONVERT([" + c.FieldName + "], 'System.String') LIKE '%" + like + "%'")) + ")";
+            }
+            view.RowFilter = string.IsNullOrEmpty(baseFilter) ? f : f.Length == 0 ? baseFilter : "(" + baseFilter + ") AND " + f;
+            SetFocused(0, true);
+            SyncGrid();
+            RefreshFooter();
         }
 
         /// <summary>One visible column per field of the source.</summary>

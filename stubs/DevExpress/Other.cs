@@ -79,7 +79,16 @@ namespace DevExpress.XtraBars
         public Control Form
         {
             get { return form; }
-            set { form?.Controls.Remove(strip); form = value; if (value != null) { value.Controls.Add(strip); } Build(); }
+            set
+            {
+                if (form != null) { form.Controls.Remove(strip); form.ControlAdded -= KeepOutermost; }
+                form = value;
+                if (value != null) { value.Controls.Add(strip); strip.SendToBack(); value.ControlAdded += KeepOutermost; }
+                Build();
+            }
+        }
+        /// <summary>The strip stays last in the form's controls, so it docks above everything else.</summary>
+        void KeepOutermost(object sender, ControlEventArgs e) { if (e.Control != strip) strip.SendToBack();
         }
         void Build()
         {
