@@ -36,6 +36,8 @@ Public Class frm_ana
         firmano = My.Settings.firmano
         donemno = My.Settings.donemno
         kullanici = My.Settings.kullanici
+        KeyCode.connection = connection : KeyCode.firmano = firmano : KeyCode.donemno = donemno
+        KeyCode.kullanici = kullanici
         KeyCode.sDil = My.Settings.sDil
         KeyCode.sDepo = My.Settings.sDepo
     End Sub

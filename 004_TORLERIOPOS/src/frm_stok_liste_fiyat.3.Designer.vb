@@ -136,7 +136,6 @@ Partial Class frm_stok_liste_fiyat
         Me.GridControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.GridControl1.MainView = Me.GridView1
         Me.GridControl1.Name = "GridControl1"
-        Me.GridControl1.RepositoryItems.AddRange(New DevExpress.XtraEditors.Repository.RepositoryItem() {Me.sec_renk})
         Me.GridControl1.ContextMenu = Me.ContextMenu1
         Me.sec_renk.DisplayMember = "sRenkAdi"
         Me.sec_renk.ValueMember = "sRenk"
