@@ -20,7 +20,7 @@ Public Class Part004DeviceTests
         AppYazarKasa.connection = sBaglanti
         KeyCode.connection = sBaglanti
         XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
-        calistir("TRUNCATE tbStok, tbStokBarkodu, tbStokFiyati, tbFirma, tbFirmaHareketi, tbFirmaIletisimi, BTBLINTERPOSIDX")
+        calistir("TRUNCATE tbStok, tbStokBarkodu, tbStokFiyati, tbFirma, tbFirmaHareketi, tbFirmaIletisimi, BTBLINTERPOSIDX, BTBLINTERPOSSATIS")
         ' A weighed item with a 5-digit code, one with an EAN-13 over 1000 and one with an EAN-8.
         stok(1001, "ELMA", "Elma Starking", "KG", "8", "12345", 12.5D)
         stok(1002, "CAY", "Çay Rize", "ADET", "18", "8690000000028", 1234.5D)
@@ -46,6 +46,7 @@ Public Class Part004DeviceTests
     End Sub
 
     Private Shared Sub stok(ByVal nStokID As Integer, ByVal sKodu As String, ByVal sAciklama As String, ByVal sBirim As String, ByVal sKdv As String, ByVal sBarkod As String, ByVal lFiyat As Decimal)
+        If nStokID = 1002 Then calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (1002, '2', 1300)")
         calistir("INSERT INTO tbStok (nStokID, sKodu, sAciklama, nStokTipi, sBirimCinsi1, sKdvTipi, sAlisKdvTipi) VALUES (?, ?, ?, 0, ?, ?, ?)", nStokID, sKodu, sAciklama, sBirim, sKdv, sKdv)
         calistir("INSERT INTO tbStokBarkodu (nStokID, sBarkod, nKisim) VALUES (?, ?, 0)", nStokID, sBarkod)
         calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (?, '1', ?)", nStokID, lFiyat)
@@ -77,6 +78,11 @@ Public Class Part004DeviceTests
         Assert.Equal(New String() {"2712345             000001", "8690000000028       000002", "86900010            000003"}, oku("C/KASA/posgenel/BARKOD.IDX"))
         Assert.Equal(New String() {"001001000001", "001002000002", "001003000003"}, oku("C/KASA/posgenel/PLUNO.IDX"))
         Assert.Equal("2712345,08,0000001250", oku("C/KASA/posgenel/TOPTAN.DAT")(0))
+        calistir_ekran("INTER Değişen Stoklar", "\KASA")
+        Assert.Equal(oku("C/KASA/posgenel/URUN.DAT"), oku("C/KASA/posgenel/TEKURUN.DAT"))
+        Assert.Equal(3, oku("C/KASA/posgenel/BARKOD.IDX").Length)
+        calistir_ekran("INTER Taksit", "\KASA")
+        Assert.Equal(New String() {"001002,CAY RIZE            ,0000130000,01-01-2000 23:59:59,01"}, oku("C/KASA/posgenel/URUNTKST.DAT"))
     End Sub
 
     <Fact>
@@ -153,6 +159,123 @@ Public Class Part004DeviceTests
             Assert.Equal("2165550000", New SqlServer.OleDbCommand("SELECT PhoneNumber FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
             Assert.Equal("Atatürk Cad. 5", New SqlServer.OleDbCommand("SELECT Address FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
         End Using
+    End Sub
+
+    ' A register file line: spaces with each field written at its 0-based column.
+    Private Shared Function satir(ByVal nUzunluk As Integer, ByVal ParamArray alanlar() As Object) As String
+        Dim c As Char() = Space(nUzunluk).ToCharArray()
+        For i As Integer = 0 To alanlar.Length - 1 Step 2
+            CStr(alanlar(i + 1)).CopyTo(0, c, CInt(alanlar(i)), CStr(alanlar(i + 1)).Length)
+        Next
+        Return New String(c)
+    End Function
+
+    Private Sub oku_ekran(ByVal sCihaz As String, ByVal sDosya As String, ByVal sSatirlar As String(), Optional ByVal sKasa As String = "", Optional ByVal nIslem As String = "1")
+        If sDosya <> "" Then File.WriteAllLines(AppYazarKasa.yol(sDosya), sSatirlar)
+        ekran.txt_dosya.Text = AppYazarKasa.yol(sDosya)
+        ekran.txt_sKasa.Text = sKasa
+        ekran.txt_nIslem.Text = nIslem
+        calistir_ekran(sCihaz, "")
+    End Sub
+
+    ' TUR|STOKKODU|TUTAR|ODEMETUTARI|FISTOPLAMI|KASIYER of the saved lines, in the order saved.
+    Private Shared Function satislar() As List(Of String)
+        Dim liste As New List(Of String)
+        Using baglanti As New SqlServer.OleDbConnection(sBaglanti)
+            baglanti.Open()
+            Dim okuyucu = New SqlServer.OleDbCommand("SELECT TUR, STOKKODU, TUTAR, ODEMETUTARI, FISTOPLAMI, KASIYER FROM BTBLINTERPOSSATIS ORDER BY IND", baglanti).ExecuteReader()
+            While okuyucu.Read()
+                liste.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}|{1}|{2:0.00}|{3:0.00}|{4:0.00}|{5}", okuyucu(0), okuyucu(1), okuyucu(2), okuyucu(3), okuyucu(4), okuyucu(5)))
+            End While
+        End Using
+        Return liste
+    End Function
+
+    ' An ESCORT receipt of today (amounts in hundredths) discounted in full, read with nIslem 2.
+    Private Sub escort_fisi_oku()
+        oku_ekran("ESCORT Satış Oku", "C:\satis\escort.txt", New String() {
+            satir(40, 8, "01", 15, "001", 23, "0042", 28, "000123"),
+            satir(40, 8, "03", 15, Today.ToString("dd\/MM\/yyyy"), 28, "14:30:00"),
+            satir(40, 8, "22", 15, "0007"),
+            satir(40, 8, "04", 15, "000002", 21, "001002", 28, "01", 30, "0000002500"),
+            satir(40, 8, "04", 15, "000001", 21, "001003", 28, "01", 30, "0000000200"),
+            satir(40, 8, "06", 15, "IND", 25, "--", 30, "0000002700"),
+            satir(40, 8, "08", 30, "0000002700"),
+            satir(40, 8, "10", 25, "01", 30, "0000002700"),
+            satir(40, 8, "30", 30, "0000002700")}, "", "2")
+    End Sub
+
+    <Fact>
+    Public Sub ESCORTSales_SavesLinesPaymentAndReceiptTotal()
+        escort_fisi_oku()
+        Assert.Equal(New String() {"3|1002|25.00|0.00|27.00|0007", "3|1003|2.00|0.00|27.00|0007", "10|0|0.00|27.00|27.00|0007", "30|0|0.00|0.00|27.00|0007"}, satislar())
+    End Sub
+
+    <Fact>
+    Public Sub SiemensAndNCRSales_SaveLinesAndCloseEachReceipt()
+        oku_ekran("Siemens Satış Oku", "C:\satis\siemens.txt", New String() {
+            satir(140, 0, "00001", 5, "202612150905", 17, "000077", 35, "001002", 51, "000000002", 60, "000000002500", 72, "00000", 135, "001", 139, "1")})
+        oku_ekran("NCR Satış Oku", "C:\satis\ncr.txt", New String() {
+            satir(78, 5, "001", 9, "261215", 16, "1005", 23, "0088", 32, "S", 43, "86900010", 59, "+", 60, "00010000", 69, "000000200"),
+            satir(78, 5, "001", 9, "261215", 16, "1006", 23, "0088", 32, "S", 43, "8690000000028", 59, "+", 60, "00020010", 69, "000002500")})
+        Assert.Equal(New String() {"3|1002|25.00|0.00|0.00|", "9|0|0.00|25.00|25.00|", "11|0|0.00|0.00|25.00|",
+                                   "3|1003|2.00|0.00|0.00|", "3|1002|25.00|0.00|0.00|", "9|0|0.00|27.00|27.00|", "11|0|0.00|0.00|27.00|"}, satislar())
+    End Sub
+
+    <Fact>
+    Public Sub SHARPAndHUGINEndOfDay_ReadTheEanFiles()
+        Dim sEan = satir(82, 0, "08690000000028", 15, "01", 44, "CAY RIZE", 62, "00000025", 70, "00", 72, "00012", 77, "500")
+        File.WriteAllLines(AppYazarKasa.yol("C:\persis\EanSatis3.txt"), New String() {sEan})
+        File.WriteAllLines(AppYazarKasa.yol("C:\HuginAlpha\EanSatis.txt"), New String() {sEan})
+        oku_ekran("SHARP Gün Sonu", "", Nothing, "3")
+        oku_ekran("HUGIN Gün Sonu", "", Nothing, "3")
+        Dim sSatis = "3|1002|25.00|0.00|0.00|"
+        Assert.Equal(New String() {sSatis, "9|0|0.00|25.00|25.00|", "11|0|0.00|0.00|25.00|", sSatis, "9|0|0.00|25.00|25.00|", "11|0|0.00|0.00|25.00|"}, satislar())
+    End Sub
+
+    <Fact>
+    Public Sub TurnoverReports_ShowTheSavedSalesGrouped()
+        escort_fisi_oku()
+        Dim sonuc As New Dictionary(Of String, String)
+        For Each sRapor In New String() {"Saatlik Ciro", "Kasiyer Ciro", "KDV Ciro"}
+            ' The day dialog is modal: a timer picks the day of the sale in it and presses Tamam.
+            Dim zamanlayici As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler zamanlayici.Tick, Sub()
+                                             For Each f As Form In Application.OpenForms
+                                                 Dim ara = TryCast(f, frmkasaara)
+                                                 If ara Is Nothing Then Continue For
+                                                 zamanlayici.Stop()
+                                                 ara.dte_ilk.Value = Today
+                                                 ara.dte_son.Value = Today
+                                                 ara.btn_tamam.PerformClick()
+                                                 Exit For
+                                             Next
+                                         End Sub
+            zamanlayici.Start()
+            calistir_ekran(sRapor, "")
+            Dim rapor = Application.OpenForms.OfType(Of frmrptpos)().Last()
+            sonuc(sRapor) = String.Join(";", CType(rapor.GridControl1.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(r) String.Format(Globalization.CultureInfo.InvariantCulture, "{0}={1}/{2:0.00}", r(0), r(1), r(2))))
+            rapor.Close()
+        Next
+        Assert.Equal("14=2/27.00", sonuc("Saatlik Ciro"))
+        Assert.Equal("0007=2/27.00", sonuc("Kasiyer Ciro"))
+        Assert.Equal("1.0000=1/2.00;2.0000=1/25.00", sonuc("KDV Ciro"))
+        ekran.txt_sKasa.Text = "001"
+        calistir_ekran("INTER Ciro", "")
+        Dim ciro = Application.OpenForms.OfType(Of frmposciro)().Last()
+        Assert.Equal("001|1|27.00", String.Format(Globalization.CultureInfo.InvariantCulture, "{0}|{1}|{2:0.00}", ciro.DataSet1.Tables("POS").Rows(0).ItemArray))
+        ciro.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ZebraLabels_WriteTheLabelFileAndThePrintBatch()
+        ekran.txt_ara.Text = "CAY"
+        ekran.txt_miktar.Text = "3"
+        ekran.txt_port.Text = "LPT1"
+        calistir_ekran("Zebra Ürün Etiketi", "")
+        Assert.Equal(New String() {"^XA", "^FO20,60^A0N,30,30^FDCAY RIZE^FS", "^FO20,100^BEN,70,Y,N^FD8690000000028^FS", "^FO20,210^A0N,40,40^FD1.234,50 TL^FS", "^PQ3", "^XZ"},
+                     File.ReadAllLines(AppYazarKasa.yol("c:\Formlar\database\etiket.prn")))
+        Assert.Contains("copy c:\Formlar\database\etiket.prn LPT1", File.ReadAllText(AppYazarKasa.yol("c:\Formlar\database\zebra.bat")))
     End Sub
 
 End Class
