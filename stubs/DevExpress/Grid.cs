@@ -319,6 +319,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         int sortSeq;
         bool syncing;
         Dictionary<string, string> pendingLayout;
+        readonly Dictionary<string, Dictionary<string, string>> lookupTexts = new Dictionary<string, Dictionary<string, string>>();
 
         public GridView()
         {
@@ -360,6 +361,23 @@ namespace DevExpress.XtraGrid.Views.Grid
             grid.Click += (s, e) => Click?.Invoke(this, e);
             grid.KeyDown += (s, e) => KeyDown?.Invoke(this, e);
             grid.DataError += (s, e) => { e.ThrowException = false; };
+            grid.CellFormatting += (s, e) =>
+            {
+                if (e.RowIndex < 0 || e.ColumnIndex < 0) return;
+                var gcol = grid.Columns[e.ColumnIndex];
+                Dictionary<string, string> map;
+                // A lookup column shows the DisplayMember of the cell's value.
+                if (lookupTexts.TryGetValue(gcol.DataPropertyName, out map))
+                {
+                    string shown;
+                    if (e.Value != null && map.TryGetValue(Convert.ToString(e.Value, CultureInfo.InvariantCulture), out shown)) { e.Value = shown; e.FormattingApplied = true; }
+                }
+                // A grouped column shows its value on the first row of each group only.
+                var c = Columns.ColumnByFieldName(gcol.DataPropertyName);
+                if (e.RowIndex > 0 && c != null && c.GroupIndex >= 0 && !(gcol is DataGridViewCheckBoxColumn)
+                    && Equals(GetRowCellValue(e.RowIndex, c.FieldName), GetRowCellValue(e.RowIndex - 1, c.FieldName)))
+                { e.Value = ""; e.FormattingApplied = true; }
+            };
         }
 
         internal protected override Control Display { get { return grid; } }
@@ -478,7 +496,13 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
         public object GetRowCellValue(int rowHandle, GridColumn column) { return GetRowCellValue(rowHandle, column.FieldName); }
         public object GetFocusedRowCellValue(string fieldName) { return GetRowCellValue(FocusedRowHandle, fieldName); }
-        public string GetRowCellDisplayText(int rowHandle, GridColumn column) { return column.DisplayFormat.GetDisplayText(GetRowCellValue(rowHandle, column.FieldName)); }
+        public string GetRowCellDisplayText(int rowHandle, GridColumn column)
+        {
+            object v = GetRowCellValue(rowHandle, column.FieldName);
+            Dictionary<string, string> map; string shown;
+            if (v != null && lookupTexts.TryGetValue(column.FieldName, out map) && map.TryGetValue(Convert.ToString(v, CultureInfo.InvariantCulture), out shown)) return shown;
+            return column.DisplayFormat.GetDisplayText(v);
+        }
         public void SetRowCellValue(int rowHandle, string fieldName, object value)
         {
             var row = GetRow(rowHandle);
@@ -574,12 +598,23 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 grid.DataSource = null;
                 grid.Columns.Clear();
+                lookupTexts.Clear();
                 foreach (var c in Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex))
                 {
                     Type t = view != null && view.Table.Columns.Contains(c.FieldName) ? view.Table.Columns[c.FieldName].DataType : typeof(object);
                     DataGridViewColumn gc;
                     var look = c.ColumnEdit as DevExpress.XtraEditors.Repository.RepositoryItemLookUpEditBase;
                     var items = look == null || look.DataSource == null ? null : ListBindingHelper.GetList(look.DataSource, "");
+                    if (items is IList il)
+                    {
+                        var props = ListBindingHelper.GetListItemProperties(il);
+                        var vp = props.Find(look.ValueMember, true);
+                        var dp = props.Find(string.IsNullOrEmpty(look.DisplayMember) ? look.ValueMember : look.DisplayMember, true);
+                        var map = new Dictionary<string, string>();
+                        if (vp != null && dp != null)
+                            foreach (var it in il) map[Convert.ToString(vp.GetValue(it), CultureInfo.InvariantCulture)] = Convert.ToString(dp.GetValue(it));
+                        lookupTexts[c.FieldName] = map;
+                    }
                     if (items != null)
                         gc = new DataGridViewComboBoxColumn
                         {
