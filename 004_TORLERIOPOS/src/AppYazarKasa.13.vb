@@ -9,8 +9,8 @@ Partial Public Class AppYazarKasa
     Public Shared sSurucu As String = Environment.GetEnvironmentVariable("TORLERIO_SURUCU")
 
     ''' <summary>
-    ''' Program that starts a .bat file when the program does not run on Windows. Empty means the
-    ''' batch file is only written.
+    ''' Program that starts a .bat file when the program does not run on Windows (stubs/cmd/cmd).
+    ''' Empty means the batch file is only written.
     ''' </summary>
     Public Shared sKomut As String = Environment.GetEnvironmentVariable("TORLERIO_KOMUT")
 
@@ -52,6 +52,7 @@ Partial Public Class AppYazarKasa
             p.StartInfo.Arguments = """" & p.StartInfo.FileName & """"
             p.StartInfo.FileName = sKomut
             p.StartInfo.UseShellExecute = False
+            If sSurucu <> "" Then p.StartInfo.EnvironmentVariables("TORLERIO_SURUCU") = sSurucu
         End If
         Return p.Start()
     End Function

@@ -17,6 +17,12 @@ Public Class Part004DeviceTests
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("tr-TR")
         AppYazarKasa.sSurucu = sKok
+        ' The batch files start through the cmd.exe stand-in of the repository (stubs/cmd/cmd).
+        Dim sKlasor = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(sKlasor, "stubs/cmd/cmd"))
+            sKlasor = Path.GetDirectoryName(sKlasor.TrimEnd("/"c))
+        Loop
+        AppYazarKasa.sKomut = Path.Combine(sKlasor, "stubs/cmd/cmd")
         AppYazarKasa.connection = sBaglanti
         KeyCode.connection = sBaglanti
         XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
@@ -276,6 +282,8 @@ Public Class Part004DeviceTests
         Assert.Equal(New String() {"^XA", "^FO20,60^A0N,30,30^FDCAY RIZE^FS", "^FO20,100^BEN,70,Y,N^FD8690000000028^FS", "^FO20,210^A0N,40,40^FD1.234,50 TL^FS", "^PQ3", "^XZ"},
                      File.ReadAllLines(AppYazarKasa.yol("c:\Formlar\database\etiket.prn")))
         Assert.Contains("copy c:\Formlar\database\etiket.prn LPT1", File.ReadAllText(AppYazarKasa.yol("c:\Formlar\database\zebra.bat")))
+        ' The batch ran: the labels went to the port, a file on this machine.
+        Assert.Equal(File.ReadAllText(AppYazarKasa.yol("c:\Formlar\database\etiket.prn")), File.ReadAllText(Path.Combine(sKok, "C/LPT1")))
     End Sub
 
 End Class
