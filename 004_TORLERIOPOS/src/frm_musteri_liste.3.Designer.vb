@@ -238,7 +238,6 @@ Partial Class frm_musteri_liste
         Me.DataColumn1.DataType = GetType(System.Int32)
         Me.DataColumn2.ColumnName = "sMagaza"
         Me.DataColumn3.ColumnName = "lKodu"
-        Me.DataColumn3.DataType = GetType(System.Decimal)
         Me.DataColumn4.ColumnName = "sAdi"
         Me.DataColumn5.ColumnName = "sSoyadi"
         Me.DataColumn6.ColumnName = "nCinsiyet"
