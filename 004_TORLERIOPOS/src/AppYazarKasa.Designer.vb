@@ -2,7 +2,7 @@
 
 Partial Public Class AppYazarKasa
 
-    Public kullanici As Object = ""
+    Public kullanici As Object = KeyCode.kullanici
 
     Friend WithEvents cmb_cihaz As ComboBox
     Friend WithEvents txt_sPath, txt_sFile, txt_sFiyatTipi, txt_sGramaj, txt_sDepo, txt_sEk, txt_urunfile, txt_sKasa As TextBox
