@@ -487,7 +487,7 @@ namespace Renvaren.UIElements.Themes
 								break;
 							}
 							case "Gradient":
-							case "Renvaren.Drawing.Gradient":
+							case "Renvaren.Drawing.GradientColor":
 								value = ReadGradient();
 								break;
 							case "UIText":

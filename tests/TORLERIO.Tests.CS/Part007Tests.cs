@@ -1,0 +1,129 @@
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.IO;
+using System.Windows.Forms;
+using Renvaren.Drawing;
+using Renvaren.UIElements;
+using Renvaren.UIElements.Controls;
+using Renvaren.UIElements.Themes;
+
+namespace TORLERIO.Tests
+{
+	/// <summary>
+	/// 007: the element library's layout, themes, text box and data binding. The element controls
+	/// are created but never shown or disposed: disposing unhooks a user32 window procedure that
+	/// Mono does not have (issue 12).
+	/// </summary>
+	public class Part007Tests
+	{
+		static T Host<T>(T root, int width, int height) where T : UIPanel
+		{
+			UIElementPanelControl control = new UIElementPanelControl(root);
+			control.Size = new Size(width, height);
+			return root;
+		}
+
+		static UILabel Label(string text)
+		{
+			return new UILabel { Text = text, Layout = new ElementLayout(HAlignment.Stretch, VAlignment.Top, Thickness.Empty, new Size(0, 20)) };
+		}
+
+		[Fact]
+		public void AStackPanelPutsEachVisibleChildBelowTheOneBefore()
+		{
+			UIStackPanel panel = Host(new UIStackPanel(), 200, 300);
+			UILabel a = Label("A"), b = Label("B"), c = Label("C");
+			panel.Children.Add(a);
+			panel.Children.Add(b);
+			panel.Children.Add(c);
+			panel.ChildrenSpacing = new Size(0, 5);
+			Assert.Equal(0, a.Bounds.Top);
+			Assert.Equal(a.Bounds.Bottom + 5, b.Bounds.Top);
+			Assert.Equal(b.Bounds.Bottom + 5, c.Bounds.Top);
+			Assert.Equal(200, a.Width);
+			b.Visible = false;      // arranged again, a hidden child takes no room
+			panel.Rearrange();
+			Assert.Equal(a.Bounds.Bottom + 5, c.Bounds.Top);
+		}
+
+		[Fact]
+		public void ASavedThemeLoadsBackWithItsStyles()
+		{
+			string name = Path.Combine(Path.GetTempPath(), "tema007_" + System.Guid.NewGuid().ToString("N"));
+			UITheme theme = new UITheme();
+			UIStyle style = theme.GetStyle(new UIButton());
+			style.NormalBackground.Gradient = new GradientColor(Color.White, Color.Navy, FillDirection.Vertical);
+			style.NormalBackground.BorderColor = Color.DarkGray;
+			style.NormalBackground.BorderThickness = 2;
+			style.NormalText.ForeColor = Color.DarkRed;
+			style.Add("ArrowColor", Color.Orange);
+			style.AddBrushStyle("ProgressFill").Brush.BackColor = Color.Green;
+			theme.Save(name);
+
+			UITheme loaded = new UITheme(name);
+			File.Delete(name + ".xml");
+			UIStyle read = loaded.Styles[typeof(UIButton).FullName];
+			GradientColor g = read.NormalBackground.Gradient;
+			Assert.Equal(Color.White.ToArgb(), g.StartColor.ToArgb());
+			Assert.Equal(Color.Navy.ToArgb(), g.EndColor.ToArgb());
+			Assert.Equal(FillDirection.Vertical, g.FillDirection);
+			Assert.Equal(Color.DarkGray.ToArgb(), read.NormalBackground.BorderColor.ToArgb());
+			Assert.Equal(2, read.NormalBackground.BorderThickness);
+			Assert.Equal(Color.DarkRed.ToArgb(), read.NormalText.ForeColor.ToArgb());
+			Assert.Equal(Color.Orange.ToArgb(), ((Color)read.Get("ArrowColor")).ToArgb());
+			Assert.Equal(Color.Green.ToArgb(), ((UIBrushStyle)read.Get("ProgressFill")).Brush.BackColor.ToArgb());
+		}
+
+		[Fact]
+		public void AMultilineTextBoxWrapsItsWordsToItsWidth()
+		{
+			UIPanel panel = Host(new UIPanel(), 300, 300);
+			UITextBox box = new UITextBox { Multiline = true, WordWrap = false, Layout = new ElementLayout(HAlignment.Left, VAlignment.Top, Thickness.Empty, new Size(120, 200)) };
+			panel.Children.Add(box);
+			box.Text = "bir iki üç dört beş altı yedi sekiz dokuz on";
+			int lineHeight = box.DocumentSize.Height;
+			Assert.True(box.DocumentSize.Width > box.ContentRectangle.Width);
+			box.WordWrap = true;
+			Assert.True(box.DocumentSize.Height >= 3 * lineHeight);
+			Assert.True(box.DocumentSize.Width <= box.ContentRectangle.Width);
+			box.Text = "bir\r\niki";   // a line break starts a line of its own
+			Assert.Equal(2 * lineHeight, box.DocumentSize.Height);
+		}
+
+		class Kisi : INotifyPropertyChanged
+		{
+			string m_ad;
+			public event PropertyChangedEventHandler PropertyChanged;
+			public string Ad
+			{
+				get { return m_ad; }
+				set { m_ad = value; if (PropertyChanged != null) PropertyChanged(this, new PropertyChangedEventArgs("Ad")); }
+			}
+		}
+
+		[Fact]
+		public void ABoundElementTakesItsValueFromItsDataSource()
+		{
+			Kisi ali = new Kisi { Ad = "Ali" }, veli = new Kisi { Ad = "Veli" };
+			UILabel label = new UILabel { BindingContext = new BindingContext() };
+			label.DataBindings.Add("Text", "Ad");
+			label.DataContext = ali;
+			Assert.Equal("Ali", label.Text);
+			ali.Ad = "Ayşe";                      // the source changes: the element follows
+			Assert.Equal("Ayşe", label.Text);
+
+			List<Kisi> list = new List<Kisi> { ali, veli };
+			label.DataContext = list;             // a list: the current item's value
+			Assert.Equal("Ayşe", label.Text);
+			label.BindingContext[list].Position = 1;
+			Assert.Equal("Veli", label.Text);
+
+			UITextBox box = new UITextBox { BindingContext = new BindingContext() };
+			box.DataBindings.Add("Text", "Ad", DataSourceUpdateMode.OnPropertyChanged);
+			box.DataContext = veli;
+			box.Text = "Can";                     // the element changes: the source follows
+			Assert.Equal("Can", veli.Ad);
+		}
+	}
+}
