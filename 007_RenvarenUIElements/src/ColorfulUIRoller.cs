@@ -237,6 +237,11 @@ namespace Renvaren.UIElements.Themes
                     ApplyGlass24(bd, bmp.Width, bmp.Height, glassBd, glass.Width, glass.Height);
                     glass.UnlockBits(glassBd);
                 }
+                // GDI ignores the fourth byte of Format32bppRgb; libgdiplus (Mono) takes it as
+                // alpha when it stretches the bitmap, so it is made opaque.
+                uint* pAll = (uint*)(void*)bd.Scan0;
+                for (int i = bd.Stride / 4 * bmpHeight; i-- > 0; )
+                    pAll[i] |= 0xFF000000;
                 bmp.UnlockBits(bd);
             }
             return bmp;

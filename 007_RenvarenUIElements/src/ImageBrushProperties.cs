@@ -100,7 +100,7 @@ namespace Renvaren.UIElements
 				for (int j = 0, srcY = 0, dstY = r.Y; j < 3; srcY += sy[j], dstY += dy[j], j++)
 					for (int i = 0, srcX = 0, dstX = r.X; i < 3; srcX += sx[i], dstX += dx[i], i++)
 						if (sx[i] > 0 && sy[j] > 0 && dx[i] > 0 && dy[j] > 0)
-							g.DrawImage(image, new Rectangle(dstX, dstY, dx[i], dy[j]), srcX, srcY, sx[i], sy[j], GraphicsUnit.Pixel, ia);
+							Renvaren.Drawing.ImagePart.Draw(g, image, new Rectangle(dstX, dstY, dx[i], dy[j]), new Rectangle(srcX, srcY, sx[i], sy[j]), ia);
 			}
 			else if (layout == ImageLayout.Tile)
 			{
@@ -132,7 +132,7 @@ namespace Renvaren.UIElements
 					from.Offset((image.Width - from.Width) / 2, (image.Height - from.Height) / 2);
 					to = r;
 				}
-				g.DrawImage(image, to, from.X, from.Y, from.Width, from.Height, GraphicsUnit.Pixel, ia);
+				Renvaren.Drawing.ImagePart.Draw(g, image, to, from, ia);
 			}
 			if (ia != null) ia.Dispose();
 		}

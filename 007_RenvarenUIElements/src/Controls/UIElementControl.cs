@@ -118,7 +118,10 @@ namespace Renvaren.UIElements.Controls
         protected override void OnHandleCreated(EventArgs e)
         {
             base.OnHandleCreated(e);
-            HookNativeWndProc();
+            // Without user32 (Mono) Tab and the focus direction come from WinForms' own key and
+            // focus handling: ProcessDialogKey and Select below.
+            if (NativeMethods.IsWindows)
+                HookNativeWndProc();
         }
 
         protected override void OnHandleDestroyed(EventArgs e)
@@ -1059,6 +1062,30 @@ namespace Renvaren.UIElements.Controls
             if (Handle != IntPtr.Zero)
                 NativeMethods.SetWindowLong(Handle, NativeMethods.GWL.WNDPROC, _OldWndProc);
             _NativeWndProcHandle.Free();
+        }
+
+        /// <summary>
+        /// Where the window procedure is not hooked, Tab moves between the child elements here, as
+        /// NativeWndProc does on WM_KEYDOWN.
+        /// </summary>
+        protected override bool ProcessDialogKey(Keys keyData)
+        {
+            if (!_NativeWndProcHandle.IsAllocated && (keyData & ~Keys.Shift) == Keys.Tab && m_focusedElement != null && m_focusedElement.Parent != null)
+                if (m_focusedElement.Parent.SelectNextControl(m_focusedElement, (keyData & Keys.Shift) == 0, true, true, true, false))
+                    return true;
+            return base.ProcessDialogKey(keyData);
+        }
+
+        /// <summary>
+        /// Where the window procedure is not hooked, focus that arrives by Tab starts at the first
+        /// (Shift: last) element, as NativeWndProc does on WM_SETFOCUS. Mono always passes forward,
+        /// so the Shift key is read too.
+        /// </summary>
+        protected override void Select(bool directed, bool forward)
+        {
+            if (directed && !_NativeWndProcHandle.IsAllocated && m_elementCtrl is UIPanel)
+                m_focusedElement = ((UIPanel)m_elementCtrl).Children.GetNextByTabIndex(null, forward && (ModifierKeys & Keys.Shift) == 0, true, true);
+            base.Select(directed, forward);
         }
 
         private int NativeWndProc(IntPtr hWnd, NativeMethods.WM msg, int wParam, int lParam)

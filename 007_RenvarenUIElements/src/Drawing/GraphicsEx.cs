@@ -74,12 +74,12 @@ namespace Renvaren.Drawing
 
 		public static void DrawImageEx(this Graphics g, Image image, Rectangle dst, Rectangle src)
 		{
-			g.DrawImage(image, dst, src, GraphicsUnit.Pixel);
+			ImagePart.Draw(g, image, dst, src, null);
 		}
 
 		public static void DrawImageEx(this Graphics g, Image image, Rectangle dst, Rectangle src, ImageAttributes attributes)
 		{
-			g.DrawImage(image, dst, src.X, src.Y, src.Width, src.Height, GraphicsUnit.Pixel, attributes);
+			ImagePart.Draw(g, image, dst, src, attributes);
 		}
 
 		public static void DrawImageEx(this Graphics g, Image image, int x, int y)
@@ -89,12 +89,12 @@ namespace Renvaren.Drawing
 
 		public static void DrawImageEx(this Graphics g, Image image, Rectangle dst, int srcX, int srcY, int srcWidth, int srcHeight, ImageAttributes attributes)
 		{
-			g.DrawImage(image, dst, srcX, srcY, srcWidth, srcHeight, GraphicsUnit.Pixel, attributes);
+			ImagePart.Draw(g, image, dst, new Rectangle(srcX, srcY, srcWidth, srcHeight), attributes);
 		}
 
 		public static void DrawImageEx(this Graphics g, VirtualBitmap image, Rectangle dst, Rectangle src)
 		{
-			g.DrawImage(image.m_bitmap, dst, src, GraphicsUnit.Pixel);
+			ImagePart.Draw(g, image.m_bitmap, dst, src, null);
 		}
 
 		public static void DrawImageEx(this Graphics g, VirtualBitmap image, int x, int y)

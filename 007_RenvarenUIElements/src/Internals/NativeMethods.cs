@@ -208,6 +208,15 @@ namespace Renvaren.UIElements.Internals
 			}
 		}
 
+		// user32/coredll exist only on Windows; elsewhere (Mono on Linux) the managed replacements run
+		public static bool IsWindows
+		{
+			get
+			{
+				return Environment.OSVersion.Platform == PlatformID.Win32NT || UnderCE;
+			}
+		}
+
 		// returns info whether the shift key is pressed
 		public static bool ShiftState
 		{

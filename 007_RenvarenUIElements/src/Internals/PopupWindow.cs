@@ -27,6 +27,10 @@ namespace Renvaren.UIElements.Internals
 		private GCHandle	_WndProcHandle;
 		private IntPtr		_OldWndProc;
 
+		// without user32/coredll (Mono) the popup is this borderless top-level form
+		private Form		_Form;
+		private Form		_OwnerForm;
+
 		public PopupWindow(Control ctrl, Control ownerCtrl)
 		{
 			SetChildCtrl(ctrl, ownerCtrl);
@@ -50,11 +54,14 @@ namespace Renvaren.UIElements.Internals
 					_ChildCtrl.Dispose();
 				if (_hWnd != IntPtr.Zero)
 					NativeMethods.DestroyWindow(_hWnd);
+				if (_Form != null)
+					_Form.Dispose();
 				if (_WndProcHandle.IsAllocated)
 					_WndProcHandle.Free();
 			}
 			_ChildCtrl = null;
 			_hWnd = IntPtr.Zero;
+			_Form = null;
 		}
 
 		public IntPtr Handle
@@ -80,8 +87,11 @@ namespace Renvaren.UIElements.Internals
 			Control top = (ownerCtrl != null) ? ownerCtrl.TopLevelControl : null;
 			// Owner is the top-level window, so activating it is not treated as leaving the popup.
 			_hOwnerWnd = (top != null) ? top.Handle : IntPtr.Zero;
+			_OwnerForm = top as Form;
 			if (_hWnd != IntPtr.Zero)
 				NativeMethods.SetParent(_ChildCtrl.Handle, _hWnd);
+			else if (_Form != null)
+				_Form.Controls.Add(_ChildCtrl);
 		}
 
 		public Rectangle Bounds
@@ -103,6 +113,8 @@ namespace Renvaren.UIElements.Internals
 						
 						NativeMethods.SetWindowPos(_hWnd, NativeMethods.HWND_TOP, bounds.X, bounds.Y, bounds.Width, bounds.Height, flags);
 					}
+					else if (_Form != null)
+						_Form.Bounds = bounds;
 					_Bounds = bounds;
 				}
 			}
@@ -118,6 +130,8 @@ namespace Renvaren.UIElements.Internals
 					Point loc = (Point)value;
 					if (_hWnd != IntPtr.Zero)
 						NativeMethods.SetWindowPos(_hWnd, NativeMethods.HWND_TOP, loc.X, loc.Y, 0, 0, NativeMethods.SetWindowPosFlags.SWP_NOSIZE | NativeMethods.SetWindowPosFlags.SWP_NOZORDER);
+					else if (_Form != null)
+						_Form.Location = loc;
 					_Bounds.X = loc.X;
 					_Bounds.Y = loc.Y;
 				}
@@ -134,6 +148,8 @@ namespace Renvaren.UIElements.Internals
 					Size size = (Size)value;
 					if (_hWnd != IntPtr.Zero)
 						NativeMethods.SetWindowPos(_hWnd, NativeMethods.HWND_TOP, 0, 0, size.Width, size.Height, NativeMethods.SetWindowPosFlags.SWP_NOMOVE | NativeMethods.SetWindowPosFlags.SWP_NOZORDER);
+					else if (_Form != null)
+						_Form.Size = size;
 					_Bounds.Width = size.Width;
 					_Bounds.Height = size.Height;
 				}
@@ -157,6 +173,11 @@ namespace Renvaren.UIElements.Internals
 
         public void Show()
         {
+            if (!NativeMethods.IsWindows)
+            {
+                ShowForm();
+                return;
+            }
             if (_hWnd == IntPtr.Zero)
             {
                 // create overlapping window for control
@@ -200,6 +221,28 @@ namespace Renvaren.UIElements.Internals
             }
         }
 
+		/// <summary>
+		/// Shows the child in a borderless top-level form, owned by the owner's form so it stays
+		/// above it; deactivating the form deactivates the popup, as WM_ACTIVATE does.
+		/// </summary>
+		private void ShowForm()
+		{
+			if (_Form == null)
+			{
+				_Form = new Form();
+				_Form.FormBorderStyle = FormBorderStyle.None;
+				_Form.ShowInTaskbar = false;
+				_Form.StartPosition = FormStartPosition.Manual;
+				_Form.Controls.Add(_ChildCtrl);
+				_Form.Deactivate += delegate { if (Visible) Deactivate(); };
+			}
+			_Form.Bounds = _Bounds;
+			_ChildCtrl.Location = Point.Empty;
+			_Visible = true;
+			_ChildCtrl.Show();
+			_Form.Show(_OwnerForm);
+		}
+
 		public void Hide()
 		{
 			if (_Visible)
@@ -207,6 +250,8 @@ namespace Renvaren.UIElements.Internals
 				_Visible = false;
 				if (_hWnd != IntPtr.Zero)
 					NativeMethods.ShowWindow(_hWnd, NativeMethods.ShowWindowFlags.SW_HIDE);
+				if (_Form != null)
+					_Form.Hide();
 				if (_ChildCtrl != null)
 					_ChildCtrl.Hide();
 			}
@@ -214,7 +259,9 @@ namespace Renvaren.UIElements.Internals
 
 		public void Focus()
 		{
-			if (_ChildCtrl != null)
+			if (_ChildCtrl != null && _Form != null)
+				_ChildCtrl.Focus();
+			else if (_ChildCtrl != null)
 				NativeMethods.SetFocus(_ChildCtrl.Handle);
 		}
 
@@ -222,6 +269,8 @@ namespace Renvaren.UIElements.Internals
 		{
 			get
 			{
+				if (_Form != null)
+					return _Form.ContainsFocus;
 				IntPtr hFocus = NativeMethods.GetFocus();
 				if (hFocus == _hWnd)
 					return true;

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
+using Renvaren.Drawing;
 using Renvaren.UIElements.Controls;   																			
 
 namespace Renvaren.UIElements.Internals
@@ -10,6 +11,8 @@ namespace Renvaren.UIElements.Internals
 		public static bool ScrollDC(Graphics gx, int dx, int dy, Rectangle rect, Rectangle clip, out Rectangle updateRect)
 		{
 			updateRect = rect;
+			if (!NativeMethods.IsWindows)
+				return ScrollBackBuffer(gx, dx, dy, rect, clip, ref updateRect);
 			IntPtr hdc = IntPtr.Zero;
 			bool bOK = false;
 			try
@@ -27,6 +30,39 @@ namespace Renvaren.UIElements.Internals
 				}
 			}
 			return bOK;
+		}
+
+		/// <summary>
+		/// ScrollDC without user32 (Mono): the pixels of a back buffer move by (dx, dy) inside rect
+		/// and the strip they uncover is returned for repainting. A screen Graphics can't be read
+		/// back: then false, and the caller repaints the whole rectangle.
+		/// </summary>
+		private static bool ScrollBackBuffer(Graphics gx, int dx, int dy, Rectangle rect, Rectangle clip, ref Rectangle updateRect)
+		{
+			VirtualBitmap buffer = GraphicsEx.GetVirtualBackBufferImage(gx);
+			Rectangle area = Rectangle.Intersect(rect, clip);
+			Rectangle kept = area;
+			kept.Offset(-dx, -dy);
+			kept.Intersect(area);
+			if (buffer == null || (dx != 0 && dy != 0) || kept.IsEmpty)
+				return false;
+			using (VirtualBitmap copy = new VirtualBitmap(kept.Width, kept.Height))
+			{
+				gx.Flush();
+				copy.BlitFrom(gx, kept, 0, 0);
+				Region oldClip = gx.Clip;
+				System.Drawing.Drawing2D.CompositingMode mode = gx.CompositingMode;
+				gx.SetClip(area);
+				gx.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy;
+				gx.DrawImage(copy.m_bitmap, kept.X + dx, kept.Y + dy, kept.Width, kept.Height);
+				gx.CompositingMode = mode;
+				gx.Clip = oldClip;
+			}
+			updateRect = dx > 0 ? new Rectangle(area.X, area.Y, dx, area.Height)
+				: dx < 0 ? new Rectangle(area.Right + dx, area.Y, -dx, area.Height)
+				: dy > 0 ? new Rectangle(area.X, area.Y, area.Width, dy)
+				: new Rectangle(area.X, area.Bottom + dy, area.Width, -dy);
+			return true;
 		}
 
 		/// <summary>

@@ -98,10 +98,14 @@ namespace Renvaren.UIElements.Themes
 
         /// <summary>
         /// The name becomes a rooted file path with an .xml extension. For example, "Dark" becomes
-        /// "\Dark.xml". Override this to store themes somewhere else.
+        /// "\Dark.xml". Where "\" is no root (Mono on Linux) the name is taken as a path, relative
+        /// to the current directory or rooted: "Dark" becomes "Dark.xml" there. Override this to
+        /// store themes somewhere else.
         /// </summary>
         protected virtual string GetPath(string name)
         {
+            if (System.IO.Path.DirectorySeparatorChar != '\\')
+                return System.IO.Path.GetFullPath(name + ".xml");
             return @"\" + name + ".xml";
         }
 
