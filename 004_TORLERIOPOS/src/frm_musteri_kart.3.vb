@@ -44,6 +44,10 @@ Partial Public Class frm_musteri_kart
     End Sub
 
     Private Sub BarButtonItem1_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem1.ItemClick
+        ' A cell still being typed in reaches its row only when its editor is posted.
+        For Each gorunum In {GridView2, GridView7, GridView8, GridView9, GridView10}
+            gorunum.PostEditor()
+        Next
         kaydet_tumu()
     End Sub
 

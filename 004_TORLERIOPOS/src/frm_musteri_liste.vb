@@ -36,6 +36,7 @@ Partial Class frm_musteri_liste
         frm.firmano = firmano : frm.donemno = donemno : frm.connection = connection
         frm.kullanici = kullanici
         frm.nMusteriID = nMusteriID : frm.lKodu = lKodu
+        frm.MdiParent = Me.MdiParent
         If yetki_kontrol(kullanici, frm.Name, True, 0) Then frm.Show()
     End Sub
 
