@@ -31,7 +31,7 @@ namespace TORLERIO
             da.SelectCommand = cmd;
             cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT tbFirma.sKodu, tbFirma.sAciklama AS sFirmaAdi, tbFirmaHareketi.dteIslemTarihi, tbFirmaHareketi.sFisTipi, tbFirmaHareketi.lFisNo, tbFirmaHareketi.sAciklama, tbFirmaHareketi.lBorcTutar, tbFirmaHareketi.lAlacakTutar FROM tbFirmaHareketi INNER JOIN tbFirma ON tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID WHERE tbFirmaHareketi.dteIslemTarihi BETWEEN ? AND ? " + kosul + " ORDER BY tbFirma.sKodu, tbFirmaHareketi.dteIslemTarihi";
             cmd.Parameters.AddWithValue("@dteIslemTarihi1", Conversions.ToDate(txt_dteTarih1.EditValue));
-            cmd.Parameters.AddWithValue("@dteIslemTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue));
+            cmd.Parameters.AddWithValue("@dteIslemTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
             DataSet ds = new DataSet();
             da.Fill(ds, "TABLE1");
             conn.Close();

@@ -48,7 +48,6 @@ namespace TORLERIO
             this.sec_sFiyatTipi = new DevExpress.XtraEditors.Repository.RepositoryItemLookUpEdit();
             this.ContextMenu1 = new System.Windows.Forms.ContextMenu();
             this.MenuItem1 = new System.Windows.Forms.MenuItem();
-            this.MenuItem2 = new System.Windows.Forms.MenuItem();
             this.MenuItem4 = new System.Windows.Forms.MenuItem();
             this.MenuItem5 = new System.Windows.Forms.MenuItem();
             this.MenuItem6 = new System.Windows.Forms.MenuItem();
@@ -134,11 +133,9 @@ namespace TORLERIO
             //
             // ContextMenu1
             //
-            this.ContextMenu1.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] { this.MenuItem1, this.MenuItem2, this.MenuItem4, this.MenuItem5, this.MenuItem6, this.MenuItem7, this.MenuItem8, this.MenuItem9, this.MenuItem10, this.MenuItem11, this.MenuItem12, this.MenuItem16, this.MenuItem3 });
+            this.ContextMenu1.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] { this.MenuItem1, this.MenuItem4, this.MenuItem5, this.MenuItem6, this.MenuItem7, this.MenuItem8, this.MenuItem9, this.MenuItem10, this.MenuItem11, this.MenuItem12, this.MenuItem16, this.MenuItem3 });
             this.MenuItem1.Text = "Firma Kartı";
             this.MenuItem1.Click += (s, e) => analiz_Firma_karti();
-            this.MenuItem2.Text = "Yeni Firma";
-            this.MenuItem2.Click += (s, e) => tbFirma(0, true);
             this.MenuItem4.Text = "Seçili Kayıtları Sil";
             this.MenuItem4.Click += (s, e) => satir_sil();
             this.MenuItem5.Text = "Cari Hareketler Özet";
@@ -193,6 +190,6 @@ namespace TORLERIO
         private DevExpress.XtraGrid.Columns.GridColumn colsKodu, colsAciklama, colsHitap, colsIl, colsUlke, colsFiyatTipi, colnOzelIskontosu, colSINIF1, colSINIF2, colSINIF3, colSINIF4, colSINIF5;
         private DevExpress.XtraEditors.Repository.RepositoryItemLookUpEdit sec_sSinif1, sec_sSinif2, sec_sSinif3, sec_sSinif4, sec_sSinif5, sec_sHitap, sec_sIl, sec_sUlke, sec_sFiyatTipi;
         private System.Windows.Forms.ContextMenu ContextMenu1;
-        private System.Windows.Forms.MenuItem MenuItem1, MenuItem2, MenuItem3, MenuItem4, MenuItem5, MenuItem6, MenuItem7, MenuItem8, MenuItem9, MenuItem10, MenuItem11, MenuItem12, MenuItem16;
+        private System.Windows.Forms.MenuItem MenuItem1, MenuItem3, MenuItem4, MenuItem5, MenuItem6, MenuItem7, MenuItem8, MenuItem9, MenuItem10, MenuItem11, MenuItem12, MenuItem16;
     }
 }

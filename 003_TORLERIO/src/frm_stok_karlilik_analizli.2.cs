@@ -23,7 +23,7 @@ namespace TORLERIO
             da.SelectCommand = cmd;
             cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT K.sModel, K.sAciklama, K.lMiktar, K.lSatisTutari, K.lMaliyet, K.lSatisTutari - K.lMaliyet AS lKar, CASE WHEN K.lSatisTutari <> 0 THEN (K.lSatisTutari - K.lMaliyet) * 100 / K.lSatisTutari ELSE 0 END AS nKarYuzdesi FROM (SELECT tbStok.sModel, tbStok.sAciklama, SUM(D.lCikisMiktar1) AS lMiktar, SUM(D.lCikisTutar) AS lSatisTutari, SUM(D.lCikisMiktar1) * COALESCE((SELECT SUM(A.lGirisTutar) / NULLIF(SUM(A.lGirisMiktar1), 0) FROM tbStokFisiDetayi A WHERE A.nStokID = tbStok.nStokID), 0) AS lMaliyet FROM tbStokFisiDetayi D INNER JOIN tbStokFisiMaster M ON D.nStokFisiID = M.nStokFisiID INNER JOIN tbStok ON D.nStokID = tbStok.nStokID WHERE D.lCikisMiktar1 <> 0 AND M.dteFisTarihi BETWEEN ? AND ? GROUP BY tbStok.nStokID, tbStok.sModel, tbStok.sAciklama) K ORDER BY K.sModel";
             cmd.Parameters.AddWithValue("@dteFisTarihi1", Conversions.ToDate(txt_dteFisTarihi1.EditValue));
-            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteFisTarihi2.EditValue));
+            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteFisTarihi2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
             DataSet ds = new DataSet();
             da.Fill(ds, "TABLE1");
             conn.Close();

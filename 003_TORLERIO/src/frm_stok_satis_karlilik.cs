@@ -55,7 +55,7 @@ namespace TORLERIO
             string grup = islem == 2 ? "tbStok.sModel, tbStok.sAciklama" : "tbFirma.sKodu, tbFirma.sAciklama";
             listele(sorgu("SELECT " + grup + ", SUM(tbStokFisiDetayi.lCikisMiktar1) AS lMiktar, SUM(tbStokFisiDetayi.lCikisTutar) AS lSatisTutari, SUM(tbStokFisiDetayi.lCikisMiktar1 * " + maliyet + ") AS lMaliyet, SUM(tbStokFisiDetayi.lCikisTutar - tbStokFisiDetayi.lCikisMiktar1 * " + maliyet + ") AS lKar FROM tbStokFisiDetayi INNER JOIN tbStokFisiMaster ON tbStokFisiDetayi.nStokFisiID = tbStokFisiMaster.nStokFisiID INNER JOIN tbStok ON tbStokFisiDetayi.nStokID = tbStok.nStokID INNER JOIN tbFirma ON tbStokFisiMaster.nFirmaID = tbFirma.nFirmaID WHERE tbStokFisiDetayi.lCikisMiktar1 <> 0 AND tbStokFisiMaster.dteFisTarihi BETWEEN ? AND ? AND tbFirma.sAciklama LIKE ? AND tbStok.sAciklama LIKE ? "
                 + kriter_musteriID + (kriter_fistipi != "" ? " AND tbStokFisiMaster.sFisTipi IN (" + kriter_fistipi + ") " : "") + " GROUP BY " + grup + " ORDER BY " + grup,
-                Conversions.ToDate(DateEdit1.EditValue), Conversions.ToDate(DateEdit2.EditValue), "%" + txt_ara.Text + "%", "%" + txt_ara_stok.Text + "%"));
+                Conversions.ToDate(DateEdit1.EditValue), Conversions.ToDate(DateEdit2.EditValue).Date.AddDays(1).AddMilliseconds(-1), "%" + txt_ara.Text + "%", "%" + txt_ara_stok.Text + "%"));
         }
     }
 }

@@ -34,7 +34,7 @@ namespace TORLERIO
             da.SelectCommand = cmd;
             cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT A.sKodu, COALESCE(H.sAciklama, '') AS sAciklama, A.lBorc, A.lAlacak, CASE WHEN A.lBorc > A.lAlacak THEN A.lBorc - A.lAlacak ELSE 0 END AS lBorcBakiye, CASE WHEN A.lAlacak > A.lBorc THEN A.lAlacak - A.lBorc ELSE 0 END AS lAlacakBakiye FROM (SELECT " + kod + " AS sKodu, SUM(F.lBorcTutar) AS lBorc, SUM(F.lAlacakTutar) AS lAlacak FROM tbMuhasebeFisi F INNER JOIN tbHesapPlani P ON F.nHesapID = P.nHesapID WHERE F.dteFisTarihi BETWEEN ? AND ? AND P.sKodu BETWEEN ? AND ? GROUP BY " + kod + ") A LEFT OUTER JOIN tbHesapPlani H ON H.sKodu = A.sKodu ORDER BY A.sKodu";
             cmd.Parameters.AddWithValue("@dteFisTarihi1", Conversions.ToDate(txt_dteTarih1.EditValue));
-            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue));
+            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
             cmd.Parameters.AddWithValue("@sKodu1", txt_sHesapKodu1.Text);
             cmd.Parameters.AddWithValue("@sKodu2", txt_sHesapKodu2.Text);
             DataSet ds = new DataSet();
