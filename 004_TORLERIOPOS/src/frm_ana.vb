@@ -15,13 +15,22 @@ Public Class frm_ana
     Friend WithEvents mnuMusteriListe As New ToolStripMenuItem("Müşteri Listesi")
     Friend WithEvents mnuMusteriKart As New ToolStripMenuItem("Yeni Müşteri")
     Friend WithEvents mnuTbSinif As New ToolStripMenuItem("Sınıf Tanımları")
+    Friend WithEvents mnuMuhasebe As New ToolStripMenuItem("Muhasebe")
+    Friend WithEvents mnuFirmaListe As New ToolStripMenuItem("Firma Listesi")
+    Friend WithEvents mnuCariHareketler As New ToolStripMenuItem("Cari Hareketler (Detaylı)")
+    Friend WithEvents mnuFaturaKalemleriSilinen As New ToolStripMenuItem("Silinen Fatura Kalemleri")
+    Friend WithEvents mnuStokKarlilik As New ToolStripMenuItem("Stok Karlılık Analizi")
+    Friend WithEvents mnuMizan As New ToolStripMenuItem("Mizan")
+    Friend WithEvents mnuMuhasebeEntegreToplu As New ToolStripMenuItem("Toplu Muhasebe Entegrasyonu")
+    Friend WithEvents mnuStokMuhasebeEntegrasyon As New ToolStripMenuItem("Stok Muhasebe Entegrasyonu")
     Friend WithEvents mnuAraclar As New ToolStripMenuItem("Araçlar")
     Friend WithEvents mnuYazarKasa As New ToolStripMenuItem("Yazar Kasa Entegrasyonu")
     Friend WithEvents mnuSistemBilgisi As New ToolStripMenuItem("Sistem Bilgisi")
     Friend WithEvents mnuRegister As New ToolStripMenuItem("Bileşen Kaydet...")
 
     Public Sub New()
-        MenuStrip1.Items.AddRange(New ToolStripItem() {mnuStok, mnuMusteri, mnuAraclar})
+        MenuStrip1.Items.AddRange(New ToolStripItem() {mnuStok, mnuMusteri, mnuMuhasebe, mnuAraclar})
+        mnuMuhasebe.DropDownItems.AddRange(New ToolStripItem() {mnuFirmaListe, mnuCariHareketler, mnuFaturaKalemleriSilinen, mnuStokKarlilik, mnuMizan, mnuMuhasebeEntegreToplu, mnuStokMuhasebeEntegrasyon})
         mnuStok.DropDownItems.AddRange(New ToolStripItem() {mnuStokListeFiyat, mnuStok_Zeka, mnuStokKartKisa})
         mnuMusteri.DropDownItems.AddRange(New ToolStripItem() {mnuMusteriListe, mnuMusteriKart, mnuTbSinif})
         mnuAraclar.DropDownItems.AddRange(New ToolStripItem() {mnuYazarKasa, mnuSistemBilgisi, mnuRegister})
@@ -42,7 +51,11 @@ Public Class frm_ana
         KeyCode.sDepo = My.Settings.sDepo
     End Sub
 
+    ''' <summary>
+    ''' Opens the screen inside the main window if the user may open it.
+    ''' </summary>
     Private Sub ac(ByVal frm As Form)
+        If Not yetki_kontrol(kullanici, frm.Name, True, 0) Then Return
         frm.MdiParent = Me
         frm.Show()
     End Sub
@@ -88,6 +101,28 @@ Public Class frm_ana
         frm.firmano = firmano : frm.donemno = donemno : frm.connection = connection
         frm.kullanici = kullanici
         frm.Table = "tbSSinif5"
+        ac(frm)
+    End Sub
+
+    Private Sub mnuMuhasebe_Click(sender As Object, e As EventArgs) Handles mnuFirmaListe.Click, mnuCariHareketler.Click, mnuFaturaKalemleriSilinen.Click, mnuStokKarlilik.Click, mnuMizan.Click, mnuMuhasebeEntegreToplu.Click, mnuStokMuhasebeEntegrasyon.Click
+        Dim frm As Object
+        If sender Is mnuFirmaListe Then
+            frm = New TORLERIO.frm_firma_liste_yeni
+        ElseIf sender Is mnuCariHareketler Then
+            frm = New TORLERIO.frm_cari_hareketler_detayli
+        ElseIf sender Is mnuFaturaKalemleriSilinen Then
+            frm = New TORLERIO.frm_fatura_kalemleri_silinen
+        ElseIf sender Is mnuStokKarlilik Then
+            frm = New TORLERIO.frm_stok_karlilik_analizli
+        ElseIf sender Is mnuMizan Then
+            frm = New TORLERIO.frm_tbMizan
+        ElseIf sender Is mnuMuhasebeEntegreToplu Then
+            frm = New TORLERIO.frm_tbMuhasebe_Entegre_Toplu
+        Else
+            frm = New TORLERIO.frm_tbStokMuhasebeEntegrasyon
+        End If
+        frm.firmano = firmano : frm.donemno = donemno : frm.connection = connection
+        frm.kullanici = kullanici
         ac(frm)
     End Sub
 
