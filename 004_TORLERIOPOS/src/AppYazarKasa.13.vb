@@ -194,7 +194,7 @@ Partial Public Class AppYazarKasa
         "ISNULL(lKrediLimiti, 0) AS lKrediLimiti, " & _
         "ISNULL((SELECT SUM(lBorcTutar - lAlacakTutar) FROM tbFirmaHareketi WHERE tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID), 0) AS lBakiye, " & _
         "ISNULL((SELECT MIN(sIletisimAdresi) FROM tbFirmaIletisimi WHERE tbFirmaIletisimi.nFirmaID = tbFirma.nFirmaID AND sIletisimAraci LIKE ?), '') AS sEvTelefonu, " & _
-        "ISNULL(sOzelNot, '') AS sAciklama1, dteKayitTarihi FROM tbFirma ORDER BY sKodu"
+        "ISNULL(sOzelNot, '') AS sAciklama1, ISNULL(dteKayitTarihi, '19000101') AS dteKayitTarihi FROM tbFirma ORDER BY sKodu"
 
     Function intercariler() As DataSet
         Return sorgu_ds(sCariSorgu, "%Tel%")

@@ -26,16 +26,29 @@ Public Class Part004DeviceTests
         AppYazarKasa.connection = sBaglanti
         KeyCode.connection = sBaglanti
         XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
-        calistir("TRUNCATE tbStok, tbStokBarkodu, tbStokFiyati, tbFirma, tbFirmaHareketi, tbFirmaIletisimi, BTBLINTERPOSIDX, BTBLINTERPOSSATIS")
+        temizle()
         ' A weighed item with a 5-digit code, one with an EAN-13 over 1000 and one with an EAN-8.
-        stok(1001, "ELMA", "Elma Starking", "KG", "8", "12345", 12.5D)
-        stok(1002, "CAY", "Çay Rize", "ADET", "18", "8690000000028", 1234.5D)
-        stok(1003, "SU", "Su", "ADET", "8", "86900010", 2D)
+        stok(9001001, "T004K1", "Elma Starking", "KG", "8", "40041", 12.5D)
+        stok(9001002, "T004K2", "Çay Rize", "ADET", "18", "8699004000017", 1234.5D)
+        stok(9001003, "T004K3", "Su", "ADET", "8", "86904008", 2D)
+        calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (9001002, '2', 1300)")
         ekran.Show()
+    End Sub
+
+    ' The tests' own rows: stock codes T004K..., stock ids 9001001..., firms 900007 and 900012.
+    Private Shared Sub temizle()
+        For Each sTablo In New String() {"tbStokBarkodu", "tbStokFiyati", "tbStok"}
+            calistir("DELETE FROM " & sTablo & " WHERE nStokID BETWEEN 9001001 AND 9001003")
+        Next
+        For Each sTablo In New String() {"tbFirmaHareketi", "tbFirmaIletisimi", "tbFirma"}
+            calistir("DELETE FROM " & sTablo & " WHERE nFirmaID IN (900007, 900012)")
+        Next
+        calistir("TRUNCATE BTBLINTERPOSSATIS")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ekran.Close()
+        temizle()
         XtraMessageBox.TestAnswer = Nothing
         If Directory.Exists(sKok) Then Directory.Delete(sKok, True)
     End Sub
@@ -52,7 +65,6 @@ Public Class Part004DeviceTests
     End Sub
 
     Private Shared Sub stok(ByVal nStokID As Integer, ByVal sKodu As String, ByVal sAciklama As String, ByVal sBirim As String, ByVal sKdv As String, ByVal sBarkod As String, ByVal lFiyat As Decimal)
-        If nStokID = 1002 Then calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (1002, '2', 1300)")
         calistir("INSERT INTO tbStok (nStokID, sKodu, sAciklama, nStokTipi, sBirimCinsi1, sKdvTipi, sAlisKdvTipi) VALUES (?, ?, ?, 0, ?, ?, ?)", nStokID, sKodu, sAciklama, sBirim, sKdv, sKdv)
         calistir("INSERT INTO tbStokBarkodu (nStokID, sBarkod, nKisim) VALUES (?, ?, 0)", nStokID, sBarkod)
         calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (?, '1', ?)", nStokID, lFiyat)
@@ -66,6 +78,7 @@ Public Class Part004DeviceTests
         ekran.txt_sFiyatTipi.Text = "1"
         ekran.txt_sGramaj.Text = "27"
         ekran.txt_sDepo.Text = "D1"
+        If ekran.txt_ara.Text = "" Then ekran.txt_ara.Text = "T004K"
         ekran.btn_Calistir.PerformClick()
         Assert.Equal("İşlem Tamamlandı", ekran.lbl_durum.Text)
     End Sub
@@ -78,12 +91,12 @@ Public Class Part004DeviceTests
     Public Sub INTER_WritesProductAndIndexFilesOnTheRegister()
         calistir_ekran("INTER", "\KASA")
         Assert.Equal(New String() {
-            "10010012712345             ELMA STARKING       00000125008KG  E",
-            "10010028690000000028       CAY RIZE            00012345018ADETH",
-            "100100386900010            SU                  00000020008ADETH"}, oku("C/KASA/posgenel/URUN.DAT"))
-        Assert.Equal(New String() {"2712345             000001", "8690000000028       000002", "86900010            000003"}, oku("C/KASA/posgenel/BARKOD.IDX"))
+            "1001001" & "2740041".PadRight(20) & "ELMA STARKING".PadRight(20) & "000001250" & "08" & "KG  " & "E",
+            "1001002" & "8699004000017".PadRight(20) & "CAY RIZE".PadRight(20) & "000123450" & "18" & "ADET" & "H",
+            "1001003" & "86904008".PadRight(20) & "SU".PadRight(20) & "000000200" & "08" & "ADET" & "H"}, oku("C/KASA/posgenel/URUN.DAT"))
+        Assert.Equal(New String() {"2740041".PadRight(20) & "000001", "86904008".PadRight(20) & "000003", "8699004000017".PadRight(20) & "000002"}, oku("C/KASA/posgenel/BARKOD.IDX"))
         Assert.Equal(New String() {"001001000001", "001002000002", "001003000003"}, oku("C/KASA/posgenel/PLUNO.IDX"))
-        Assert.Equal("2712345,08,0000001250", oku("C/KASA/posgenel/TOPTAN.DAT")(0))
+        Assert.Equal("2740041,08,0000001250", oku("C/KASA/posgenel/TOPTAN.DAT")(0))
         calistir_ekran("INTER Değişen Stoklar", "\KASA")
         Assert.Equal(oku("C/KASA/posgenel/URUN.DAT"), oku("C/KASA/posgenel/TEKURUN.DAT"))
         Assert.Equal(3, oku("C/KASA/posgenel/BARKOD.IDX").Length)
@@ -97,30 +110,30 @@ Public Class Part004DeviceTests
         Dim urun = oku("C/KASA/WNPOS/urun.TXT")
         Assert.Equal(3, urun.Length)
         Assert.All(urun, Sub(s) Assert.Equal(417, s.Length))
-        Assert.StartsWith("1002                          CAY RIZE                                ADETADET", urun(1))
+        Assert.StartsWith("001002".PadRight(30) & "CAY RIZE".PadRight(40) & "ADETADET", urun(1))
         Assert.Equal("      123450", urun(1).Substring(162, 12))
-        Assert.Equal(New String() {"1001                          2712345                       ", "1002                          8690000000028                 ", "1003                          86900010                      "}, oku("C/KASA/WNPOS/muadil.TXT"))
-        Assert.Equal("1001                          000001", oku("C/KASA/WNPOS/PLUNO.IDX")(0))
+        Assert.Equal(New String() {"001001".PadRight(30) & "2740041".PadRight(30), "001003".PadRight(30) & "86904008".PadRight(30), "001002".PadRight(30) & "8699004000017".PadRight(30)}, oku("C/KASA/WNPOS/muadil.TXT"))
+        Assert.Equal("001001".PadRight(30) & "000001", oku("C/KASA/WNPOS/PLUNO.IDX")(0))
     End Sub
 
     <Fact>
     Public Sub ESCORT_WritesOneLinePerBarcodeAndItsIndexes()
         calistir_ekran("ESCORT", "\KASA", "\\tsclient\D")
-        Assert.Equal("10010028690000000028       CAY RIZE            00012345018ADETH000000", oku("tsclient/D/KASA/posgenel/DATA/URUN.DAT")(1))
-        Assert.Equal("8690000000028       000002", oku("tsclient/D/KASA/posgenel/DATA/BARKOD.IDX")(1))
+        Assert.Equal("1001002" & "8699004000017".PadRight(20) & "CAY RIZE".PadRight(20) & "000123450" & "18" & "ADET" & "H" & "000000", oku("tsclient/D/KASA/posgenel/DATA/URUN.DAT")(1))
+        Assert.Equal("86904008".PadRight(20) & "000003", oku("tsclient/D/KASA/posgenel/DATA/BARKOD.IDX")(1))
         Assert.Equal(3, oku("tsclient/D/KASA/posgenel/DATA/PLUNO.IDX").Length)
     End Sub
 
     <Theory>
-    <InlineData("CAS LP1", "1   " & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "1250    " & vbTab & "0  " & vbTab & "0   " & vbTab & "012345" & vbTab & "27" & vbTab & "0  " & vbTab)>
-    <InlineData("Dibal", "0001" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "0  " & vbTab & "0   " & vbTab & "012345" & vbTab & "27" & vbTab & "0  " & vbTab)>
-    <InlineData("CAS LP-15R", "   1ELMA STARKING                                           00012500  0   0123450 000")>
-    <InlineData("Olivetti LP-15", "   1" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "  0" & vbTab & "   0" & vbTab & "012345" & vbTab & "00" & vbTab & "  0" & vbTab)>
-    <InlineData("Ishida", "2712345000000  ELMA STARKING           00001250")>
-    <InlineData("Toledo", "2712345000000  ELMA STARKING           00001250 12345")>
-    <InlineData("Bizerba", "2712345000000  ELMA STARKING           00001250")>
-    <InlineData("Avery Berkel", "1001     :2712345        :ELMA STARKING                                     :       12,50")>
-    <InlineData("DIGI SM-80", "WHFA00001" & vbTab & "B1250" & vbTab & "C17" & vbTab & "E5" & vbTab & "F27123450000001" & vbTab & "G997" & vbTab & "H000" & vbTab & "K000" & vbTab & "Q7400" & vbTab)>
+    <InlineData("CAS LP1", "1   " & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "1250    " & vbTab & "0  " & vbTab & "0   " & vbTab & "040041" & vbTab & "27" & vbTab & "0  " & vbTab)>
+    <InlineData("Dibal", "0001" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "0  " & vbTab & "0   " & vbTab & "040041" & vbTab & "27" & vbTab & "0  " & vbTab)>
+    <InlineData("CAS LP-15R", "   1ELMA STARKING                                           00012500  0   0400410 000")>
+    <InlineData("Olivetti LP-15", "   1" & vbTab & "ELMA STARKING               " & vbTab & "ELMA STARKING               " & vbTab & "00001250" & vbTab & "  0" & vbTab & "   0" & vbTab & "040041" & vbTab & "00" & vbTab & "  0" & vbTab)>
+    <InlineData("Ishida", "2740041000000  ELMA STARKING           00001250")>
+    <InlineData("Toledo", "2740041000000  ELMA STARKING           00001250 40041")>
+    <InlineData("Bizerba", "2740041000000  ELMA STARKING           00001250")>
+    <InlineData("Avery Berkel", "9001001  :2740041        :ELMA STARKING                                     :       12,50")>
+    <InlineData("DIGI SM-80", "WHFA00001" & vbTab & "B1250" & vbTab & "C17" & vbTab & "E5" & vbTab & "F27400410000001" & vbTab & "G997" & vbTab & "H000" & vbTab & "K000" & vbTab & "Q7400" & vbTab)>
     Public Sub Scales_WriteTheWeighedItemInTheirLayout(ByVal sCihaz As String, ByVal sSatir As String)
         calistir_ekran(sCihaz, "\terazi\plu.txt")
         Dim satirlar = oku("C/terazi/plu.txt")
@@ -131,39 +144,41 @@ Public Class Part004DeviceTests
         End If
     End Sub
 
+    ' The firm exports list every firm by code; the tests' firms 0004C1/0004C2 are found in it by code.
     <Fact>
     Public Sub INTERCustomers_SkipAccountsAtTheirCreditLimitAndIndexTheRest()
-        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, sVergiDairesi, sVergiNo, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (7, 'C001', 'Ali Veli Ltd', 'Atatürk Cad. 5', 'Kadıköy', '1234567890', 5, 0, 30)")
-        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (12, 'C002', 'Ayşe Kaya', 'İnönü Sok. 3', 0, 100, 0)")
-        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (12, 150, 0)")
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, sVergiDairesi, sVergiNo, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (900007, '0004C1', 'Ali Veli Ltd', 'Atatürk Cad. 5', 'Kadıköy', '1234567890', 5, 0, 30)")
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun) VALUES (900012, '0004C2', 'Ayşe Kaya', 'İnönü Sok. 3', 0, 100, 0)")
+        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (900012, 150, 0)")
         calistir_ekran("INTER Cariler", "\KASA")
-        Dim cari = oku("C/KASA/posgenel/CARI.DAT")
-        Assert.Equal(1, cari.Length)
-        Assert.Equal("1000007C001                Ali Veli Ltd        Ataturk Cad. 5" & Space(46) & "Kadikoy        1234567890     0530C" & Space(19), cari(0))
-        Assert.Equal(New String() {"C001                000001"}, oku("C/KASA/posgenel/CARIKOD.IDX"))
-        Assert.Equal(New String() {"000007000001"}, oku("C/KASA/posgenel/CARINO.IDX"))
+        Dim cari = oku("C/KASA/posgenel/CARI.DAT").ToList()
+        Dim nSatir = cari.FindIndex(Function(x) x.Contains("0004C1")) + 1
+        Assert.Equal("1900007" & "0004C1".PadRight(20) & "Ali Veli Ltd".PadRight(20) & "Ataturk Cad. 5".PadRight(60) & "Kadikoy".PadRight(15) & "1234567890".PadRight(15) & "0530" & "C".PadRight(20), cari(nSatir - 1))
+        Assert.DoesNotContain(cari, Function(x) x.Contains("0004C2"))
+        Assert.Contains("0004C1".PadRight(20) & nSatir.ToString("000000"), oku("C/KASA/posgenel/CARIKOD.IDX"))
+        Assert.Contains("900007" & nSatir.ToString("000000"), oku("C/KASA/posgenel/CARINO.IDX"))
     End Sub
 
     <Fact>
     Public Sub OtherCustomerExports_WriteTheirFilesAndSambaPosRows()
-        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun, dteKayitTarihi) VALUES (7, 'C001', 'Ali Veli Ltd', 'Atatürk Cad. 5', 5, 0, 30, '2026-12-01')")
-        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (7, 1500, 250.5)")
-        calistir("INSERT INTO tbFirmaIletisimi (nFirmaID, sIletisimAraci, sIletisimAdresi) VALUES (7, 'Telefon', '2165550000')")
+        calistir("INSERT INTO tbFirma (nFirmaID, sKodu, sAciklama, sAdres1, nOzelIskontosu, lKrediLimiti, nVadeGun, dteKayitTarihi) VALUES (900007, '0004C1', 'Ali Veli Ltd', 'Atatürk Cad. 5', 5, 0, 30, '2026-12-01')")
+        calistir("INSERT INTO tbFirmaHareketi (nFirmaID, lBorcTutar, lAlacakTutar) VALUES (900007, 1500, 250.5)")
+        calistir("INSERT INTO tbFirmaIletisimi (nFirmaID, sIletisimAraci, sIletisimAdresi) VALUES (900007, 'Telefon', '2165550000')")
         calistir_ekran("INTER Cariler 2", "\KASA")
-        Assert.Equal(161, oku("C/KASA/posgenel/CARI.DAT")(0).Length)
+        Assert.All(oku("C/KASA/posgenel/CARI.DAT"), Sub(x) Assert.Equal(161, x.Length))
         calistir_ekran("WINCOR Cariler", "\KASA")
-        Dim wincor = oku("C/KASA/WNPOS/cari.txt")(0)
+        Dim wincor = oku("C/KASA/WNPOS/cari.txt").Single(Function(x) x.StartsWith("A900007 "))
         Assert.Equal(400, wincor.Length)
-        Assert.StartsWith("A7                   Ali Veli Ltd", wincor)
+        Assert.StartsWith("A" & "900007".PadRight(20) & "Ali Veli Ltd", wincor)
         calistir_ekran("Business Mobile Cariler", "\bm\cariler.csv")
-        Assert.Equal("C001                ,Ali Veli Ltd" & Space(48) & ",   1249.50", oku("C/bm/cariler.csv")(0))
+        Assert.Contains("0004C1".PadRight(20) & "," & "Ali Veli Ltd".PadRight(60) & ",   1249.50", oku("C/bm/cariler.csv"))
         Using baglanti As New SqlServer.OleDbConnection("Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=SambaData2;User ID=sa;Password=torlerio")
             baglanti.Open()
-            Dim sil As New SqlServer.OleDbCommand("DELETE FROM Customers WHERE Id = 7", baglanti)
+            Dim sil As New SqlServer.OleDbCommand("DELETE FROM Customers WHERE Id = 900007", baglanti)
             sil.ExecuteNonQuery()
             calistir_ekran("SambaPos Müşteriler", "Data Source=localhost")
-            Assert.Equal("2165550000", New SqlServer.OleDbCommand("SELECT PhoneNumber FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
-            Assert.Equal("Atatürk Cad. 5", New SqlServer.OleDbCommand("SELECT Address FROM Customers WHERE Id = 7", baglanti).ExecuteScalar())
+            Assert.Equal("2165550000", New SqlServer.OleDbCommand("SELECT PhoneNumber FROM Customers WHERE Id = 900007", baglanti).ExecuteScalar())
+            Assert.Equal("Atatürk Cad. 5", New SqlServer.OleDbCommand("SELECT Address FROM Customers WHERE Id = 900007", baglanti).ExecuteScalar())
         End Using
     End Sub
 
@@ -222,15 +237,15 @@ Public Class Part004DeviceTests
         oku_ekran("Siemens Satış Oku", "C:\satis\siemens.txt", New String() {
             satir(140, 0, "00001", 5, "202612150905", 17, "000077", 35, "001002", 51, "000000002", 60, "000000002500", 72, "00000", 135, "001", 139, "1")})
         oku_ekran("NCR Satış Oku", "C:\satis\ncr.txt", New String() {
-            satir(78, 5, "001", 9, "261215", 16, "1005", 23, "0088", 32, "S", 43, "86900010", 59, "+", 60, "00010000", 69, "000000200"),
-            satir(78, 5, "001", 9, "261215", 16, "1006", 23, "0088", 32, "S", 43, "8690000000028", 59, "+", 60, "00020010", 69, "000002500")})
+            satir(78, 5, "001", 9, "261215", 16, "1005", 23, "0088", 32, "S", 43, "86904008", 59, "+", 60, "00010000", 69, "000000200"),
+            satir(78, 5, "001", 9, "261215", 16, "1006", 23, "0088", 32, "S", 43, "8699004000017", 59, "+", 60, "00020010", 69, "000002500")})
         Assert.Equal(New String() {"3|1002|25.00|0.00|0.00|", "9|0|0.00|25.00|25.00|", "11|0|0.00|0.00|25.00|",
                                    "3|1003|2.00|0.00|0.00|", "3|1002|25.00|0.00|0.00|", "9|0|0.00|27.00|27.00|", "11|0|0.00|0.00|27.00|"}, satislar())
     End Sub
 
     <Fact>
     Public Sub SHARPAndHUGINEndOfDay_ReadTheEanFiles()
-        Dim sEan = satir(82, 0, "08690000000028", 15, "01", 44, "CAY RIZE", 62, "00000025", 70, "00", 72, "00012", 77, "500")
+        Dim sEan = satir(82, 0, "08699004000017", 15, "01", 44, "CAY RIZE", 62, "00000025", 70, "00", 72, "00012", 77, "500")
         File.WriteAllLines(AppYazarKasa.yol("C:\persis\EanSatis3.txt"), New String() {sEan})
         File.WriteAllLines(AppYazarKasa.yol("C:\HuginAlpha\EanSatis.txt"), New String() {sEan})
         oku_ekran("SHARP Gün Sonu", "", Nothing, "3")
@@ -275,11 +290,11 @@ Public Class Part004DeviceTests
 
     <Fact>
     Public Sub ZebraLabels_WriteTheLabelFileAndThePrintBatch()
-        ekran.txt_ara.Text = "CAY"
+        ekran.txt_ara.Text = "T004K2"
         ekran.txt_miktar.Text = "3"
         ekran.txt_port.Text = "LPT1"
         calistir_ekran("Zebra Ürün Etiketi", "")
-        Assert.Equal(New String() {"^XA", "^FO20,60^A0N,30,30^FDCAY RIZE^FS", "^FO20,100^BEN,70,Y,N^FD8690000000028^FS", "^FO20,210^A0N,40,40^FD1.234,50 TL^FS", "^PQ3", "^XZ"},
+        Assert.Equal(New String() {"^XA", "^FO20,60^A0N,30,30^FDCAY RIZE^FS", "^FO20,100^BEN,70,Y,N^FD8699004000017^FS", "^FO20,210^A0N,40,40^FD1.234,50 TL^FS", "^PQ3", "^XZ"},
                      File.ReadAllLines(AppYazarKasa.yol("c:\Formlar\database\etiket.prn")))
         Assert.Contains("copy c:\Formlar\database\etiket.prn LPT1", File.ReadAllText(AppYazarKasa.yol("c:\Formlar\database\zebra.bat")))
         ' The batch ran: the labels went to the port, a file on this machine.
