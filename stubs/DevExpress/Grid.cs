@@ -317,7 +317,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         readonly HashSet<object> selected = new HashSet<object>();
         int focused = GridControl.InvalidRowHandle;
         int sortSeq;
-        bool syncing;
+        bool syncing, bindPending;
         Dictionary<string, string> pendingLayout;
         readonly Dictionary<string, Dictionary<string, string>> lookupTexts = new Dictionary<string, Dictionary<string, string>>();
 
@@ -357,6 +357,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                 selected.Clear();
                 foreach (DataGridViewRow r in grid.SelectedRows) { var o = RowObject(r.Index); if (o != null) selected.Add(o); }
             };
+            grid.VisibleChanged += (s, e) => { if (grid.Visible && bindPending) Bind(); };
             grid.DoubleClick += (s, e) => DoubleClick?.Invoke(this, e);
             grid.Click += (s, e) => Click?.Invoke(this, e);
             grid.KeyDown += (s, e) => KeyDown?.Invoke(this, e);
@@ -591,30 +592,41 @@ namespace DevExpress.XtraGrid.Views.Grid
             Bind();
         }
 
+        /// <summary>Value-to-text tables of the lookup columns.</summary>
+        void BuildLookups()
+        {
+            lookupTexts.Clear();
+            foreach (var c in Columns)
+            {
+                var look = c.ColumnEdit as DevExpress.XtraEditors.Repository.RepositoryItemLookUpEditBase;
+                var il = look == null || look.DataSource == null ? null : ListBindingHelper.GetList(look.DataSource, "") as IList;
+                if (il == null) continue;
+                var props = ListBindingHelper.GetListItemProperties(il);
+                var vp = props.Find(look.ValueMember, true);
+                var dp = props.Find(string.IsNullOrEmpty(look.DisplayMember) ? look.ValueMember : look.DisplayMember, true);
+                var map = new Dictionary<string, string>();
+                if (vp != null && dp != null)
+                    foreach (var it in il) map[Convert.ToString(vp.GetValue(it), CultureInfo.InvariantCulture)] = Convert.ToString(dp.GetValue(it));
+                lookupTexts[c.FieldName] = map;
+            }
+        }
+
+        /// <summary>Builds the DataGridView's columns and binds it; while the grid is hidden this waits until it is shown.</summary>
         void Bind()
         {
+            BuildLookups();
+            bindPending = !grid.Visible;
             syncing = true;
             try
             {
                 grid.DataSource = null;
                 grid.Columns.Clear();
-                lookupTexts.Clear();
-                foreach (var c in Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex))
+                foreach (var c in bindPending ? Enumerable.Empty<GridColumn>() : Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex))
                 {
                     Type t = view != null && view.Table.Columns.Contains(c.FieldName) ? view.Table.Columns[c.FieldName].DataType : typeof(object);
                     DataGridViewColumn gc;
                     var look = c.ColumnEdit as DevExpress.XtraEditors.Repository.RepositoryItemLookUpEditBase;
                     var items = look == null || look.DataSource == null ? null : ListBindingHelper.GetList(look.DataSource, "");
-                    if (items is IList il)
-                    {
-                        var props = ListBindingHelper.GetListItemProperties(il);
-                        var vp = props.Find(look.ValueMember, true);
-                        var dp = props.Find(string.IsNullOrEmpty(look.DisplayMember) ? look.ValueMember : look.DisplayMember, true);
-                        var map = new Dictionary<string, string>();
-                        if (vp != null && dp != null)
-                            foreach (var it in il) map[Convert.ToString(vp.GetValue(it), CultureInfo.InvariantCulture)] = Convert.ToString(dp.GetValue(it));
-                        lookupTexts[c.FieldName] = map;
-                    }
                     if (items != null)
                         gc = new DataGridViewComboBoxColumn
                         {
@@ -635,7 +647,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                     if (c.SortOrder != ColumnSortOrder.None) gc.HeaderCell.SortGlyphDirection = c.SortOrder == ColumnSortOrder.Ascending ? SortOrder.Ascending : SortOrder.Descending;
                     grid.Columns.Add(gc);
                 }
-                grid.DataSource = view != null ? (object)view : list;
+                if (!bindPending) grid.DataSource = view != null ? (object)view : list;
             }
             finally { syncing = false; }
             OnOptionsChanged();
@@ -646,7 +658,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         /// <summary>Shows the focused and selected rows in the DataGridView.</summary>
         void SyncGrid()
         {
-            if (grid.Rows.Count != RowCount || grid.Columns.Count == 0) return;
+            if (!grid.Visible || grid.Rows.Count != RowCount || grid.Columns.Count == 0) return;
             syncing = true;
             try
             {
@@ -655,9 +667,14 @@ namespace DevExpress.XtraGrid.Views.Grid
                     var first = grid.Rows[focused].Cells.Cast<DataGridViewCell>().FirstOrDefault(c => c.Visible);
                     if (first != null && grid.CurrentCell != first) try { grid.CurrentCell = first; } catch (InvalidOperationException) { }
                 }
-                grid.ClearSelection();
-                for (int i = 0; i < grid.Rows.Count; i++)
-                    if (i == focused || (OptionsSelection.MultiSelect && selected.Contains(RowObject(i)))) grid.Rows[i].Selected = true;
+                bool multi = OptionsSelection.MultiSelect && selected.Count > 0;
+                if (multi && selected.Count >= grid.Rows.Count) grid.SelectAll();
+                else
+                {
+                    grid.ClearSelection();
+                    if (focused >= 0 && focused < grid.Rows.Count) grid.Rows[focused].Selected = true;
+                    if (multi) for (int i = 0; i < grid.Rows.Count; i++) if (selected.Contains(RowObject(i))) grid.Rows[i].Selected = true;
+                }
                 foreach (DataGridViewColumn gc in grid.Columns)
                 {
                     var c = Columns.ColumnByFieldName(gc.DataPropertyName);
