@@ -237,10 +237,16 @@ namespace SqlServer
             catch (PostgresException e) { throw new OleDbException(e.MessageText + " [" + sql + "]", e); }
         }
 
+        // Rows affected by the whole batch, as SQL Server counts them (-1 when no statement changed rows)
         public override int ExecuteNonQuery()
         {
-            string last = RunPrefix();
-            return last == null ? -1 : Exec(last);
+            if (_conn == null || _conn.State != ConnectionState.Open) throw new InvalidOperationException("ExecuteNonQuery: Connection property has not been initialized or is not open.");
+            List<string> stmts;
+            try { stmts = TSql.Translate(CommandText, _conn.Session); }
+            catch (Exception e) { throw new OleDbException(e.Message, e); }
+            int total = -1;
+            foreach (string sql in stmts) { int n = Exec(sql); if (n >= 0) total = Math.Max(total, 0) + n; }
+            return total;
         }
 
         public override object ExecuteScalar()

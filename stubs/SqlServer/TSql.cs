@@ -93,6 +93,7 @@ namespace SqlServer
             int pn = 0;
             foreach (var t in toks) if (t.Kind == K.Param) { pn++; t.Kind = K.Id; t.Text = "@p" + pn; }
             var output = new List<string>();
+            string reseed = null;
             int i = 0;
             Func<int, T> at = k => k < toks.Count ? toks[k] : new T(K.Op, "");
             while (i < toks.Count)
@@ -104,7 +105,7 @@ namespace SqlServer
                     T b = at(i + 1);
                     if (b.Is("dateformat")) { string f = at(i + 2).Text.ToUpperInvariant(); output.Add("SET DateStyle = 'ISO, " + (f.StartsWith("M") ? "MDY" : f.StartsWith("Y") ? "YMD" : "DMY") + "'"); i += 3; continue; }
                     if (b.Is("transaction")) { i += 4; i += (at(i).Is("read") || at(i).Is("repeatable")) ? 2 : 1; continue; }
-                    if (b.Is("identity_insert")) { i += 4; continue; }
+                    if (b.Is("identity_insert")) { if (at(i + 3).Is("on")) reseed = IdText(at(i + 2)); i += 4; continue; }
                     if (b.Is("implicit_transactions")) { ses.ImplicitTransactions = at(i + 2).Is("on"); i += 3; continue; }
                     if (b.Is("nocount") || b.Is("ansi_nulls") || b.Is("ansi_warnings") || b.Is("quoted_identifier") || b.Is("arithabort") || b.Is("language") || b.Is("concat_null_yields_null") || b.Is("xact_abort"))
                     { i += 3; continue; }
@@ -143,6 +144,7 @@ namespace SqlServer
                 i = end;
                 if (ses.ImplicitTransactions && !ses.InTransaction) { output.Add("BEGIN"); ses.InTransaction = true; }
                 Statement(st, output);
+                if (reseed != null && st.Count > 0 && st[0].Is("insert")) output.Add("CALL compat_reseed('" + reseed.Replace("'", "''") + "')");
             }
             return output;
         }
@@ -280,20 +282,21 @@ namespace SqlServer
             return to;
         }
 
+        // T-SQL type name -> PostgreSQL's; char/varchar without a length are 30 long, (max) is text
         static List<T> MapType(List<T> type)
         {
             var r = new List<T>();
             if (type.Count == 0) return r;
-            string name = type[0].Text;
-            string mapped;
-            if (Types.TryGetValue(name, out mapped)) r.Add(new T(K.Id, mapped)); else r.Add(new T(K.Id, name));
-            if (type.Count > 1 && !mapped?.Contains("(") == true || type.Count > 1 && mapped == null)
+            string name = type[0].Text, mapped;
+            if (!Types.TryGetValue(name, out mapped)) mapped = name;
+            bool isChar = Regex.IsMatch(mapped, "^(var)?char$", RegexOptions.IgnoreCase);
+            if (type.Count > 2 && type[2].Is("max")) r.Add(new T(K.Id, isChar ? "text" : mapped));
+            else
             {
-                if (type[1].Is("(") && type.Count > 2 && type[2].Is("max")) { r[0].Text = r[0].Text.Contains("char") ? "text" : r[0].Text; }
-                else r.AddRange(type.Skip(1));
+                r.Add(new T(K.Id, mapped));
+                if (type.Count > 1 && !mapped.Contains("(")) r.AddRange(type.Skip(1));
+                else if (type.Count == 1 && isChar) r.Add(new T(K.Id, "(30)"));
             }
-            else if (type.Count == 1 && (name.Equals("char", StringComparison.OrdinalIgnoreCase) || name.Equals("varchar", StringComparison.OrdinalIgnoreCase) || name.Equals("nchar", StringComparison.OrdinalIgnoreCase) || name.Equals("nvarchar", StringComparison.OrdinalIgnoreCase)))
-                r.Add(new T(K.Id, "(30)"));
             return r;
         }
 

@@ -49,3 +49,13 @@ END $$;
 -- @@IDENTITY: the last identity value made on this connection, NULL before any
 CREATE OR REPLACE FUNCTION compat_identity() RETURNS bigint LANGUAGE plpgsql AS
   'BEGIN RETURN lastval(); EXCEPTION WHEN object_not_in_prerequisite_state THEN RETURN NULL; END';
+
+-- After SET IDENTITY_INSERT t ON and an insert of explicit ids, the identity goes on from the largest id, as on SQL Server
+CREATE OR REPLACE PROCEDURE compat_reseed(t regclass) LANGUAGE plpgsql AS $$
+DECLARE c record; m bigint;
+BEGIN
+  FOR c IN SELECT attname FROM pg_attribute WHERE attrelid = t AND attidentity <> '' LOOP
+    EXECUTE format('SELECT max(%I) FROM %s', c.attname, t) INTO m;
+    IF m IS NOT NULL THEN PERFORM setval(pg_get_serial_sequence(t::text, c.attname), m); END IF;
+  END LOOP;
+END $$;
