@@ -37,7 +37,7 @@ Partial Public Class frm_stok_kart_kisa
         cmd.Parameters.AddWithValue("?", sBeden)
         cmd.Parameters.AddWithValue("?", sKavala)
         cmd.Parameters.AddWithValue("?", sBirimCinsi1)
-        cmd.Parameters.AddWithValue("?", sBirimCinsi1)
+        cmd.Parameters.AddWithValue("?", sBirimCinsi2)
         cmd.Parameters.AddWithValue("?", nIskontoYuzdesi)
         cmd.Parameters.AddWithValue("?", sKdvTipi)
         cmd.Parameters.AddWithValue("?", nTeminSuresi)

@@ -106,7 +106,7 @@ Partial Public Class frm_stok_liste_fiyat
         End If
 
         If Not KeyCode.sStokSinirla = "" Then
-            sql_stok = sql_stok & " AND (tbStok.sKodu like '" & KeyCode.sStokSinirla & "%') "
+            sql_stok = sql_stok & " AND (tbStok.sKodu like '" & Replace(KeyCode.sStokSinirla, "'", "''") & "%') "
 
         End If
 

@@ -328,6 +328,7 @@ Public Class Part004StockTests
         Calistir("INSERT INTO tbBirim (sBirimCinsi) SELECT 'AD' WHERE NOT EXISTS (SELECT 1 FROM tbBirim WHERE sBirimCinsi = 'AD')")
         Using frm = KisaKart()
             frm.Show()
+            Assert.Contains("AD", CType(frm.txt_sBirimCinsi1.Properties.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
             frm.txt_sKodu.Text = "T004S-K1"
             frm.txt_sBarkod.Text = "2000000000156"
             frm.txt_sAdi.Text = "T004S DEFTER"
