@@ -288,6 +288,7 @@ namespace TORLERIO
             cmd.CommandText = sorgu_query(Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject((Object)"SET DATEFORMAT DMY SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED Select ISNULL(count(nFirmaID),0) as nKayit from tbFirmaHareketi ", RuntimeHelpers.GetObjectValue(where)), (Object)" ")));
             cmd.Parameters.AddWithValue("@nFirmaID", nFirmaID ?? "");
             sonuc = RuntimeHelpers.GetObjectValue(cmd.ExecuteScalar());
+            conn.Close();
             return Conversions.ToLong(sonuc);
         }
 

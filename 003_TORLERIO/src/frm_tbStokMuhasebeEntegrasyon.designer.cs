@@ -38,6 +38,7 @@ namespace TORLERIO
 
             _Command.CommandText = sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " + "SELECT     TOP 1 ISNULL(nSiparisID + 1, 1) AS nSiparisID " + "FROM         tbSiparis " + "ORDER BY nSiparisID DESC");
             sonuc = _Command.ExecuteScalar();
+            _Connection.Close();
             return Conversions.ToLong(sonuc);
         }
 
@@ -66,6 +67,7 @@ namespace TORLERIO
                 _Command.CommandText = sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " + "SELECT     ISNULL(lSonSiparisNo,1) as lSiparisNo " + "FROM         tbParamVerSiparis");
 
             sonuc = _Command.ExecuteScalar();
+            _Connection.Close();
             if (Operators.ConditionalCompareObjectEqual(sonuc, 0, false))
                 sonuc = 1;
 
