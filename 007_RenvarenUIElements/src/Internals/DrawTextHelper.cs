@@ -37,6 +37,8 @@ namespace Renvaren.UIElements.Internals
 			StringFormat f = new StringFormat(StringFormat.GenericTypographic);
 			f.FormatFlags |= StringFormatFlags.MeasureTrailingSpaces | StringFormatFlags.NoWrap | (format == null ? 0 : format.FormatFlags);
 			if (format != null) { f.Alignment = format.Alignment; f.LineAlignment = format.LineAlignment; }
+			// a line is drawn even when its rectangle is a little lower than the font's line
+			f.FormatFlags &= ~StringFormatFlags.LineLimit;
 			return f;
 		}
 
