@@ -322,7 +322,7 @@ Partial Public Class frm_musteri_kart
         Me.GridControl1.DataMember = Nothing
         kayit = sorgu_tbMusteriTablo_kontrol(nMusteriID, "tbMusteriKredisi")
         If kayit = 0 Then
-            tbMusteriKredisi_kaydet_yeni(nMusteriID, 0, Today(), Today(), "31/12/2048", 0, kullanici, Now())
+            tbMusteriKredisi_kaydet_yeni(nMusteriID, 0, Today(), Today(), #12/31/2048#, 0, kullanici, Now())
         End If
         Dataload_tbMusteriKredisi(nMusteriID)
 

@@ -102,8 +102,9 @@ Public Class Part004CustomerTests
                 If frm.GridView1.GetDataRow(i)("lKodu").ToString = "T004M-D2" Then frm.GridView1.FocusedRowHandle = i
             Next
             Dim cift = CType(GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm.GridView1), EventHandler)
+            Dim onceki = Application.OpenForms.OfType(Of frm_musteri_kart).ToList
             cift.Invoke(frm.GridView1, EventArgs.Empty)
-            Dim kart = Application.OpenForms.OfType(Of frm_musteri_kart).Single
+            Dim kart = Application.OpenForms.OfType(Of frm_musteri_kart).Except(onceki).Single
             Assert.Equal(nID, CInt(kart.nMusteriID))
             Assert.Equal("AYŞE", kart.ds_tbMusteri.Tables(0).Rows(0)("sAdi"))
         End Using
