@@ -85,7 +85,7 @@ namespace Renvaren.UIElements.Example
 				item.Text = s;
 				segments.Items.Add(item);
 			}
-			segments.SelectedIndexChanging += delegate(object s, SelectedIndexChangingEventArgs e) { Log("segment " + segments.Items[e.NewIndex].Text); };
+			segments.ItemCheckChanged += delegate(object s, UIBaseButtonBar.UIBarItemEventArgs e) { if (e.Item.Check) Log("segment " + e.Item.Text); };
 			c.Add(segments);
 			UIAnimatedLabel animated = At(new UIAnimatedLabel(), 10, 345, 220, 24);
 			animated.Text = "Kayan yazı: TORLERIO";
@@ -124,7 +124,7 @@ namespace Renvaren.UIElements.Example
 				roller.StringData = data;
 				rollers.Rollers.Add(roller, new Size(100, 30), null);
 			}
-			rollers.SelectionChanged += delegate { Log("rollers " + ((UIRoller)rollers.Rollers[0]).Text + " " + ((UIRoller)rollers.Rollers[1]).Text); };
+			rollers.SelectionChanged += delegate { Log("rollers " + rollers.Rollers[0].SelectedItem + " " + rollers.Rollers[1].SelectedItem); };
 			rollers.AutoSize = false;
 			c.Add(rollers);
 

@@ -218,7 +218,10 @@ namespace Renvaren.UIElements
 					GroupCheck();
 				// Repaints only when the pressed flag actually changed.
 				if( SetFlags( ElementInternalFlags.Pressed, value ))
+				{
 				    Invalidate(); 
+				    OnCheckedChanged(EventArgs.Empty);
+				}
 			}
 		}
 		

@@ -84,6 +84,7 @@ namespace Renvaren.UIElements
 					{
 						// Remember and uncheck the single previously checked item so that only the
 						// pressed item appears checked while the button is held.
+						m_oldCheckedItem = null;
 						foreach (UIBarItem item in Items)
 						{
 							if (item.Check)
@@ -108,9 +109,9 @@ namespace Renvaren.UIElements
 					{
 						foreach (UIBarItem item in Items)
 						{
-							bool bOldCheck = item.Check;
+							bool bOldCheck = item == m_oldCheckedItem;
 							// Exactly one item ends up checked. An event is raised for each item
-							// whose state differs from its state before this loop.
+							// whose state differs from its state before the press.
 							item.Check = (item == button);
 							if (bOldCheck != item.Check) OnItemCheckChanged(new UIBarItemEventArgs(item));
 						}
