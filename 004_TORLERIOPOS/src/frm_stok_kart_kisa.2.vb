@@ -5,8 +5,8 @@ Partial Public Class frm_stok_kart_kisa
     Private Sub barkod_bul(ByVal nBarkodTipi As Integer)
         Dim nEanSabiti As String = ""
         Dim nEanSonSiraNo As String = ""
-        ' Both values are read without locks. This method only reads the sequence and never writes
-        ' it back, so the same next number comes back until tbParamStok changes.
+        ' Both values are read without locks. This method only reads the sequence; saving a card
+        ' with an EAN-13 or EAN-8 advances it, so the same next number comes back until then.
         nEanSabiti = sorgula_String("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED Select TOP 1 ISNULL(nEanSabiti,1) from tbParamStok")
         ' A NULL last sequence number gives 1 as the next number.
         nEanSonSiraNo = sorgula_String("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED Select TOP 1 ISNULL(nEanSonSiraNo,0)+1 from tbParamStok")
