@@ -13,6 +13,7 @@ Public Class Part004DeviceTests
     Friend Const sBaglanti As String = "Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO;User ID=sa;Password=torlerio"
     Private ReadOnly sKok As String = Path.Combine(Path.GetTempPath(), "torlerio-kasa-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly ekran As New AppYazarKasa()
+    Private ReadOnly sEskiDepo As String = KeyCode.sDepo
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("tr-TR")
@@ -25,6 +26,7 @@ Public Class Part004DeviceTests
         AppYazarKasa.sKomut = Path.Combine(sKlasor, "stubs/cmd/cmd")
         AppYazarKasa.connection = sBaglanti
         KeyCode.connection = sBaglanti
+        KeyCode.sDepo = "D1"
         XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
         temizle()
         ' A weighed item with a 5-digit code, one with an EAN-13 over 1000 and one with an EAN-8.
@@ -49,6 +51,7 @@ Public Class Part004DeviceTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ekran.Close()
         temizle()
+        KeyCode.sDepo = sEskiDepo
         XtraMessageBox.TestAnswer = Nothing
         If Directory.Exists(sKok) Then Directory.Delete(sKok, True)
     End Sub
@@ -167,7 +170,7 @@ Public Class Part004DeviceTests
         calistir_ekran("INTER Cariler 2", "\KASA")
         Assert.All(oku("C/KASA/posgenel/CARI.DAT"), Sub(x) Assert.Equal(161, x.Length))
         calistir_ekran("WINCOR Cariler", "\KASA")
-        Dim wincor = oku("C/KASA/WNPOS/cari.txt").Single(Function(x) x.StartsWith("A900007 "))
+        Dim wincor = oku("C/KASA/WNPOS/D1/cari.txt").Single(Function(x) x.StartsWith("A900007 "))
         Assert.Equal(400, wincor.Length)
         Assert.StartsWith("A" & "900007".PadRight(20) & "Ali Veli Ltd", wincor)
         calistir_ekran("Business Mobile Cariler", "\bm\cariler.csv")
