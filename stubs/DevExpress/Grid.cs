@@ -414,6 +414,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (Columns.Count == 0) PopulateColumns();
             ApplySort();
             focused = RowCount > 0 ? 0 : GridControl.InvalidRowHandle;
+            if (RowCount > 0) selected.Add(RowObject(0));
             Bind();
         }
 
@@ -518,7 +519,12 @@ namespace DevExpress.XtraGrid.Views.Grid
         public int FocusedRowHandle
         {
             get { return focused; }
-            set { SetFocused(value, true); }
+            set
+            {
+                SetFocused(value, true);
+                // With MultiSelect, focusing a row selects it alone (as a click does).
+                if (OptionsSelection.MultiSelect) { selected.Clear(); var o = RowObject(focused); if (o != null) selected.Add(o); SyncGrid(); }
+            }
         }
         public GridColumn FocusedColumn
         {
