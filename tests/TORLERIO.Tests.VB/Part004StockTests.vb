@@ -18,9 +18,9 @@ Friend Module Part004Veri
 
     Friend Sub Temizle()
         For Each t As String In New String() {"tbStokBarkodu", "tbStokSinifi", "tbStokFiyati", "tbStokFisiDetayi", "tbStokEgitimTakvimi", "tbStokAlternatif"}
-            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%')")
+            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998'))")
         Next
-        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%'")
+        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998')")
         For i As Integer = 1 To 15
             Calistir("DELETE FROM tbSSinif" & i & " WHERE sSinifKodu LIKE 'T4%'")
             Calistir("INSERT INTO tbSSinif" & i & " (sSinifKodu, sAciklama) VALUES ('T4', 'TEST SINIF " & i & "')")
@@ -289,11 +289,13 @@ Public Class Part004StockTests
     <Theory>
     <InlineData("13", "8690000000425")>
     <InlineData("8", "00000420")>
-    <InlineData("P", "T004S")>
-    <InlineData("T", "T004S")>
+    <InlineData("P", "009999")>
+    <InlineData("T", "01999")>
     Public Sub StokKartKisa_MakesCodeAndBarcode(ByVal dugme As String, ByVal beklenen As String)
         Dim eski = Tablo("SELECT nEanSabiti, nEanSonSiraNo FROM tbParamStok").Rows(0)
         Calistir("UPDATE tbParamStok SET nEanSabiti = 8690000, nEanSonSiraNo = 41")
+        StokEkle("009998", "T004S PLU", "009998", 1D)
+        StokEkle("01998", "T004S TARTILI", "01998", 1D)
         Try
             Using frm = KisaKart()
                 frm.Show()
@@ -305,13 +307,9 @@ Public Class Part004StockTests
                 End Select
                 Dim kod = frm.txt_sKodu.Text
                 Assert.Equal(kod, frm.txt_sBarkod.Text)
-                If beklenen = "T004S" Then
-                    ' sequential codes: the highest "00…" (6 digits) or "01…" (5 digits) code + 1
-                    Assert.Equal(If(dugme = "P", 6, 5), kod.Length)
-                    Assert.True(IsNumeric(kod))
-                    Return
-                End If
                 Assert.Equal(beklenen, kod)
+                ' P and T: the highest "00…" (6 digits) or "01…" (5 digits) code + 1
+                If dugme = "P" Or dugme = "T" Then Return
                 frm.txt_sKodu.Text = "T004S-H1"
                 frm.txt_sAdi.Text = "T004S EAN"
                 frm.SimpleButton1.PerformClick()
