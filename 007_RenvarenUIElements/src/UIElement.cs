@@ -2764,10 +2764,6 @@ namespace Renvaren.UIElements
 		internal void SetPosition(Point p, Size sz)
 		{
 			Size oldSize = m_Bounds.Size;
-			// Measured here as in RecalculateBounds, with any pending layout update, so drawing
-			// does not lay the element out again in its parent's area, away from the given one.
-			if ((m_privateFlags & ElementInternalFlags.AutoSizeMode) != 0 && (m_privateFlags & (ElementInternalFlags.LayoutUpdated | ElementInternalFlags.ValidAutoSize)) != ElementInternalFlags.ValidAutoSize && !IsLayoutSuspended)
-				SetAutosize();
 			m_privateFlags &= ~(ElementInternalFlags.RearrangePanel | ElementInternalFlags.RecalculateBounds);
 			// Bounds are computed at origin in an area of size sz and then offset by p. The size
 			// check therefore sees the size only.
@@ -2775,6 +2771,14 @@ namespace Renvaren.UIElements
 			if (oldSize != m_Bounds.Size)
 				OnResize(m_Bounds.Size);
 			m_Bounds.Offset(p);
+			// A pending layout update is done here, as DrawElement would, but keeping these
+			// bounds: drawing then does not lay the element out again in its parent's area.
+			if ((m_privateFlags & ElementInternalFlags.LayoutUpdated) != 0)
+			{
+				m_privateFlags &= ~(ElementInternalFlags.LayoutUpdated | ElementInternalFlags.LockOnResized | ElementInternalFlags.ValidAutoSize);
+				DoLayoutUpdate();
+				m_privateFlags &= ~(ElementInternalFlags.RearrangePanel | ElementInternalFlags.RecalculateBounds);
+			}
 		}
 		internal void ShiftElement(int shiftX, int shiftY)
 		{
