@@ -59,8 +59,19 @@ namespace DevExpress.XtraGrid
                 value.GridControl = this;
                 if (value.Display != null) { value.Display.Dock = DockStyle.Fill; Controls.Add(value.Display); value.Display.BringToFront(); }
                 value.OnDataSourceChanged();
+                ShareMenus();
             }
         }
+        /// <summary>The grid's context menu also opens over the rows.</summary>
+        void ShareMenus()
+        {
+            var d = mainView?.Display;
+            if (d == null) return;
+            d.ContextMenu = ContextMenu;
+            d.ContextMenuStrip = ContextMenuStrip;
+        }
+        protected override void OnContextMenuChanged(EventArgs e) { base.OnContextMenuChanged(e); ShareMenus(); }
+        protected override void OnContextMenuStripChanged(EventArgs e) { base.OnContextMenuStripChanged(e); ShareMenus(); }
         public BaseView FocusedView { get { return mainView; } }
         public void RefreshDataSource() { mainView?.OnDataSourceChanged(); }
         public void BeginInit() { }
@@ -356,6 +367,13 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (syncing) return;
                 selected.Clear();
                 foreach (DataGridViewRow r in grid.SelectedRows) { var o = RowObject(r.Index); if (o != null) selected.Add(o); }
+            };
+            grid.CellMouseDown += (s, e) =>
+            {
+                // A right click focuses the row under the mouse before its menu opens.
+                if (e.Button != MouseButtons.Right || e.RowIndex < 0 || e.RowIndex == focused) return;
+                if (OptionsSelection.MultiSelect && selected.Contains(RowObject(e.RowIndex))) SetFocused(e.RowIndex, true);
+                else FocusedRowHandle = e.RowIndex;
             };
             grid.VisibleChanged += (s, e) => { if (grid.Visible && bindPending) Bind(); };
             grid.DoubleClick += (s, e) => DoubleClick?.Invoke(this, e);
