@@ -18,12 +18,7 @@ Public Class Part004DeviceTests
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("tr-TR")
         AppYazarKasa.sSurucu = sKok
-        ' The batch files start through the cmd.exe stand-in of the repository (stubs/cmd/cmd).
-        Dim sKlasor = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(sKlasor, "stubs/cmd/cmd"))
-            sKlasor = Path.GetDirectoryName(sKlasor.TrimEnd("/"c))
-        Loop
-        AppYazarKasa.sKomut = Path.Combine(sKlasor, "stubs/cmd/cmd")
+        AppYazarKasa.sKomut = ""
         AppYazarKasa.connection = sBaglanti
         KeyCode.connection = sBaglanti
         KeyCode.sDepo = "D1"
@@ -52,6 +47,7 @@ Public Class Part004DeviceTests
         ekran.Close()
         temizle()
         KeyCode.sDepo = sEskiDepo
+        AppYazarKasa.sKomut = ""
         XtraMessageBox.TestAnswer = Nothing
         If Directory.Exists(sKok) Then Directory.Delete(sKok, True)
     End Sub
@@ -296,6 +292,12 @@ Public Class Part004DeviceTests
         ekran.txt_ara.Text = "T004K2"
         ekran.txt_miktar.Text = "3"
         ekran.txt_port.Text = "LPT1"
+        ' The print batch starts through the cmd.exe stand-in of the repository (stubs/cmd/cmd).
+        Dim sKlasor = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(sKlasor, "stubs/cmd/cmd"))
+            sKlasor = Path.GetDirectoryName(sKlasor.TrimEnd("/"c))
+        Loop
+        AppYazarKasa.sKomut = Path.Combine(sKlasor, "stubs/cmd/cmd")
         calistir_ekran("Zebra Ürün Etiketi", "")
         Assert.Equal(New String() {"^XA", "^FO20,60^A0N,30,30^FDCAY RIZE^FS", "^FO20,100^BEN,70,Y,N^FD8699004000017^FS", "^FO20,210^A0N,40,40^FD1.234,50 TL^FS", "^PQ3", "^XZ"},
                      File.ReadAllLines(AppYazarKasa.yol("c:\Formlar\database\etiket.prn")))
