@@ -123,14 +123,14 @@ namespace Renvaren.UIElements.Templates
 		Color m_color = Color.Empty;
 		bool m_showName = true;
 
-		public UIColorItem() { IsFocusable = false; }
+		public UIColorItem() { IsFocusable = false; Layout = new ElementLayout(0); }
 
 		/// <summary>The box width; a height of 0 takes the cell's height.</summary>
 		public Size ColorBoxSize { get { return m_colorBoxSize; } set { OnColorBoxSizeChanged(value); } }
 		/// <summary>Where the box sits in the cell, when set.</summary>
-		public ElementLayout ColorBoxLayout { get; set; }
+		public ElementLayout ColorBoxLayout { get; set; } = ElementLayout.Empty;
 		/// <summary>Where the name sits in the cell, when set.</summary>
-		public ElementLayout LabelLayout { get; set; }
+		public ElementLayout LabelLayout { get; set; } = ElementLayout.Empty;
 
 		public bool ShowColorName
 		{
@@ -174,6 +174,14 @@ namespace Renvaren.UIElements.Templates
 		}
 
 		protected virtual int BoxCount { get { return 1; } }
+
+		/// <summary>The boxes in a row, the name beside them; as high as the name or the box.</summary>
+		protected internal override Size Measure(Graphics gx, Size availableSize)
+		{
+			Size text = MeasureString(gx, m_showName && !string.IsNullOrEmpty(Text) ? Text : "Q");
+			int boxes = BoxCount * (m_colorBoxSize.Width + 2);
+			return CorrectMeasure(new Size(boxes + (m_showName ? text.Width + 4 : 0), System.Math.Max(text.Height, m_colorBoxSize.Height)));
+		}
 
 		protected override void OnPaint(UIPaintEventArgs e, Rectangle rect)
 		{
