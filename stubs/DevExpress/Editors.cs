@@ -334,6 +334,21 @@ namespace DevExpress.XtraEditors
 
     public partial class DateEdit : DateTimeEditBase
     {
+        /// <summary>A drop-down button on the right opens a calendar; the chosen day becomes EditValue.</summary>
+        public DateEdit()
+        {
+            var b = new Button { Dock = DockStyle.Right, Width = 18, Text = "v", TabStop = false, FlatStyle = FlatStyle.Flat };
+            Controls.Add(b);
+            b.Click += (s, e) =>
+            {
+                var cal = new MonthCalendar { MaxSelectionCount = 1 };
+                if (EditValue is DateTime d && d >= cal.MinDate && d <= cal.MaxDate) cal.SetDate(d);
+                var drop = new ToolStripDropDown { Padding = Padding.Empty };
+                drop.Items.Add(new ToolStripControlHost(cal) { Padding = Padding.Empty, Margin = Padding.Empty });
+                cal.DateSelected += (s2, e2) => { drop.Close(); EditValue = e2.Start; };
+                drop.Show(this, new Point(0, Height));
+            };
+        }
         protected override string DefaultFormat { get { return CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern; } }
         protected override RepositoryItem CreateRepositoryItem() { return new RepositoryItemDateEdit(); }
         public new RepositoryItemDateEdit Properties { get { return (RepositoryItemDateEdit)base.Properties; } }
@@ -512,11 +527,11 @@ namespace DevExpress.XtraEditors
             showing = true;
             try { Box.Checked = ToBool(EditValue); } finally { showing = false; }
         }
+        protected override void OnPropertiesChanged() { base.OnPropertiesChanged(); Box.Text = Properties.Caption; Box.AutoCheck = !Properties.ReadOnly; }
         public bool Checked { get { return Box.Checked; } set { Box.Checked = value; } }
         public CheckState CheckState { get { return Box.CheckState; } set { Box.CheckState = value; } }
         [Browsable(true)]
         public override string Text { get { return Properties.Caption; } set { Properties.Caption = value; } }
-        protected override void OnPropertiesChanged() { base.OnPropertiesChanged(); Box.Text = Properties.Caption; }
     }
 
     /// <summary>Radio buttons for Properties.Items; SelectedIndex chooses one, EditValue is its Value.</summary>
