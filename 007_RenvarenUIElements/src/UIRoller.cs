@@ -292,8 +292,13 @@ namespace Renvaren.UIElements
 		
 		private Size CalculateSize()
 		{
+			// A pending layout update is run here (UpdateLayout would only flag it again and
+			// invalidate, which asks the parent's size and so this size again, without end).
 			if(HasFlags(ElementInternalFlags.LayoutUpdated))
-				UpdateLayout();
+			{
+				SetFlags(ElementInternalFlags.LayoutUpdated, false);
+				DoLayoutUpdate();
+			}
 
 			Size size = GetOptimalCellSize();
 			int offset = 2 * BorderOffset;
