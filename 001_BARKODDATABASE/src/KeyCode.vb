@@ -52,6 +52,7 @@ Public Module KeyCode
     Public sStokSinifTipi7 As String = "Sınıf 7"
     Public sStokSinifTipi8 As String = "Sınıf 8"
     Public sStokSinifTipi9 As String = "Sınıf 9"
+    Public sStokSinifTipi10 As String = "Sınıf 10"
 
     ' Ekran metni: metinler Türkçe yazılıdır ve olduğu gibi döner
     Public Function Sorgu_sDil(ByVal sMetin As String, ByVal sDil As String) As String
