@@ -269,8 +269,8 @@ namespace Renvaren.UIElements.Internals
 		{
 			get
 			{
-				if (_Form != null)
-					return _Form.ContainsFocus;
+				if (!NativeMethods.IsWindows)
+					return _Form != null && _Form.ContainsFocus;
 				IntPtr hFocus = NativeMethods.GetFocus();
 				if (hFocus == _hWnd)
 					return true;
