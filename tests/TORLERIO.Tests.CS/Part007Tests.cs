@@ -11,17 +11,14 @@ using Renvaren.UIElements.Themes;
 namespace TORLERIO.Tests
 {
 	/// <summary>
-	/// 007: the element library's layout, themes, text box and data binding. The element controls
-	/// are created but never shown or disposed: disposing unhooks a user32 window procedure that
-	/// Mono does not have (issue 12).
+	/// 007: the element library's layout, themes, text box and data binding, each element in its
+	/// element control (not shown).
 	/// </summary>
 	public class Part007Tests
 	{
-		static T Host<T>(T root, int width, int height) where T : UIPanel
+		static UIElementPanelControl Host(UIPanel root, int width, int height)
 		{
-			UIElementPanelControl control = new UIElementPanelControl(root);
-			control.Size = new Size(width, height);
-			return root;
+			return new UIElementPanelControl(root) { Size = new Size(width, height) };
 		}
 
 		static UILabel Label(string text)
@@ -32,19 +29,22 @@ namespace TORLERIO.Tests
 		[Fact]
 		public void AStackPanelPutsEachVisibleChildBelowTheOneBefore()
 		{
-			UIStackPanel panel = Host(new UIStackPanel(), 200, 300);
-			UILabel a = Label("A"), b = Label("B"), c = Label("C");
-			panel.Children.Add(a);
-			panel.Children.Add(b);
-			panel.Children.Add(c);
-			panel.ChildrenSpacing = new Size(0, 5);
-			Assert.Equal(0, a.Bounds.Top);
-			Assert.Equal(a.Bounds.Bottom + 5, b.Bounds.Top);
-			Assert.Equal(b.Bounds.Bottom + 5, c.Bounds.Top);
-			Assert.Equal(200, a.Width);
-			b.Visible = false;      // arranged again, a hidden child takes no room
-			panel.Rearrange();
-			Assert.Equal(a.Bounds.Bottom + 5, c.Bounds.Top);
+			UIStackPanel panel = new UIStackPanel();
+			using (Host(panel, 200, 300))
+			{
+				UILabel a = Label("A"), b = Label("B"), c = Label("C");
+				panel.Children.Add(a);
+				panel.Children.Add(b);
+				panel.Children.Add(c);
+				panel.ChildrenSpacing = new Size(0, 5);
+				Assert.Equal(0, a.Bounds.Top);
+				Assert.Equal(a.Bounds.Bottom + 5, b.Bounds.Top);
+				Assert.Equal(b.Bounds.Bottom + 5, c.Bounds.Top);
+				Assert.Equal(200, a.Width);
+				b.Visible = false;      // arranged again, a hidden child takes no room
+				panel.Rearrange();
+				Assert.Equal(a.Bounds.Bottom + 5, c.Bounds.Top);
+			}
 		}
 
 		[Fact]
@@ -78,17 +78,20 @@ namespace TORLERIO.Tests
 		[Fact]
 		public void AMultilineTextBoxWrapsItsWordsToItsWidth()
 		{
-			UIPanel panel = Host(new UIPanel(), 300, 300);
-			UITextBox box = new UITextBox { Multiline = true, WordWrap = false, Layout = new ElementLayout(HAlignment.Left, VAlignment.Top, Thickness.Empty, new Size(120, 200)) };
-			panel.Children.Add(box);
-			box.Text = "bir iki üç dört beş altı yedi sekiz dokuz on";
-			int lineHeight = box.DocumentSize.Height;
-			Assert.True(box.DocumentSize.Width > box.ContentRectangle.Width);
-			box.WordWrap = true;
-			Assert.True(box.DocumentSize.Height >= 3 * lineHeight);
-			Assert.True(box.DocumentSize.Width <= box.ContentRectangle.Width);
-			box.Text = "bir\r\niki";   // a line break starts a line of its own
-			Assert.Equal(2 * lineHeight, box.DocumentSize.Height);
+			UIPanel panel = new UIPanel();
+			using (Host(panel, 300, 300))
+			{
+				UITextBox box = new UITextBox { Multiline = true, WordWrap = false, Layout = new ElementLayout(HAlignment.Left, VAlignment.Top, Thickness.Empty, new Size(120, 200)) };
+				panel.Children.Add(box);
+				box.Text = "bir iki üç dört beş altı yedi sekiz dokuz on";
+				int lineHeight = box.DocumentSize.Height;
+				Assert.True(box.DocumentSize.Width > box.ContentRectangle.Width);
+				box.WordWrap = true;
+				Assert.True(box.DocumentSize.Height >= 3 * lineHeight);
+				Assert.True(box.DocumentSize.Width <= box.ContentRectangle.Width);
+				box.Text = "bir\r\niki";   // a line break starts a line of its own
+				Assert.Equal(2 * lineHeight, box.DocumentSize.Height);
+			}
 		}
 
 		class Kisi : INotifyPropertyChanged
