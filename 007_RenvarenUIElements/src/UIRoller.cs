@@ -33,7 +33,7 @@ namespace Renvaren.UIElements
 		public UIRoller()
 		{
 			m_selectedIndex = 0;
-			m_scrollViewFlags = ScrollViewFlags.USteps| ScrollViewFlags.Friction | ScrollViewFlags.NoFocusableChildren;
+			m_scrollViewFlags |= ScrollViewFlags.USteps| ScrollViewFlags.Friction | ScrollViewFlags.NoFocusableChildren;
 			SetFlags(ElementInternalFlags.AutoSizeMode, true);
 			SetFlags(ScrollViewFlags.IgnoreClick, true);
 			OnAutoSizeChanged();
