@@ -176,7 +176,11 @@ namespace Renvaren.UIElements
 			{
 				m_values = values.ToArray();
 				m_dates = dates.ToArray();
+				// the new items reset the selection: that is not reported, the caller selects
+				bool locked = HasFlags(ScrollViewFlags.SelectionNtfLocked);
+				SetFlags(ScrollViewFlags.SelectionNtfLocked, true);
 				StringData = texts.ToArray();
+				SetFlags(ScrollViewFlags.SelectionNtfLocked, locked);
 				changed = true;
 			}
 			int index = ConvertDateTimeToSelection(selected);

@@ -18,7 +18,8 @@ namespace TORLERIO.Tests
 	{
 		static UIElementPanelControl Host(UIPanel root, int width, int height)
 		{
-			return new UIElementPanelControl(root) { Size = new Size(width, height) };
+			// the binding context a form gives its controls
+			return new UIElementPanelControl(root) { Size = new Size(width, height), BindingContext = new BindingContext() };
 		}
 
 		static UILabel Label(string text)
@@ -91,6 +92,30 @@ namespace TORLERIO.Tests
 				Assert.True(box.DocumentSize.Width <= box.ContentRectangle.Width);
 				box.Text = "bir\r\niki";   // a line break starts a line of its own
 				Assert.Equal(2 * lineHeight, box.DocumentSize.Height);
+			}
+		}
+
+		[Fact]
+		public void ADateRollerShowsTheDayMonthAndYearOfItsValueOnTheirWheels()
+		{
+			UIPanel panel = new UIPanel();
+			using (Host(panel, 300, 300))
+			{
+				UIDateTimeRoller roller = new UIDateTimeRoller { Layout = new ElementLayout(HAlignment.Left, VAlignment.Top, Thickness.Empty, new Size(260, 200)) };
+				panel.Children.Add(roller);
+				int changed = 0;
+				roller.ValueChanged += delegate { changed++; };
+				roller.Set(new System.DateTime(2024, 2, 29), 0);
+				UIDateTimeValueRoller day = roller.GetDateTimeRoller(DateTimeValueType.Day);
+				Assert.Equal(29, day.SelectedValue);
+				Assert.Equal(2, roller.GetDateTimeRoller(DateTimeValueType.Month).SelectedValue);
+				Assert.Equal(2024, roller.GetDateTimeRoller(DateTimeValueType.Year).SelectedValue);
+				Assert.Equal(29, day.StringData.Length);          // February of a leap year
+				Assert.True(day.CellSize.Height > 10);            // a wheel's rows are measured
+				Assert.Equal(1, changed);
+				roller.Set(new System.DateTime(2023, 2, 14), 0);
+				Assert.Equal(28, day.StringData.Length);
+				Assert.Equal(new System.DateTime(2023, 2, 14), roller.Value.Date);
 			}
 		}
 
