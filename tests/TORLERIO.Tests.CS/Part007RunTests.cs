@@ -40,6 +40,20 @@ namespace TORLERIO.Tests
 				Application.DoEvents();
 			}
 
+			/// <summary>Presses at from (element coordinates), moves to to in steps, releases.</summary>
+			public void Drag(UIElement e, Point from, Point to)
+			{
+				Rectangle r = e.ElementToContainer();
+				OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, r.X + from.X, r.Y + from.Y, 0));
+				for (int i = 1; i <= 5; i++)
+				{
+					System.Threading.Thread.Sleep(10);
+					OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, r.X + from.X + (to.X - from.X) * i / 5, r.Y + from.Y + (to.Y - from.Y) * i / 5, 0));
+				}
+				OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, r.X + to.X, r.Y + to.Y, 0));
+				Pump(500);
+			}
+
 			public void Key(Keys key)
 			{
 				OnKeyDown(new KeyEventArgs(key));
@@ -56,6 +70,13 @@ namespace TORLERIO.Tests
 			{
 				return ProcessDialogKey(Keys.Tab | modifiers);
 			}
+		}
+
+		/// <summary>Lets timers and queued paints run for about ms milliseconds.</summary>
+		static void Pump(int ms)
+		{
+			for (DateTime end = DateTime.Now.AddMilliseconds(ms); DateTime.Now < end; System.Threading.Thread.Sleep(10))
+				Application.DoEvents();
 		}
 
 		/// <summary>Runs the job on a shown form holding a Host with the given elements.</summary>
@@ -75,6 +96,7 @@ namespace TORLERIO.Tests
 				form.Controls.Add(host);
 				form.Show();
 				Application.DoEvents();
+				host.Refresh();     // painted once its elements are laid out
 				job(host);
 			}
 		}
@@ -193,6 +215,113 @@ namespace TORLERIO.Tests
 			}, list);
 			Assert.Equal(1, list.SelectedIndex);
 			Assert.Equal("Süt", ((DataRowView)list.SelectedItem)["Ad"]);
+		}
+		[Fact]
+		public void DraggingAStackPanelScrollsItsRows()
+		{
+			UIStackPanel stack = new UIStackPanel();
+			stack.Layout = new ElementLayout(new Rectangle(0, 0, 200, 100));
+			for (int i = 1; i <= 12; i++)
+				stack.Children.Add(new UILabel { Text = "Satır " + i });
+			OnForm(h => h.Drag(stack, new Point(50, 90), new Point(50, 10)), stack);
+			Assert.True(stack.ScrollPosition.Y > 0);
+		}
+
+		[Fact]
+		public void ClickingBelowARollersSelectionPicksTheNextValue()
+		{
+			UIRollerPanel panel = new UIRollerPanel();
+			panel.AutoSize = false;
+			panel.Layout = new ElementLayout(new Rectangle(0, 0, 200, 133));
+			UIRoller roller = new UIRoller();
+			roller.StringData = new string[] { "Ocak", "Şubat", "Mart" };
+			panel.Rollers.Add(roller, new Size(100, 30), null);
+			int changes = 0;
+			panel.SelectionChanged += delegate { changes++; };
+			OnForm(h => { h.Click(roller, new Point(50, 133 / 2 + 30)); Pump(600); }, panel);
+			Assert.Equal("Şubat", roller.SelectedItem);
+			Assert.True(changes > 0);
+		}
+
+		[Fact]
+		public void ClickingAnOptionTicksItAndTellsItsSection()
+		{
+			UIOptionView view = new UIOptionView();
+			view.Layout = new ElementLayout(new Rectangle(0, 0, 200, 120));
+			OptionSection section = new OptionSection();
+			OptionCheckBox sound = new OptionCheckBox();
+			sound.Title = "Ses";
+			section.Items.Add(sound);
+			view.Sections.Add(section);
+			List<string> clicked = new List<string>();
+			section.ItemClicked += delegate(object s, UIOptionActionEventArgs e) { clicked.Add(e.Item.Title); };
+			OnForm(h =>
+			{
+				h.Click(view, new Point(100, 20));
+				Assert.True(sound.Checked);
+			}, view);
+			Assert.Equal(new[] { "Ses" }, clicked);
+		}
+
+		[Fact]
+		public void ClickingASegmentChecksItAloneAndReportsIt()
+		{
+			UISegmentedButtons segments = new UISegmentedButtons();
+			foreach (string s in new string[] { "Gün", "Hafta", "Ay" })
+				segments.Items.Add(new UIBarItem { Text = s });
+			List<string> checkedItems = new List<string>();
+			segments.ItemCheckChanged += delegate(object s, UIBaseButtonBar.UIBarItemEventArgs e) { if (e.Item.Check) checkedItems.Add(e.Item.Text); };
+			OnForm(h =>
+			{
+				h.Click(segments, new Point(200 / 6, 13));
+				h.Click(segments, new Point(200 / 2, 13));
+				Assert.False(segments.Items[0].Check);
+				Assert.True(segments.Items[1].Check);
+			}, segments);
+			Assert.Equal(new[] { "Gün", "Hafta" }, checkedItems);
+		}
+
+		[Fact]
+		public void AColourRollerPicksTheColourClickedBelowItsSelection()
+		{
+			UIColorRoller colors = new UIColorRoller();
+			colors.AutoSize = false;
+			colors.Layout = new ElementLayout(new Rectangle(0, 0, 200, 133));
+			OnForm(h =>
+			{
+				Color first = colors.SelectedColorValue;
+				h.Click(colors, new Point(100, 133 / 2 + colors.CellSize.Height));
+				Pump(600);
+				Assert.NotEqual(first, colors.SelectedColorValue);
+				Assert.Equal(colors.SelectedColorValue.Name, colors.SelectedColorName);
+			}, colors);
+		}
+
+		[Fact]
+		public void AProgressBarStepsAndStopsAtItsMaximum()
+		{
+			UIProgressBar bar = new UIProgressBar();
+			OnForm(h =>
+			{
+				bar.Increment(60);
+				Assert.Contains("60", bar.DisplayText);
+				bar.Increment(60);
+			}, bar);
+			Assert.Equal(100, bar.Value);
+		}
+
+		[Fact]
+		public void AnAnimatedLabelMovesItsText()
+		{
+			UIAnimatedLabel label = new UIAnimatedLabel();
+			label.Text = "Kayan yazı: TORLERIO perakende ve muhasebe";
+			OnForm(h =>
+			{
+				label.StartAnimation();
+				Pump(800);
+				Assert.True(label.AnimationStarted);
+				Assert.NotEqual(0, label.ScrollPosition.X);
+			}, label);
 		}
 	}
 }
