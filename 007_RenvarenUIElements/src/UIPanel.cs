@@ -70,7 +70,9 @@ namespace Renvaren.UIElements
 			// clearing take the disposed path.
 			m_isDisposed = true;
 			m_activeChild = null;
-			if (m_children != null)
+			// From the finalizer (disposing false) the children, finalized on their own, are not
+			// touched: their fonts and brushes may already be gone.
+			if (disposing && m_children != null)
 			{
 				m_children.DisposeAndClear();
 				m_children = null;

@@ -323,5 +323,22 @@ namespace TORLERIO.Tests
 				Assert.NotEqual(0, label.ScrollPosition.X);
 			}, label);
 		}
+		[Fact]
+		public void ADatePickerOpensItsRollersAndTakesThePickedDate()
+		{
+			UIDateTimePicker picker = new UIDateTimePicker();
+			picker.Value = new DateTime(2026, 3, 10);
+			List<DateTime> seen = new List<DateTime>();
+			picker.ValueChanged += delegate { seen.Add(picker.Value); };
+			OnForm(h =>
+			{
+				h.Click(picker, new Point(200 - 8, 13));   // the arrow
+				Assert.True(picker.DroppedDown);
+				picker.DropDownRoller.Value = new DateTime(2026, 5, 20);
+				picker.DroppedDown = false;
+			}, picker);
+			Assert.Equal(new DateTime(2026, 5, 20), picker.Value);
+			Assert.Equal(new[] { new DateTime(2026, 5, 20) }, seen);
+		}
 	}
 }
