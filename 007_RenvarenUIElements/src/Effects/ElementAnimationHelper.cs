@@ -175,7 +175,7 @@ namespace Renvaren.UIElements.Effects
 
             if (math == null)
             {
-                math = new LinearFunc();
+                math = new LinearFunc(1);
             }
 
             VirtualBitmap backBufferImage = m_backBuffer.GetImage(m_ctrl);
