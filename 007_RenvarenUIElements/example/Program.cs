@@ -30,7 +30,6 @@ namespace Renvaren.UIElements.Example
 		{
 			UILabel l = new UILabel();
 			l.Text = text;
-			l.Click += delegate { Log("clicked label " + text); };
 			return l;
 		}
 
@@ -48,7 +47,10 @@ namespace Renvaren.UIElements.Example
 			button.Text = "Tıkla";
 			button.Click += delegate { progress.Increment(10); Log("clicked button, progress " + progress.Value); };
 			c.Add(button);
-			c.Add(At(Label("Etiket"), 10, 45, 220, 24));
+			UILinkLabel link = At(new UILinkLabel(), 10, 45, 220, 24);   // a plain label lets clicks through
+			link.Text = "Etiket";
+			link.Click += delegate { Log("clicked label " + link.Text); };
+			c.Add(link);
 			UITextBox text = At(new UITextBox(), 10, 75, 220, 28);
 			text.TextChanged += delegate { Log("typed " + text.Text); };
 			c.Add(text);
@@ -88,7 +90,7 @@ namespace Renvaren.UIElements.Example
 			segments.ItemCheckChanged += delegate(object s, UIBaseButtonBar.UIBarItemEventArgs e) { if (e.Item.Check) Log("segment " + e.Item.Text); };
 			c.Add(segments);
 			UIAnimatedLabel animated = At(new UIAnimatedLabel(), 10, 345, 220, 24);
-			animated.Text = "Kayan yazı: TORLERIO";
+			animated.Text = "Kayan yazı: TORLERIO perakende ve muhasebe";
 			animated.AnimationType = AnimationType.FromRightToLeft;
 			c.Add(animated);
 			animated.StartAnimation();
@@ -158,7 +160,7 @@ namespace Renvaren.UIElements.Example
 			Key.Text = "A";
 			Key.KeyText = "A";
 			Key.Bounds = new Rectangle(0, 0, 60, 50);
-			UILabel keyElement = At(new UILabel(), 520, 410, 60, 50);
+			UIButton keyElement = At(new UIButton(), 520, 410, 60, 50);
 			keyElement.AutoSize = false;
 			keyElement.Paint += DrawKey;
 			keyElement.Click += delegate { Log("key " + Key.KeyText); };

@@ -13,7 +13,7 @@ using Renvaren.UIElements.Themes;
 namespace Renvaren.UIElements.Internals
 {
     // this class overlaps some controls for tooltips and list popup implementation
-	internal class PopupWindow : IDisposable
+	internal class PopupWindow : IDisposable, IMessageFilter
 	{
 		private IntPtr		_hWnd  = IntPtr.Zero;
 		private IntPtr		_hOwnerWnd;
@@ -241,6 +241,23 @@ namespace Renvaren.UIElements.Internals
 			_Visible = true;
 			_ChildCtrl.Show();
 			_Form.Show(_OwnerForm);
+			Application.AddMessageFilter(this);
+		}
+
+		/// <summary>
+		/// While the form is shown, a mouse press on any other window deactivates the popup, as
+		/// the capture change does on Windows; the press itself goes on.
+		/// </summary>
+		public bool PreFilterMessage(ref Message m)
+		{
+			// WM_LBUTTONDOWN, WM_RBUTTONDOWN, WM_MBUTTONDOWN, WM_NCLBUTTONDOWN
+			if (m.Msg == 0x201 || m.Msg == 0x204 || m.Msg == 0x207 || m.Msg == 0xA1)
+			{
+				Control target = Control.FromHandle(m.HWnd);
+				if (Visible && (target == null || target.TopLevelControl != _Form))
+					Deactivate();
+			}
+			return false;
 		}
 
 		public void Hide()
@@ -251,7 +268,10 @@ namespace Renvaren.UIElements.Internals
 				if (_hWnd != IntPtr.Zero)
 					NativeMethods.ShowWindow(_hWnd, NativeMethods.ShowWindowFlags.SW_HIDE);
 				if (_Form != null)
+				{
+					Application.RemoveMessageFilter(this);
 					_Form.Hide();
+				}
 				if (_ChildCtrl != null)
 					_ChildCtrl.Hide();
 			}
