@@ -127,6 +127,12 @@ namespace TORLERIO.Tests
 				Assert.Same(second, h.FocusedElement);
 				Assert.True(h.Tab(Keys.Shift));
 				Assert.Same(first, h.FocusedElement);
+				h.Click(second);
+				Button other = new Button();
+				h.FindForm().Controls.Add(other);
+				other.Focus();
+				h.FindForm().SelectNextControl(other, true, true, true, true);   // Tab into the control
+				Assert.Same(first, h.FocusedElement);
 			}, first, second);
 		}
 

@@ -1070,7 +1070,7 @@ namespace Renvaren.UIElements.Controls
         /// </summary>
         protected override bool ProcessDialogKey(Keys keyData)
         {
-            if (!_NativeWndProcHandle.IsAllocated && (keyData & ~Keys.Shift) == Keys.Tab && m_focusedElement != null && m_focusedElement.Parent != null)
+            if (!NativeMethods.IsWindows && (keyData & ~Keys.Shift) == Keys.Tab && m_focusedElement != null && m_focusedElement.Parent != null)
                 if (m_focusedElement.Parent.SelectNextControl(m_focusedElement, (keyData & Keys.Shift) == 0, true, true, true, false))
                     return true;
             return base.ProcessDialogKey(keyData);
@@ -1083,7 +1083,7 @@ namespace Renvaren.UIElements.Controls
         /// </summary>
         protected override void Select(bool directed, bool forward)
         {
-            if (directed && !_NativeWndProcHandle.IsAllocated && m_elementCtrl is UIPanel)
+            if (directed && !NativeMethods.IsWindows && m_elementCtrl is UIPanel)
                 m_focusedElement = ((UIPanel)m_elementCtrl).Children.GetNextByTabIndex(null, forward && (ModifierKeys & Keys.Shift) == 0, true, true);
             base.Select(directed, forward);
         }
