@@ -1,8 +1,6 @@
 '------------------------------------------------------------------------------
 ' My.Application of TORLERIOPOS: the main form (frm_ana) is the startup form.
 '------------------------------------------------------------------------------
-Option Strict On
-Option Explicit On
 
 Namespace My
 
