@@ -1315,6 +1315,9 @@ namespace Renvaren.UIElements
 						SetFlags(ElementInternalFlags.Visible, value);
 						OnVisibleChanged(EventArgs.Empty);
 					}
+					// the panel places its children again (a stack closes the gap)
+					if (m_parent is UIPanel && m_control != null)
+						((UIPanel)m_parent).ChildPositionChanged(this);
 				}
 			}
 		}
@@ -2473,14 +2476,18 @@ namespace Renvaren.UIElements
 		}
 
 		/// <summary>
-		/// In a stack, the main axis is always centred, and margins are kept only on the side the
-		/// cross alignment uses. A stretched element keeps both. For example, a vertical stack with
-		/// Left alignment drops the right margin. The measured size is frozen into the new layout.
+		/// In a stack, an element starts where its slot starts on the main axis, and margins are kept
+		/// only on the side the cross alignment uses. A stretched element keeps both. For example, a
+		/// vertical stack with Left alignment drops the right margin. The measured size is frozen into
+		/// the new layout.
 		/// </summary>
 		internal void SetStackPanelPosition(Rectangle parentArea, bool bVertical)
 		{
 			Thickness margin = Thickness.Empty;
 			Size size = Size;
+			// An auto-sized element measured while stretched along the stack is measured again
+			// once the stack has placed it.
+			bool remeasure = AutoSize && (bVertical ? m_layout.VerticalAlignment == VAlignment.Stretch : m_layout.HorizontalAlignment == HAlignment.Stretch);
 
 			if (bVertical)
 			{
@@ -2496,7 +2503,7 @@ namespace Renvaren.UIElements
 					margin.Right = thickness.Right;
 				}
 				m_layout = new ElementLayout(halign,
-					VAlignment.Center, margin, size);
+					VAlignment.Top, margin, size);
 			}
 			else
 			{
@@ -2511,9 +2518,11 @@ namespace Renvaren.UIElements
 					Thickness thickness = m_layout.Margin;
 					margin.Bottom = thickness.Bottom;
 				}
-				m_layout = new ElementLayout(HAlignment.Center,
+				m_layout = new ElementLayout(HAlignment.Left,
 					valign, margin, size);
 			}
+			if (remeasure)
+				SetAutosize();
 			m_Bounds = m_layout.GetBounds(parentArea);
 			if (m_Bounds.Size != size)
 			{

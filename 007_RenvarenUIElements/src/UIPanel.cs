@@ -291,7 +291,10 @@ namespace Renvaren.UIElements
                 // always cleared at the end.
                 try
                 {
-                    StopScroll();
+                    // A rearrange during the panel's own scroll (a row drawn for the first time
+                    // finishes its layout) leaves that scroll running.
+                    if (!HasFlags(ElementInternalFlags.IsScrolling))
+                        StopScroll();
 
                     SetDocumnetSize();
 

@@ -227,10 +227,10 @@ namespace TORLERIO.Tests
 		{
 			UIStackPanel stack = new UIStackPanel();
 			stack.Layout = new ElementLayout(new Rectangle(0, 0, 200, 100));
-			for (int i = 1; i <= 12; i++)
+			for (int i = 1; i <= 20; i++)
 				stack.Children.Add(new UILabel { Text = "Satır " + i });
 			OnForm(h => h.Drag(stack, new Point(50, 90), new Point(50, 10)), stack);
-			Assert.True(stack.ScrollPosition.Y > 0);
+			Assert.True(stack.ScrollPosition.Y >= 60);   // the whole drag, past rows not drawn before
 		}
 
 		[Fact]

@@ -12,7 +12,7 @@ namespace TORLERIO.Tests
 {
 	/// <summary>
 	/// 007: the element library's layout, themes, text box and data binding, each element in its
-	/// element control (not shown).
+	/// element control, disposed after the test (Part007RunTests shows them on a form).
 	/// </summary>
 	public class Part007Tests
 	{
@@ -42,9 +42,22 @@ namespace TORLERIO.Tests
 				Assert.Equal(a.Bounds.Bottom + 5, b.Bounds.Top);
 				Assert.Equal(b.Bounds.Bottom + 5, c.Bounds.Top);
 				Assert.Equal(200, a.Width);
-				b.Visible = false;      // arranged again, a hidden child takes no room
-				panel.Rearrange();
+				b.Visible = false;      // arranged again at once, a hidden child takes no room
 				Assert.Equal(a.Bounds.Bottom + 5, c.Bounds.Top);
+			}
+		}
+
+		[Fact]
+		public void AHorizontalStackPanelPutsEachChildRightOfTheOneBefore()
+		{
+			UIStackPanel panel = new UIStackPanel { Orientation = Orientation.Horizontal };
+			UILabel a = new UILabel { Text = "A" }, b = new UILabel { Text = "B" };
+			panel.Children.Add(a);      // without a layout of their own, before the panel has its control
+			panel.Children.Add(b);
+			using (Host(panel, 200, 100))
+			{
+				Assert.Equal(0, a.Bounds.Left);
+				Assert.Equal(a.Bounds.Right, b.Bounds.Left);
 			}
 		}
 
