@@ -154,37 +154,11 @@ Partial Public Class AppYazarKasa
     End Function
 
     Private Function sorgu_ds(ByVal sql As String, ByVal ParamArray degerler() As Object) As DataSet
-        Dim baglanti As New OleDb.OleDbConnection
-        baglanti.ConnectionString = connection
-        Dim komut As New OleDb.OleDbCommand
-        komut.Connection = baglanti
-        komut.CommandTimeout = 0
-        komut.CommandText = sql
-        For i As Integer = 0 To degerler.Length - 1
-            komut.Parameters.AddWithValue("@p" & i, degerler(i))
-        Next
-        Dim adapter As New OleDb.OleDbDataAdapter
-        adapter.SelectCommand = komut
-        Dim ds As New DataSet
-        baglanti.Open()
-        adapter.Fill(ds, "Table1")
-        baglanti.Close()
-        Return ds
+        Return frm_stok_envanter.tablo(connection, sql, degerler).DataSet
     End Function
 
     Private Sub sorgu_calistir(ByVal sql As String, ByVal ParamArray degerler() As Object)
-        Dim baglanti As New OleDb.OleDbConnection
-        baglanti.ConnectionString = connection
-        Dim komut As New OleDb.OleDbCommand
-        komut.Connection = baglanti
-        komut.CommandTimeout = 0
-        komut.CommandText = sql
-        For i As Integer = 0 To degerler.Length - 1
-            komut.Parameters.AddWithValue("@p" & i, degerler(i))
-        Next
-        baglanti.Open()
-        komut.ExecuteNonQuery()
-        baglanti.Close()
+        frm_stok_envanter.calistir(connection, sql, degerler)
     End Sub
 
     ' The customer accounts (cari) the register files are built from, one row per account.

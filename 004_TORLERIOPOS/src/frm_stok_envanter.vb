@@ -35,6 +35,7 @@ Public Class frm_stok_envanter
         Dim ds As New DataSet
         con.ConnectionString = connection
         cmd.Connection = con
+        cmd.CommandTimeout = 0
         cmd.CommandText = query
         For Each deger As Object In degerler
             cmd.Parameters.AddWithValue("?", deger)
@@ -54,6 +55,7 @@ Public Class frm_stok_envanter
         Dim cmd As New OleDbCommand
         con.ConnectionString = connection
         cmd.Connection = con
+        cmd.CommandTimeout = 0
         cmd.CommandText = query
         For Each deger As Object In degerler
             cmd.Parameters.AddWithValue("?", deger)

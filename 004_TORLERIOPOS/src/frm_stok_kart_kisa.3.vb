@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Partial Public Class frm_stok_kart_kisa
     Inherits DevExpress.XtraEditors.XtraForm
 
@@ -39,18 +38,7 @@ Partial Public Class frm_stok_kart_kisa
     End Sub
 
     Private Function sorgu(ByVal query As String) As DataSet
-        Dim connStr As New OleDbConnection()
-        Dim da As New OleDbDataAdapter()
-        Dim cmd As New OleDbCommand()
-        connStr.ConnectionString = connection
-        da.SelectCommand = cmd
-        cmd.CommandText = query
-        cmd.Connection = connStr
-        connStr.Open()
-        Dim ds As New DataSet()
-        da.Fill(ds, "TABLE1")
-        connStr.Close()
-        Return ds
+        Return frm_stok_envanter.tablo(connection, query).DataSet
     End Function
 
     ''' <summary>
@@ -66,19 +54,8 @@ Partial Public Class frm_stok_kart_kisa
             If sorgu_sayi(fiyatlar(i).EditValue & "", 0) <> 0 Then tbStokFiyati_ekle_yeni(0, txt_sKodu.Text, "", "", tipler(i).EditValue & "", sorgu_sayi(fiyatlar(i).EditValue & "", 0), Today, kullanici)
         Next
         ' Üretilen EAN'ın sıra numarası kullanıldı: bir sonraki kart bir sonrakini alır.
-        If CheckButton1.Checked Or CheckButton2.Checked Then sorgu_calistir("UPDATE tbParamStok SET nEanSonSiraNo = ISNULL(nEanSonSiraNo, 0) + 1")
+        If CheckButton1.Checked Or CheckButton2.Checked Then frm_stok_envanter.calistir(connection, "UPDATE tbParamStok SET nEanSonSiraNo = ISNULL(nEanSonSiraNo, 0) + 1")
         If IsDate(txt_dteEgitimTarihi.EditValue) Then ekle_toplu()
-    End Sub
-
-    Private Sub sorgu_calistir(ByVal query As String)
-        Dim con As New OleDbConnection
-        Dim cmd As New OleDbCommand
-        con.ConnectionString = connection
-        cmd.Connection = con
-        cmd.CommandText = query
-        con.Open()
-        cmd.ExecuteNonQuery()
-        con.Close()
     End Sub
 
     Private Sub SimpleButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SimpleButton1.Click
