@@ -15,7 +15,7 @@ namespace TORLERIO
             Text = "Cari Ekstre";
             Load += (s, e) =>
             {
-                DataTable dt = sorgu("SELECT dteIslemTarihi, sFisTipi, lFisNo, sAciklama, lBorcTutar, lAlacakTutar, lBorcTutar - lAlacakTutar AS lBakiye FROM tbFirmaHareketi WHERE nFirmaID = ? ORDER BY dteIslemTarihi, nFirmaHareketID", Convert.ToInt64(musteriID));
+                DataTable dt = sorgu(connection, "SELECT dteIslemTarihi, sFisTipi, lFisNo, sAciklama, lBorcTutar, lAlacakTutar, lBorcTutar - lAlacakTutar AS lBakiye FROM tbFirmaHareketi WHERE nFirmaID = ? ORDER BY dteIslemTarihi, nFirmaHareketID", Convert.ToInt64(musteriID));
                 decimal bakiye = 0;
                 foreach (DataRow row in dt.Rows)
                 {

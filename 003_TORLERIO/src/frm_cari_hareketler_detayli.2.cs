@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using System.Data.OleDb;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
@@ -23,19 +22,7 @@ namespace TORLERIO
             string kosul = "";
             if (Strings.Trim(txt_ara.Text) != "")
                 kosul = " AND " + (sec_konum.Text == "Kod" ? "tbFirma.sKodu" : sec_konum.Text == "Açıklama" ? "tbFirmaHareketi.sAciklama" : "tbFirma.sAciklama") + sorgu_kriter_string(txt_ara.Text, sec_kriter.Text);
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            da.SelectCommand = cmd;
-            cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT tbFirma.sKodu, tbFirma.sAciklama AS sFirmaAdi, tbFirmaHareketi.dteIslemTarihi, tbFirmaHareketi.sFisTipi, tbFirmaHareketi.lFisNo, tbFirmaHareketi.sAciklama, tbFirmaHareketi.lBorcTutar, tbFirmaHareketi.lAlacakTutar FROM tbFirmaHareketi INNER JOIN tbFirma ON tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID WHERE tbFirmaHareketi.dteIslemTarihi BETWEEN ? AND ? " + kosul + " ORDER BY tbFirma.sKodu, tbFirmaHareketi.dteIslemTarihi";
-            cmd.Parameters.AddWithValue("@dteIslemTarihi1", Conversions.ToDate(txt_dteTarih1.EditValue));
-            cmd.Parameters.AddWithValue("@dteIslemTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            GridControl1.DataSource = ds.Tables[0];
+            GridControl1.DataSource = frm_liste.sorgu(connection, "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT tbFirma.sKodu, tbFirma.sAciklama AS sFirmaAdi, tbFirmaHareketi.dteIslemTarihi, tbFirmaHareketi.sFisTipi, tbFirmaHareketi.lFisNo, tbFirmaHareketi.sAciklama, tbFirmaHareketi.lBorcTutar, tbFirmaHareketi.lAlacakTutar FROM tbFirmaHareketi INNER JOIN tbFirma ON tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID WHERE tbFirmaHareketi.dteIslemTarihi BETWEEN ? AND ? " + kosul + " ORDER BY tbFirma.sKodu, tbFirmaHareketi.dteIslemTarihi", Conversions.ToDate(txt_dteTarih1.EditValue), Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
             GridControl1.DataMember = null;
         }
 

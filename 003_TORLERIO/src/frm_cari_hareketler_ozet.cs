@@ -10,7 +10,7 @@ namespace TORLERIO
         {
             Name = "frm_cari_hareketler_ozet";
             Text = "Cari Hareketler Özet";
-            Load += (s, e) => listele(sorgu("SELECT tbFirmaHareketi.sFisTipi, COUNT(*) AS nAdet, SUM(lBorcTutar) AS lBorcTutar, SUM(lAlacakTutar) AS lAlacakTutar, SUM(lBorcTutar - lAlacakTutar) AS lBakiye FROM tbFirmaHareketi INNER JOIN tbFirma ON tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID WHERE tbFirma.sKodu = ? GROUP BY tbFirmaHareketi.sFisTipi ORDER BY tbFirmaHareketi.sFisTipi", musterino ?? ""));
+            Load += (s, e) => listele(sorgu(connection, "SELECT tbFirmaHareketi.sFisTipi, COUNT(*) AS nAdet, SUM(lBorcTutar) AS lBorcTutar, SUM(lAlacakTutar) AS lAlacakTutar, SUM(lBorcTutar - lAlacakTutar) AS lBakiye FROM tbFirmaHareketi INNER JOIN tbFirma ON tbFirmaHareketi.nFirmaID = tbFirma.nFirmaID WHERE tbFirma.sKodu = ? GROUP BY tbFirmaHareketi.sFisTipi ORDER BY tbFirmaHareketi.sFisTipi", musterino ?? ""));
         }
     }
 }

@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using System.Data.OleDb;
 using System.Reflection;
 using System.Windows.Forms;
 using Microsoft.VisualBasic.CompilerServices;
@@ -23,18 +22,7 @@ namespace TORLERIO
         // the check boxes chose.
         private void ara()
         {
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            da.SelectCommand = cmd;
-            cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT S.dteSilinmeTarihi, S.sKullaniciAdi, S.sFisTipi, S.lFisNo, S.dteFisTarihi, S.nFirmaID, tbFirma.sKodu AS sFirmaKodu, tbFirma.sAciklama AS sFirmaAdi, S.nStokID, tbStok.sKodu AS sStokKodu, tbStok.sAciklama AS sStokAdi, S.lMiktar, S.lFiyat, S.lTutar FROM tbStokFisiDetayiSilinen S LEFT OUTER JOIN tbFirma ON S.nFirmaID = tbFirma.nFirmaID LEFT OUTER JOIN tbStok ON S.nStokID = tbStok.nStokID WHERE S.dteSilinmeTarihi >= ? ORDER BY S.dteSilinmeTarihi, S.lFisNo";
-            cmd.Parameters.AddWithValue("@dteSilinmeTarihi", Conversions.ToDate(txt_dteFisTarihi1.EditValue).Date);
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            GridControl1.DataSource = ds.Tables[0];
+            GridControl1.DataSource = frm_liste.sorgu(connection, "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT S.dteSilinmeTarihi, S.sKullaniciAdi, S.sFisTipi, S.lFisNo, S.dteFisTarihi, S.nFirmaID, tbFirma.sKodu AS sFirmaKodu, tbFirma.sAciklama AS sFirmaAdi, S.nStokID, tbStok.sKodu AS sStokKodu, tbStok.sAciklama AS sStokAdi, S.lMiktar, S.lFiyat, S.lTutar FROM tbStokFisiDetayiSilinen S LEFT OUTER JOIN tbFirma ON S.nFirmaID = tbFirma.nFirmaID LEFT OUTER JOIN tbStok ON S.nStokID = tbStok.nStokID WHERE S.dteSilinmeTarihi >= ? ORDER BY S.dteSilinmeTarihi, S.lFisNo", Conversions.ToDate(txt_dteFisTarihi1.EditValue).Date);
             GridControl1.DataMember = null;
         }
 

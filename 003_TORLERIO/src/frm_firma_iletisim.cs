@@ -11,7 +11,7 @@ namespace TORLERIO
         {
             Name = "frm_firma_iletisim";
             Text = "Firma İletişim";
-            Load += (s, e) => listele(sorgu("SELECT sIletisimAraci, sIletisimAdresi FROM tbFirmaIletisimi WHERE nFirmaID = ? ORDER BY sIletisimAraci", Convert.ToInt64(musterino)));
+            Load += (s, e) => listele(sorgu(connection, "SELECT sIletisimAraci, sIletisimAdresi FROM tbFirmaIletisimi WHERE nFirmaID = ? ORDER BY sIletisimAraci", Convert.ToInt64(musterino)));
         }
     }
 }

@@ -12,7 +12,7 @@ namespace TORLERIO
         {
             Name = "frm_firma_kart";
             Text = "Firma Kartı";
-            Load += (s, e) => listele(sorgu("SELECT tbFirma.*, tbFirmaSinifi.sSinifKodu1, tbFirmaSinifi.sSinifKodu2, tbFirmaSinifi.sSinifKodu3, tbFirmaSinifi.sSinifKodu4, tbFirmaSinifi.sSinifKodu5 FROM tbFirma LEFT OUTER JOIN tbFirmaSinifi ON tbFirma.nFirmaID = tbFirmaSinifi.nFirmaID WHERE tbFirma.nFirmaID = ?", Convert.ToInt64(nFirmaID)));
+            Load += (s, e) => listele(sorgu(connection, "SELECT tbFirma.*, tbFirmaSinifi.sSinifKodu1, tbFirmaSinifi.sSinifKodu2, tbFirmaSinifi.sSinifKodu3, tbFirmaSinifi.sSinifKodu4, tbFirmaSinifi.sSinifKodu5 FROM tbFirma LEFT OUTER JOIN tbFirmaSinifi ON tbFirma.nFirmaID = tbFirmaSinifi.nFirmaID WHERE tbFirma.nFirmaID = ?", Convert.ToInt64(nFirmaID)));
         }
     }
 }

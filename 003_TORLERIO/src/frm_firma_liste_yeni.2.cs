@@ -1,6 +1,7 @@
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Data.OleDb;
 using System.Windows.Forms;
@@ -48,19 +49,10 @@ namespace TORLERIO
             if (sDepo != "") sql_firma += " AND tbFirma.sDepo = ?";
             if (sSaticiRumuzu != "") sql_firma += " AND tbFirma.sSaticiRumuzu = ?";
 
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            da.SelectCommand = cmd;
-            cmd.CommandText = sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT tbFirma.nFirmaID, tbFirma.sKodu, tbFirma.sAciklama, COALESCE(nOzelIskontosu, 0) AS nOzelIskontosu, COALESCE(lKrediLimiti, 0) AS lKrediLimiti, COALESCE(dteMutabakatTarihi, '01.01.1900') AS dteMutabakatTarihi, COALESCE(nVadeGun, 0) AS nVadeGun, COALESCE(sHitap, '') AS sHitap, COALESCE(sAdres1, '') AS sAdres1, COALESCE(sAdres2, '') AS sAdres2, COALESCE(sSemt, '') AS sSemt, COALESCE(sIl, '') AS sIl, COALESCE(sUlke, '') AS sUlke, COALESCE(sPostaKodu, '') AS sPostaKodu, COALESCE(sVergiDairesi, '') AS sVergiDairesi, COALESCE(sVergiNo, '') AS sVergiNo, COALESCE(nHesapID, 0) AS nHesapID, COALESCE(sOzelNot, '') AS sOzelNot, COALESCE(sKullaniciAdi, '') AS sKullaniciAdi, COALESCE(dteKayitTarihi, '01.01.1900') AS dteKayitTarihi, COALESCE(sFiyatTipi, '') AS sFiyatTipi, COALESCE(sSaticiRumuzu, '') AS sSaticiRumuzu, COALESCE(nOzelIskontosu2, 0) AS nOzelIskontosu2, COALESCE(nOzelIskontosu3, 0) AS nOzelIskontosu3, COALESCE(nOzelIskontosu4, 0) AS nOzelIskontosu4, COALESCE(bAktif, 1) AS bAktif, COALESCE(sDovizCinsi, '') AS sDovizCinsi, COALESCE(nEnlem, 0) AS nEnlem, COALESCE(nBoylam, 0) AS nBoylam, COALESCE(sDepo, '') AS sDepo, COALESCE(sSinifKodu1, '') AS SINIF1, COALESCE(sSinifKodu2, '') AS SINIF2, COALESCE(sSinifKodu3, '') AS SINIF3, COALESCE(sSinifKodu4, '') AS SINIF4, COALESCE(sSinifKodu5, '') AS SINIF5 FROM tbFirma LEFT OUTER JOIN tbFirmaSinifi ON tbFirma.nFirmaID = tbFirmaSinifi.nFirmaID " + sql_firma + " ORDER BY tbFirma.sKodu");
-            if (sDepo != "") cmd.Parameters.AddWithValue("@sDepo", sDepo);
-            if (sSaticiRumuzu != "") cmd.Parameters.AddWithValue("@sSaticiRumuzu", sSaticiRumuzu);
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            return ds;
+            List<object> degerler = new List<object>();
+            if (sDepo != "") degerler.Add(sDepo);
+            if (sSaticiRumuzu != "") degerler.Add(sSaticiRumuzu);
+            return frm_liste.sorgu(connection, sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT tbFirma.nFirmaID, tbFirma.sKodu, tbFirma.sAciklama, COALESCE(nOzelIskontosu, 0) AS nOzelIskontosu, COALESCE(lKrediLimiti, 0) AS lKrediLimiti, COALESCE(dteMutabakatTarihi, '01.01.1900') AS dteMutabakatTarihi, COALESCE(nVadeGun, 0) AS nVadeGun, COALESCE(sHitap, '') AS sHitap, COALESCE(sAdres1, '') AS sAdres1, COALESCE(sAdres2, '') AS sAdres2, COALESCE(sSemt, '') AS sSemt, COALESCE(sIl, '') AS sIl, COALESCE(sUlke, '') AS sUlke, COALESCE(sPostaKodu, '') AS sPostaKodu, COALESCE(sVergiDairesi, '') AS sVergiDairesi, COALESCE(sVergiNo, '') AS sVergiNo, COALESCE(nHesapID, 0) AS nHesapID, COALESCE(sOzelNot, '') AS sOzelNot, COALESCE(sKullaniciAdi, '') AS sKullaniciAdi, COALESCE(dteKayitTarihi, '01.01.1900') AS dteKayitTarihi, COALESCE(sFiyatTipi, '') AS sFiyatTipi, COALESCE(sSaticiRumuzu, '') AS sSaticiRumuzu, COALESCE(nOzelIskontosu2, 0) AS nOzelIskontosu2, COALESCE(nOzelIskontosu3, 0) AS nOzelIskontosu3, COALESCE(nOzelIskontosu4, 0) AS nOzelIskontosu4, COALESCE(bAktif, 1) AS bAktif, COALESCE(sDovizCinsi, '') AS sDovizCinsi, COALESCE(nEnlem, 0) AS nEnlem, COALESCE(nBoylam, 0) AS nBoylam, COALESCE(sDepo, '') AS sDepo, COALESCE(sSinifKodu1, '') AS SINIF1, COALESCE(sSinifKodu2, '') AS SINIF2, COALESCE(sSinifKodu3, '') AS SINIF3, COALESCE(sSinifKodu4, '') AS SINIF4, COALESCE(sSinifKodu5, '') AS SINIF5 FROM tbFirma LEFT OUTER JOIN tbFirmaSinifi ON tbFirma.nFirmaID = tbFirmaSinifi.nFirmaID " + sql_firma + " ORDER BY tbFirma.sKodu"), degerler.ToArray()).DataSet;
         }
 
         private void gorunum_kaydet()

@@ -30,7 +30,7 @@ namespace TORLERIO
             ResumeLayout(false);
         }
 
-        protected DataTable sorgu(string query, params object[] degerler)
+        internal static DataTable sorgu(object connection, string query, params object[] degerler)
         {
             OleDbConnection conn = new OleDbConnection();
             OleDbCommand cmd = new OleDbCommand();
@@ -57,8 +57,8 @@ namespace TORLERIO
         // sum of its credit movements: lKapanan is the closed part, lKalan what stays open.
         protected DataTable faturalar(object nFirmaID)
         {
-            DataTable dt = sorgu("SELECT dteIslemTarihi, sFisTipi, lFisNo, sAciklama, lBorcTutar, lBorcTutar AS lKapanan, lBorcTutar AS lKalan, 0 AS nGun FROM tbFirmaHareketi WHERE nFirmaID = ? AND lBorcTutar > 0 ORDER BY dteIslemTarihi, nFirmaHareketID", Conversions.ToLong(nFirmaID));
-            decimal odenen = Conversions.ToDecimal(sorgu("SELECT COALESCE(SUM(lAlacakTutar), 0) FROM tbFirmaHareketi WHERE nFirmaID = ?", Conversions.ToLong(nFirmaID)).Rows[0][0]);
+            DataTable dt = sorgu(connection, "SELECT dteIslemTarihi, sFisTipi, lFisNo, sAciklama, lBorcTutar, lBorcTutar AS lKapanan, lBorcTutar AS lKalan, 0 AS nGun FROM tbFirmaHareketi WHERE nFirmaID = ? AND lBorcTutar > 0 ORDER BY dteIslemTarihi, nFirmaHareketID", Conversions.ToLong(nFirmaID));
+            decimal odenen = Conversions.ToDecimal(sorgu(connection, "SELECT COALESCE(SUM(lAlacakTutar), 0) FROM tbFirmaHareketi WHERE nFirmaID = ?", Conversions.ToLong(nFirmaID)).Rows[0][0]);
             foreach (DataRow row in dt.Rows)
             {
                 decimal tutar = Conversions.ToDecimal(row["lBorcTutar"]);

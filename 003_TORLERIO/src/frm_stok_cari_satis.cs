@@ -14,7 +14,7 @@ namespace TORLERIO
         {
             Name = "frm_stok_cari_satis";
             Text = "Satış Detayı";
-            Load += (s, e) => listele(sorgu("SELECT tbStokFisiMaster.dteFisTarihi, tbStokFisiMaster.sFisTipi, tbStokFisiMaster.lFisNo, tbStok.sModel, tbStok.sAciklama, tbStokFisiDetayi.lCikisMiktar1, tbStokFisiDetayi.lCikisTutar FROM tbStokFisiMaster INNER JOIN tbStokFisiDetayi ON tbStokFisiMaster.nStokFisiID = tbStokFisiDetayi.nStokFisiID INNER JOIN tbStok ON tbStokFisiDetayi.nStokID = tbStok.nStokID WHERE tbStokFisiMaster.nFirmaID = ? AND tbStokFisiDetayi.lCikisMiktar1 <> 0 AND (? = '' OR tbStokFisiMaster.sFisTipi = ?) ORDER BY tbStokFisiMaster.dteFisTarihi, tbStokFisiMaster.lFisNo", Convert.ToInt64(stokno), fistipi ?? "", fistipi ?? ""));
+            Load += (s, e) => listele(sorgu(connection, "SELECT tbStokFisiMaster.dteFisTarihi, tbStokFisiMaster.sFisTipi, tbStokFisiMaster.lFisNo, tbStok.sModel, tbStok.sAciklama, tbStokFisiDetayi.lCikisMiktar1, tbStokFisiDetayi.lCikisTutar FROM tbStokFisiMaster INNER JOIN tbStokFisiDetayi ON tbStokFisiMaster.nStokFisiID = tbStokFisiDetayi.nStokFisiID INNER JOIN tbStok ON tbStokFisiDetayi.nStokID = tbStok.nStokID WHERE tbStokFisiMaster.nFirmaID = ? AND tbStokFisiDetayi.lCikisMiktar1 <> 0 AND (? = '' OR tbStokFisiMaster.sFisTipi = ?) ORDER BY tbStokFisiMaster.dteFisTarihi, tbStokFisiMaster.lFisNo", Convert.ToInt64(stokno), fistipi ?? "", fistipi ?? ""));
         }
     }
 }

@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using System.Data.OleDb;
 using System.Windows.Forms;
 using Microsoft.VisualBasic.CompilerServices;
 
@@ -15,19 +14,7 @@ namespace TORLERIO
         // purchase price, profit and margin.
         private void dataload()
         {
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            da.SelectCommand = cmd;
-            cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT K.sModel, K.sAciklama, K.lMiktar, K.lSatisTutari, K.lMaliyet, K.lSatisTutari - K.lMaliyet AS lKar, CASE WHEN K.lSatisTutari <> 0 THEN (K.lSatisTutari - K.lMaliyet) * 100 / K.lSatisTutari ELSE 0 END AS nKarYuzdesi FROM (SELECT tbStok.sModel, tbStok.sAciklama, SUM(D.lCikisMiktar1) AS lMiktar, SUM(D.lCikisTutar) AS lSatisTutari, SUM(D.lCikisMiktar1) * COALESCE((SELECT SUM(A.lGirisTutar) / NULLIF(SUM(A.lGirisMiktar1), 0) FROM tbStokFisiDetayi A WHERE A.nStokID = tbStok.nStokID), 0) AS lMaliyet FROM tbStokFisiDetayi D INNER JOIN tbStokFisiMaster M ON D.nStokFisiID = M.nStokFisiID INNER JOIN tbStok ON D.nStokID = tbStok.nStokID WHERE D.lCikisMiktar1 <> 0 AND M.dteFisTarihi BETWEEN ? AND ? GROUP BY tbStok.nStokID, tbStok.sModel, tbStok.sAciklama) K ORDER BY K.sModel";
-            cmd.Parameters.AddWithValue("@dteFisTarihi1", Conversions.ToDate(txt_dteFisTarihi1.EditValue));
-            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteFisTarihi2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            GridControl1.DataSource = ds.Tables[0];
+            GridControl1.DataSource = frm_liste.sorgu(connection, "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT K.sModel, K.sAciklama, K.lMiktar, K.lSatisTutari, K.lMaliyet, K.lSatisTutari - K.lMaliyet AS lKar, CASE WHEN K.lSatisTutari <> 0 THEN (K.lSatisTutari - K.lMaliyet) * 100 / K.lSatisTutari ELSE 0 END AS nKarYuzdesi FROM (SELECT tbStok.sModel, tbStok.sAciklama, SUM(D.lCikisMiktar1) AS lMiktar, SUM(D.lCikisTutar) AS lSatisTutari, SUM(D.lCikisMiktar1) * COALESCE((SELECT SUM(A.lGirisTutar) / NULLIF(SUM(A.lGirisMiktar1), 0) FROM tbStokFisiDetayi A WHERE A.nStokID = tbStok.nStokID), 0) AS lMaliyet FROM tbStokFisiDetayi D INNER JOIN tbStokFisiMaster M ON D.nStokFisiID = M.nStokFisiID INNER JOIN tbStok ON D.nStokID = tbStok.nStokID WHERE D.lCikisMiktar1 <> 0 AND M.dteFisTarihi BETWEEN ? AND ? GROUP BY tbStok.nStokID, tbStok.sModel, tbStok.sAciklama) K ORDER BY K.sModel", Conversions.ToDate(txt_dteFisTarihi1.EditValue), Conversions.ToDate(txt_dteFisTarihi2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
             GridControl1.DataMember = null;
         }
 

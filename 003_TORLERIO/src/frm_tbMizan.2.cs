@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using System.Data.OleDb;
 using System.Windows.Forms;
 using Microsoft.VisualBasic.CompilerServices;
 
@@ -26,21 +25,7 @@ namespace TORLERIO
 
         private DataTable mizan(string kod)
         {
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            da.SelectCommand = cmd;
-            cmd.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT A.sKodu, COALESCE(H.sAciklama, '') AS sAciklama, A.lBorc, A.lAlacak, CASE WHEN A.lBorc > A.lAlacak THEN A.lBorc - A.lAlacak ELSE 0 END AS lBorcBakiye, CASE WHEN A.lAlacak > A.lBorc THEN A.lAlacak - A.lBorc ELSE 0 END AS lAlacakBakiye FROM (SELECT " + kod + " AS sKodu, SUM(F.lBorcTutar) AS lBorc, SUM(F.lAlacakTutar) AS lAlacak FROM tbMuhasebeFisi F INNER JOIN tbHesapPlani P ON F.nHesapID = P.nHesapID WHERE F.dteFisTarihi BETWEEN ? AND ? AND P.sKodu BETWEEN ? AND ? GROUP BY " + kod + ") A LEFT OUTER JOIN tbHesapPlani H ON H.sKodu = A.sKodu ORDER BY A.sKodu";
-            cmd.Parameters.AddWithValue("@dteFisTarihi1", Conversions.ToDate(txt_dteTarih1.EditValue));
-            cmd.Parameters.AddWithValue("@dteFisTarihi2", Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1));
-            cmd.Parameters.AddWithValue("@sKodu1", txt_sHesapKodu1.Text);
-            cmd.Parameters.AddWithValue("@sKodu2", txt_sHesapKodu2.Text);
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            return ds.Tables[0];
+            return frm_liste.sorgu(connection, "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SELECT A.sKodu, COALESCE(H.sAciklama, '') AS sAciklama, A.lBorc, A.lAlacak, CASE WHEN A.lBorc > A.lAlacak THEN A.lBorc - A.lAlacak ELSE 0 END AS lBorcBakiye, CASE WHEN A.lAlacak > A.lBorc THEN A.lAlacak - A.lBorc ELSE 0 END AS lAlacakBakiye FROM (SELECT " + kod + " AS sKodu, SUM(F.lBorcTutar) AS lBorc, SUM(F.lAlacakTutar) AS lAlacak FROM tbMuhasebeFisi F INNER JOIN tbHesapPlani P ON F.nHesapID = P.nHesapID WHERE F.dteFisTarihi BETWEEN ? AND ? AND P.sKodu BETWEEN ? AND ? GROUP BY " + kod + ") A LEFT OUTER JOIN tbHesapPlani H ON H.sKodu = A.sKodu ORDER BY A.sKodu", Conversions.ToDate(txt_dteTarih1.EditValue), Conversions.ToDate(txt_dteTarih2.EditValue).Date.AddDays(1).AddMilliseconds(-1), txt_sHesapKodu1.Text, txt_sHesapKodu2.Text);
         }
 
         // Writes the grid of the active tab to the file the user picks.

@@ -19,17 +19,7 @@ namespace TORLERIO
 
         private DataTable sorgu(string query)
         {
-            OleDbConnection conn = new OleDbConnection();
-            OleDbCommand cmd = new OleDbCommand();
-            OleDbDataAdapter da = new OleDbDataAdapter();
-            conn.ConnectionString = Conversions.ToString(connection);
-            cmd.Connection = conn;
-            cmd.CommandText = sorgu_query(query);
-            da.SelectCommand = cmd;
-            DataSet ds = new DataSet();
-            da.Fill(ds, "TABLE1");
-            conn.Close();
-            return ds.Tables[0];
+            return frm_liste.sorgu(connection, sorgu_query(query));
         }
 
         // The stock items with the accounts they post to (purchase 6, sale 13), an order quantity
