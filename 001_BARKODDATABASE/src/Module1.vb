@@ -39,7 +39,7 @@ Public Module Module1
     Private Declare Function CreateThreadForRegister Lib "kernel32" Alias "CreateThread" (ByVal lpThreadAttributes As Long, ByVal dwStackSize As Long, ByVal lpStartAddress As Long, ByVal lpParameter As Long, ByVal dwCreationFlags As Long, ByVal lpThreadID As Long) As Long
     Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Long, ByVal dwMilliseconds As Long) As Long
     Private Declare Function GetExitCodeThread Lib "kernel32" (ByVal hThread As Long, ByVal lpExitCode As Long) As Long
-    Private Declare Sub ExitThread Lib "kernel32" (ByVal dwExitCode As Long)
+    Private Declare Function TerminateThread Lib "kernel32" (ByVal hThread As Long, ByVal dwExitCode As Long) As Long
     Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Long) As Long
     Private Declare Function FreeLibraryRegister Lib "kernel32" Alias "FreeLibrary" (ByVal hLibModule As Long) As Long
 
@@ -94,9 +94,9 @@ Public Module Module1
 
                     ' If register failed then
                     If lThreadWaitCode = 0 Then
-                        ' Terminate the library.
+                        ' End the registering thread, which is still running.
                         GetExitCodeThread(lHwndTry, lThreadExitCode)
-                        ExitThread(lThreadExitCode)
+                        TerminateThread(lHwndTry, lThreadExitCode)
                         ' Reached when the wait did not return WAIT_OBJECT_0 within 10000 ms,
                         ' either from a timeout or a failed wait. A False comparison converts
                         ' to 0.

@@ -1,6 +1,6 @@
 /* Stand-in for Windows' kernel32 on Linux (Mono): the calls 001 Module1.Register makes
    (LoadLibraryA, GetProcAddress, CreateThread, WaitForSingleObject, GetExitCodeThread,
-   ExitThread, CloseHandle, FreeLibrary), done with dlopen/dlsym and a POSIX thread.
+   TerminateThread, CloseHandle, FreeLibrary), done with dlopen/dlsym and a POSIX thread.
    Mono's dllmap (BARKODDATABASE.dll.config) points "kernel32" at this library.
    The callers declare handles and results as Long, so results are 64 bits wide. */
 #include <dlfcn.h>
@@ -20,7 +20,7 @@ typedef struct {
     THREADPROC proc;
     void *param;
     uint32_t exit_code;
-    int done, closed;
+    int done, gone, closed;     /* done: the handle is signalled; gone: the thread has ended */
 } THREAD;
 
 #define STILL_ACTIVE 259
@@ -45,25 +45,40 @@ LONGRES FreeLibrary(void *module)
     return module != NULL && dlclose(module) == 0;
 }
 
+/* Signals the handle with the thread's exit code, once. */
 static void finish(THREAD *t, uint32_t code)
 {
+    pthread_mutex_lock(&t->lock);
+    if (!t->done) {
+        t->exit_code = code;
+        t->done = 1;
+        pthread_cond_broadcast(&t->ended);
+    }
+    pthread_mutex_unlock(&t->lock);
+}
+
+/* Runs when the thread ends, by returning or by TerminateThread's cancel. */
+static void gone(void *arg)
+{
+    THREAD *t = arg;
     int free_it;
     pthread_mutex_lock(&t->lock);
-    t->exit_code = code;
-    t->done = 1;
+    t->gone = 1;
     free_it = t->closed;
     pthread_cond_broadcast(&t->ended);
     pthread_mutex_unlock(&t->lock);
     if (free_it) free(t);
 }
 
-static __thread THREAD *current;
-
 static void *run(void *arg)
 {
     THREAD *t = arg;
-    current = t;
-    finish(t, t->proc(t->param));
+    pthread_cleanup_push(gone, t);
+    pthread_setcanceltype(PTHREAD_CANCEL_ASYNCHRONOUS, NULL);
+    uint32_t code = t->proc(t->param);
+    pthread_setcanceltype(PTHREAD_CANCEL_DEFERRED, NULL);
+    finish(t, code);
+    pthread_cleanup_pop(1);
     return NULL;
 }
 
@@ -115,11 +130,17 @@ LONGRES GetExitCodeThread(THREAD *t, uint32_t *exit_code)
     return 1;
 }
 
-/* Ends the calling thread, as kernel32's does. */
-void ExitThread(uint32_t code)
+/* Ends the given thread wherever it is, with the given exit code, as kernel32's does; returns
+   once it has ended, so that FreeLibrary after it does not unload code the thread still runs. */
+LONGRES TerminateThread(THREAD *t, uint32_t code)
 {
-    if (current) finish(current, code);
-    pthread_exit(NULL);
+    if (t == NULL) return 0;
+    finish(t, code);
+    pthread_mutex_lock(&t->lock);
+    if (!t->gone) pthread_cancel(t->id);
+    while (!t->gone) pthread_cond_wait(&t->ended, &t->lock);
+    pthread_mutex_unlock(&t->lock);
+    return 1;
 }
 
 LONGRES CloseHandle(THREAD *t)
@@ -128,7 +149,7 @@ LONGRES CloseHandle(THREAD *t)
     if (t == NULL) return 0;
     pthread_mutex_lock(&t->lock);
     t->closed = 1;
-    free_it = t->done;
+    free_it = t->gone;
     pthread_mutex_unlock(&t->lock);
     if (free_it) free(t);
     return 1;

@@ -22,4 +22,16 @@ Public Class Part001Tests
         Assert.Equal(stRegisterStatus.stNotAValidActiveXComponent, CType(Register(Path.Combine(sKlasor, "libkernel32.so")), stRegisterStatus))
     End Sub
 
+    <Fact>
+    Public Sub Register_EndsARegistrationThatTakesLongerThanTenSeconds()
+        ' DllRegisterServer sleeps 15 s: Register ends that thread after its 10-second wait and returns.
+        Dim sDosya = Path.Combine(sKlasor, "libregyavas.so")
+        File.Delete(sDosya & ".mark")
+        Dim sure = Stopwatch.StartNew()
+        Assert.Equal(stRegisterStatus.stActiveXComponentRegistrationFailed, CType(Register(sDosya), stRegisterStatus))
+        Assert.InRange(sure.Elapsed.TotalSeconds, 10, 12)
+        Threading.Thread.Sleep(6000)
+        Assert.False(File.Exists(sDosya & ".mark"))
+    End Sub
+
 End Class
