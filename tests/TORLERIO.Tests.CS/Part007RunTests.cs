@@ -30,13 +30,15 @@ namespace TORLERIO.Tests
 				Click(e, new Point(r.Width / 2, r.Height / 2));
 			}
 
-			/// <summary>Clicks at p in the element's own coordinates.</summary>
+			/// <summary>Clicks at p in the element's own coordinates, through the window's mouse
+			/// messages (Mono selects the control on each press).</summary>
 			public void Click(UIElement e, Point p)
 			{
 				Rectangle r = e.ElementToContainer();
-				MouseEventArgs a = new MouseEventArgs(MouseButtons.Left, 1, r.X + p.X, r.Y + p.Y, 0);
-				OnMouseDown(a);
-				OnMouseUp(a);
+				IntPtr at = (IntPtr)(((r.Y + p.Y) << 16) | (r.X + p.X));
+				Message down = Message.Create(Handle, 0x201, (IntPtr)1, at), up = Message.Create(Handle, 0x202, IntPtr.Zero, at);   // WM_LBUTTONDOWN, UP
+				WndProc(ref down);
+				WndProc(ref up);
 				Application.DoEvents();
 			}
 
@@ -149,6 +151,26 @@ namespace TORLERIO.Tests
 			}, text);
 			Assert.Equal("ac", text.Text);
 			Assert.Equal("ac", seen[seen.Count - 1]);
+		}
+
+		[Fact]
+		public void AClickOnAnotherElementValidatesTheTextBoxAndItsBindingWritesBack()
+		{
+			UITextBox text = new UITextBox();
+			UIButton button = new UIButton();
+			DataTable table = new DataTable();
+			table.Columns.Add("Ad", typeof(string));
+			table.Rows.Add("");
+			text.DataBindings.Add("Text", "Ad");   // OnValidation
+			text.DataContext = table;
+			OnForm(h =>
+			{
+				h.Click(text);
+				h.Type("ab");
+				h.Click(button);
+				Assert.Same(button, h.FocusedElement);
+			}, button, text);   // the button first: a click must not hand focus to the first element
+			Assert.Equal("ab", table.Rows[0]["Ad"]);
 		}
 
 		[Fact]

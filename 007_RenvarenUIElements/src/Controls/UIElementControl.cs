@@ -1079,11 +1079,12 @@ namespace Renvaren.UIElements.Controls
         /// <summary>
         /// Where the window procedure is not hooked, focus that arrives by Tab starts at the first
         /// (Shift: last) element, as NativeWndProc does on WM_SETFOCUS. Mono always passes forward,
-        /// so the Shift key is read too.
+        /// so the Shift key is read too. Mono also selects the control on every click; while it
+        /// has focus already, the clicked element takes focus in OnMouseUp (SetFocusedElement).
         /// </summary>
         protected override void Select(bool directed, bool forward)
         {
-            if (directed && !NativeMethods.IsWindows && m_elementCtrl is UIPanel)
+            if (directed && !m_focused && !NativeMethods.IsWindows && m_elementCtrl is UIPanel)
                 m_focusedElement = ((UIPanel)m_elementCtrl).Children.GetNextByTabIndex(null, forward && (ModifierKeys & Keys.Shift) == 0, true, true);
             base.Select(directed, forward);
         }
