@@ -140,6 +140,9 @@ namespace Renvaren.UIElements.Example
 			list.DataSource = table;
 			list.SelectedIndexChanged += delegate { Log("list " + table.Rows[list.SelectedIndex]["Ad"]); };
 			c.Add(list);
+			text.DataBindings.Add("Text", "Ad");   // the current row's name, written back when the text box is left
+			text.DataContext = table;
+			table.ColumnChanged += delegate(object s, DataColumnChangeEventArgs e) { Log("data " + e.Row["Ad"]); };
 			UIOptionView options = At(new UIOptionView(), 520, 130, 260, 130);
 			OptionSection section = new OptionSection();
 			section.Title = "Ayarlar";
