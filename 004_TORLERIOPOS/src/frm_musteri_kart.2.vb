@@ -128,6 +128,37 @@ Partial Public Class frm_musteri_kart
             _Satir = Nothing
         End If
     End Sub
+    ''' <summary>
+    ''' A new child is saved at once; tbMusteriCocugu_kaydet_yeni gives it a name of its own, which
+    ''' the user types over in the list.
+    ''' </summary>
+    Private Sub tbMusteriCocugu_ekle()
+        tbMusteriCocugu_kaydet_yeni(nMusteriID, "", "", 0, Today, "", "")
+        ds_tbMusteriCocugu = Dataload_tbMusteriCocugu(nMusteriID)
+        Me.GridControl3.DataSource = ds_tbMusteriCocugu.Tables(0)
+        tbMusteriCocugu_satir_info()
+    End Sub
+
+    Private Sub GridView3_FocusedRowChanged(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs) Handles GridView3.FocusedRowChanged
+        tbMusteriCocugu_satir_info()
+    End Sub
+
+    ' An edited child is saved under the name it had when its row was focused.
+    Private Sub GridView3_CellValueChanged(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs) Handles GridView3.CellValueChanged
+        Dim _Satir As DataRow = GridView3.GetDataRow(e.RowHandle)
+        tbMusteriCocugu_kaydet_duzelt(nMusteriID, hucre(_Satir.Item("sAdi")), hucre(_Satir.Item("sSoyadi")), hucre(_Satir.Item("nCinsiyet")), hucre(_Satir.Item("dteDogumTarihi")), hucre(_Satir.Item("sDogumYeri")), hucre(_Satir.Item("sOzelNot")), sCocukAdi, sCocukSoyadi)
+        tbMusteriCocugu_satir_info()
+    End Sub
+
+    ''' <summary>
+    ''' A cell's value, an empty one (DBNull) as Nothing, which reaches a String, Long or Date
+    ''' parameter as its empty value.
+    ''' </summary>
+    Private Function hucre(ByVal deger As Object) As Object
+        If IsDBNull(deger) Then Return Nothing
+        Return deger
+    End Function
+
     Private Sub tbMusteriCocugu_Satir_sil()
         If GridView3.RowCount > 0 Then
             Dim _Satir As DataRow
@@ -135,7 +166,7 @@ Partial Public Class frm_musteri_kart
             _Satir = GridView3.GetDataRow(GridView3.FocusedRowHandle)
             nFocusedRowHandle = GridView3.FocusedRowHandle
             If DevExpress.XtraEditors.XtraMessageBox.Show(_Satir.Item("sAdi") & vbTab & _Satir.Item("sSoyadi") & KeyCode.Sorgu_sDil(" İsimli Çocuk Kaydını Silmek istediğinize Emin misiniz...?", sDil), KeyCode.Sorgu_sDil("Dikkat", sDil), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then _
-                tbMusteriCocugu_kaydet_Sil(nMusteriID, _Satir.Item("sAdi"), _Satir.Item("sSoyadi"), _Satir.Item("nCinsiyet"), _Satir.Item("dteDogumTarihi"), _Satir.Item("sDogumYeri"), _Satir.Item("sOzelNot"))
+                tbMusteriCocugu_kaydet_Sil(nMusteriID, hucre(_Satir.Item("sAdi")), hucre(_Satir.Item("sSoyadi")), hucre(_Satir.Item("nCinsiyet")), hucre(_Satir.Item("dteDogumTarihi")), hucre(_Satir.Item("sDogumYeri")), hucre(_Satir.Item("sOzelNot")))
 
             ds_tbMusteriCocugu = Dataload_tbMusteriCocugu(nMusteriID)
 
@@ -179,6 +210,12 @@ Partial Public Class frm_musteri_kart
 #End Region
 
 #Region " tbMusteriResim "
+
+    ' A picture's caption or order edited in the list is saved at once.
+    Private Sub GridView6_CellValueChanged(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs) Handles GridView6.CellValueChanged
+        Dim _Satir As DataRow = GridView6.GetDataRow(e.RowHandle)
+        tbMusteriResim_kaydet_duzelt(_Satir.Item("nMusteriResimID"), nMusteriID, hucre(_Satir.Item("sAciklama")), hucre(_Satir.Item("nSira")), kullanici, Now)
+    End Sub
 
     Private Sub tbMusteriResim_Satir_sil()
         If GridView6.RowCount > 0 Then
@@ -438,8 +475,16 @@ Partial Public Class frm_musteri_kart
         dataload_tablo(ds_tbMusteriNufusu, "tbMusteriNufusu", nMusteriID)
     End Sub
 
+    ''' <summary>
+    ''' The customer's classes; each class column picks from tbMSinif as it is now.
+    ''' </summary>
     Sub Dataload_tbMusteriSinifi(ByVal nMusteriID As String)
         dataload_tablo(ds_tbMusteriSinifi, "tbMusteriSinifi", nMusteriID)
+        GridControl11.DataSource = ds_tbMusteriSinifi.Tables(0)
+        Dim siniflar As DataTable = sorgu("SELECT sSinifKodu, sAciklama FROM tbMSinif ORDER BY sSinifKodu").Tables(0)
+        For Each kolon As GridColumn In GridView11.Columns
+            If kolon.FieldName.StartsWith("sSinifKodu", StringComparison.OrdinalIgnoreCase) Then kolon.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemLookUpEdit With {.DataSource = siniflar, .ValueMember = "sSinifKodu", .DisplayMember = "sAciklama"}
+        Next
     End Sub
 
     Function Dataload_tbMusteriKarti(ByVal nMusteriID As String) As DataSet

@@ -45,10 +45,15 @@ Partial Public Class frm_musteri_kart
 
     Private Sub BarButtonItem1_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem1.ItemClick
         ' A cell still being typed in reaches its row only when its editor is posted.
-        For Each gorunum In {GridView2, GridView7, GridView8, GridView9, GridView10}
+        For Each gorunum In {GridView2, GridView7, GridView8, GridView9, GridView10, GridView11, GridView3, GridView6}
             gorunum.PostEditor()
         Next
         kaydet_tumu()
+    End Sub
+
+    ' Adds a row to the list on the open page (Çocuklar).
+    Private Sub BarButtonItem3_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem3.ItemClick
+        If XtraTabControl1.SelectedTabPage Is XtraTabPage9 Then tbMusteriCocugu_ekle()
     End Sub
 
     ' Deletes the focused row of the list on the open page, after confirmation.

@@ -5,6 +5,7 @@ Partial Public Class frm_musteri_kart
     Friend WithEvents BarManager1 As DevExpress.XtraBars.BarManager
     Friend WithEvents BarButtonItem1 As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents BarButtonItem2 As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarButtonItem3 As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents BarButtonItem12 As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
@@ -43,6 +44,7 @@ Partial Public Class frm_musteri_kart
         Me.BarManager1 = New DevExpress.XtraBars.BarManager(Me.components)
         Me.BarButtonItem1 = New DevExpress.XtraBars.BarButtonItem
         Me.BarButtonItem2 = New DevExpress.XtraBars.BarButtonItem
+        Me.BarButtonItem3 = New DevExpress.XtraBars.BarButtonItem
         Me.BarButtonItem12 = New DevExpress.XtraBars.BarButtonItem
         Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl
         Me.LabelControl1 = New DevExpress.XtraEditors.LabelControl
@@ -92,9 +94,11 @@ Partial Public Class frm_musteri_kart
         '
         'BarManager1
         '
-        Me.BarManager1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarButtonItem1, Me.BarButtonItem2, Me.BarButtonItem12})
+        Me.BarManager1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarButtonItem1, Me.BarButtonItem3, Me.BarButtonItem2, Me.BarButtonItem12})
         Me.BarButtonItem1.Caption = "Kaydet"
         Me.BarButtonItem1.Name = "BarButtonItem1"
+        Me.BarButtonItem3.Caption = "Satır Ekle"
+        Me.BarButtonItem3.Name = "BarButtonItem3"
         Me.BarButtonItem2.Caption = "Satırı Sil"
         Me.BarButtonItem2.Name = "BarButtonItem2"
         Me.BarButtonItem12.Caption = "Sınıf Tanımları"
@@ -176,7 +180,6 @@ Partial Public Class frm_musteri_kart
         Me.GridControl11.Name = "GridControl11"
         Me.GridView11.GridControl = Me.GridControl11
         Me.GridView11.Name = "GridView11"
-        Me.GridView11.OptionsBehavior.Editable = False
         Me.GridView11.OptionsView.ShowGroupPanel = False
         Me.XtraTabPage7.Controls.Add(Me.GridControl1)
         Me.XtraTabPage7.Name = "XtraTabPage7"
@@ -206,7 +209,6 @@ Partial Public Class frm_musteri_kart
         Me.GridControl3.Name = "GridControl3"
         Me.GridView3.GridControl = Me.GridControl3
         Me.GridView3.Name = "GridView3"
-        Me.GridView3.OptionsBehavior.Editable = False
         Me.GridView3.OptionsView.ShowGroupPanel = False
         Me.XtraTabPage10.Controls.Add(Me.GridControl5)
         Me.XtraTabPage10.Name = "XtraTabPage10"
@@ -226,7 +228,6 @@ Partial Public Class frm_musteri_kart
         Me.GridControl6.Name = "GridControl6"
         Me.GridView6.GridControl = Me.GridControl6
         Me.GridView6.Name = "GridView6"
-        Me.GridView6.OptionsBehavior.Editable = False
         Me.GridView6.OptionsView.ShowGroupPanel = False
         '
         'frm_musteri_kart

@@ -8,9 +8,9 @@ Partial Public Class frm_tbSinif
     ''' it. Parents are therefore looked up after every row exists, and the order of the inserts has
     ''' no effect on the links. Each statement goes through sorgula_Decimal(sorgu_query(...)) on its
     ''' own, and the method opens no transaction around them, so rows inserted before a failing
-    ''' statement stay in the table. Nothing here checks whether the codes already exist: a second
-    ''' run adds a second row for every code, and the DELETE before the UPDATE keeps only the first
-    ''' (lowest ID) row of each code, so the UPDATE finds one parent per code.
+    ''' statement stay in the table. Nothing here checks whether the codes already exist. Unless the
+    ''' table itself rejects duplicate codes, a second run adds a second row for every code, and the
+    ''' final UPDATE then meets the uniqueness rule described there.
     ''' </summary>
     Private Sub tbSinifAgaciOlustur()
         sorgula_Decimal(sorgu_query("INSERT INTO tbSSinif5 " & _
@@ -861,16 +861,15 @@ Partial Public Class frm_tbSinif
         ' only after this insert. 'ANA' is the code that groups 1 to 7 name as their parent, so
         ' this row must keep exactly that code. Trailing spaces aside, any other spelling leaves
         ' the top-level groups without a match, and the UPDATE gives them the fallback value
-        ' 0 (no parent), the same as the root row itself.
+        ' described there.
         sorgula_Decimal(sorgu_query("INSERT INTO tbSSinif5 " & _
                                     "                      (sSinifKodu, sAciklama, sUstSinifKodu) VALUES ('ANA      ',	'GRUP AĞACI','')"))
-        sorgula_Decimal(sorgu_query("DELETE FROM tbSSinif5 WHERE ID NOT IN (SELECT MIN(ID) FROM tbSSinif5 GROUP BY sSinifKodu)"))
         sorgula_Decimal(sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " & _
                                     "UPDATE    tbSSinif5 " & _
                                     "SET              ParentID = " & _
                                     "                          ISNULL((SELECT     ID " & _
                                     "                            FROM          tbSSinif5 T " & _
-                                    "                            WHERE      T.sSinifKodu = tbsSinif5.sUstSinifKodu),0)"))
+                                    "                            WHERE      T.sSinifKodu = tbsSinif5.sUstSinifKodu),1)"))
         ' Reached only after every call above has returned. Both the message text and the caption
         ' are passed through Sorgu_sDil together with sDil.
         DevExpress.XtraEditors.XtraMessageBox.Show(Sorgu_sDil("İşlem Başarıyla Tamamlandı...", sDil), Sorgu_sDil("Dikkat", sDil))

@@ -356,6 +356,14 @@ namespace DevExpress.XtraGrid.Views.Grid
             grid.CellValueChanged += (s, e) =>
             {
                 if (syncing || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+                // Mono's combo cell stores the picked item's text: a lookup cell takes that item's value.
+                var cell = grid.Rows[e.RowIndex].Cells[e.ColumnIndex];
+                Dictionary<string, string> map;
+                if (cell is DataGridViewComboBoxCell && lookupTexts.TryGetValue(grid.Columns[e.ColumnIndex].DataPropertyName, out map))
+                {
+                    var picked = map.FirstOrDefault(p => p.Value == Convert.ToString(cell.Value));
+                    if (picked.Key != null) { syncing = true; try { cell.Value = picked.Key; } finally { syncing = false; } }
+                }
                 var col = Columns.ColumnByFieldName(grid.Columns[e.ColumnIndex].DataPropertyName);
                 CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(e.RowIndex, col, grid.Rows[e.RowIndex].Cells[e.ColumnIndex].Value));
                 RefreshFooter();
@@ -375,6 +383,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (OptionsSelection.MultiSelect && selected.Contains(RowObject(e.RowIndex))) SetFocused(e.RowIndex, true);
                 else FocusedRowHandle = e.RowIndex;
             };
+            // Mono leaves the current cell where it was when a row header is clicked.
+            grid.RowHeaderMouseClick += (s, e) => { if (e.RowIndex >= 0 && e.Button == MouseButtons.Left) FocusedRowHandle = e.RowIndex; };
             grid.VisibleChanged += (s, e) => { if (grid.Visible && bindPending) Bind(); };
             grid.DoubleClick += (s, e) => DoubleClick?.Invoke(this, e);
             grid.Click += (s, e) => Click?.Invoke(this, e);
