@@ -97,6 +97,9 @@ INSERT INTO tbMuhasebeFisNo (lSonMahsupNo1) SELECT 0 WHERE NOT EXISTS (SELECT 1 
 INSERT INTO tbParamStok (nEanSabiti, nEanSonSiraNo) SELECT 8690000, 0 WHERE NOT EXISTS (SELECT 1 FROM tbParamStok);
 INSERT INTO tbParamAlSiparis (lSonSiparisNo) SELECT 0 WHERE NOT EXISTS (SELECT 1 FROM tbParamAlSiparis);
 INSERT INTO tbParamVerSiparis (lSonSiparisNo) SELECT 0 WHERE NOT EXISTS (SELECT 1 FROM tbParamVerSiparis);
+-- the empty class (sSinifKodu ''): a stock item saved without a class still meets its class tables in the
+-- price list's joins
+DO $$ BEGIN FOR i IN 1..15 LOOP EXECUTE format('INSERT INTO tbSSinif%s (sSinifKodu, sAciklama) SELECT '''', '''' WHERE NOT EXISTS (SELECT 1 FROM tbSSinif%s WHERE sSinifKodu = '''')', i, i); END LOOP; END $$;
 -- cash register link (004 AppYazarKasa): firm phone and balance read by the customer exports, and the
 -- sales lines the register readers save (intersatiskayit*, one column per argument)
 ALTER TABLE tbFirmaIletisimi ADD COLUMN IF NOT EXISTS sIletisimAraci citext, ADD COLUMN IF NOT EXISTS sIletisimAdresi citext;

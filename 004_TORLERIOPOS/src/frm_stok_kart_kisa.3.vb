@@ -46,7 +46,7 @@ Partial Public Class frm_stok_kart_kisa
     ''' </summary>
     Private Sub kaydet()
         nStokID = tbStok_kaydet_yeni(txt_sKodu.Text, txt_sAdi.Text, txt_sKisaAdi.Text, 0, "", "", txt_sRenk.EditValue & "", txt_sBeden.EditValue & "", txt_sKavala.EditValue & "", txt_sBirimCinsi1.EditValue & "", txt_sBirimCinsi1.EditValue & "", 0, txt_sKdvTipi.EditValue & "", 0, 0, sorgu_sayi(txt_lAzamiMiktar.EditValue & "", 0), "", 0, txt_sKodu.Text, kullanici, Now, 1, "", 0, IIf(txt_OTVvar.Checked, 1, 0), txt_sOTVtipi.EditValue & "", 0, 0, "0", sorgu_sayi(txt_nAgirlik.EditValue & "", 0))
-        tbStokSinifi_kaydet_yeni(nStokID, sec_sSinifKodu.EditValue & "", "", "", "", "", "", "", "", "", "", "", "", "", "", "")
+        tbStokSinifi_kaydet_yeni(nStokID, sec_sSinifKodu.EditValue & "", sec_sSinifKodu2.EditValue & "", sec_sSinifKodu3.EditValue & "", sec_sSinifKodu4.EditValue & "", "", "", "", "", "", "", "", "", "", "", "")
         If txt_sBarkod.Text <> "" Then tbStokBarkodu_kaydet_yeni(nStokID, txt_sBarkod.Text, 0, 0, "", "")
         Dim fiyatlar() As DevExpress.XtraEditors.CalcEdit = {txt_lFiyat1, txt_lFiyat2, txt_lFiyat3, txt_lFiyat4, txt_lFiyatM, txt_lFiyatA}
         Dim tipler() As DevExpress.XtraEditors.LookUpEdit = {sec_sFiyatTipi1, sec_sFiyatTipi2, sec_sFiyatTipi3, sec_sFiyatTipi4, sec_sFiyatTipiM, sec_sFiyatTipiA}

@@ -382,6 +382,39 @@ Public Class Part004StockTests
         End Using
     End Sub
 
+    ' frm_stok_kart_kisa, then frm_stok_liste_fiyat: cards saved with classes 1 to 4 and with none
+    ' are listed by code and by name.
+    <Fact>
+    Public Sub StokKartKisa_SavedCardsAreListedInThePriceList()
+        For Each kod In {"T004S-N1", "T004S-N2"}
+            Using frm = KisaKart()
+                frm.Show()
+                If kod = "T004S-N1" Then
+                    frm.SimpleButton4.PerformClick()
+                    For Each sec In {frm.sec_sSinifKodu1, frm.sec_sSinifKodu2, frm.sec_sSinifKodu3, frm.sec_sSinifKodu4}
+                        sec.EditValue = "T4"
+                    Next
+                    frm.btn_Kaydet.PerformClick()
+                End If
+                frm.txt_sKodu.Text = kod
+                frm.txt_sAdi.Text = kod & " KARTTAN"
+                frm.SimpleButton1.PerformClick()
+            End Using
+        Next
+        Assert.Equal("T4|T4|T4|T4|", String.Join("|", Tablo("SELECT sSinifKodu1, sSinifKodu2, sSinifKodu3, sSinifKodu4, sSinifKodu5 FROM tbStokSinifi WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu = 'T004S-N1')").Rows(0).ItemArray))
+        For Each konum In {"Kod", "Ad"}
+            Using frm As New frm_stok_liste_fiyat
+                frm.connection = Baglanti
+                frm.Show()
+                frm.txt_ara.EditValue = "T004S-N"
+                frm.sec_konum.Text = konum
+                frm.sec_kriter.Text = "Başlar"
+                frm.SimpleButton3.PerformClick()
+                Assert.Equal({"T004S-N1", "T004S-N2"}, Satirlar(frm.GridView1, "sKodu"))
+            End Using
+        Next
+    End Sub
+
     ' frm_stok_kart_kisa: the training calendar books the sessions on the checked weekdays.
     <Fact>
     Public Sub StokKartKisa_BooksTheTrainingSessionsOnTheCheckedDays()
