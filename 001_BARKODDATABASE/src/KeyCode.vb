@@ -99,11 +99,14 @@ Public Module KeyCode
         Return sorgula_Decimal(query)
     End Function
 
-    ' Tabloda sOnEk ile başlayıp sSonEk ile biten en büyük sKodu (bUzunluk ise nUzunluk karakterlik olanlar); yoksa ""
+    ' Tabloda sOnEk ile başlayıp sSonEk ile biten en büyük sKodu (bUzunluk ise nUzunluk karakterlik olanlar);
+    ' yoksa nUzunluk karaktere sıfırla doldurulmuş ön ek ("01", 5 -> "01000"), sayaç oradan başlar
     Public Function sorgu_sKodu_bul(ByVal sTablo As String, ByVal bUzunluk As Boolean, ByVal sOnEk As String, ByVal sSonEk As String, ByVal nUzunluk As Integer) As String
         Dim query As String = "SELECT MAX(sKodu) FROM " & sTablo & " WHERE sKodu LIKE ?"
         If bUzunluk Then query = query & " AND LEN(sKodu) = ?"
-        Return sorgu_deger(query, sOnEk & "%" & sSonEk, nUzunluk).ToString
+        Dim sKodu As String = sorgu_deger(query, sOnEk & "%" & sSonEk, nUzunluk).ToString
+        If sKodu = "" Then sKodu = sOnEk.PadRight(nUzunluk - Len(sSonEk), "0"c) & sSonEk
+        Return sKodu
     End Function
 
     ' EAN-13 kontrol hanesi (12 hane): soldan tek sıradakiler 1, çift sıradakiler 3 ile çarpılır

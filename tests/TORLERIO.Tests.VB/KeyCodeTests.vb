@@ -1,6 +1,6 @@
 Imports BARKOD_DATABASE
 
-' KeyCode.yetki_kontrol against tbKullaniciYetkisi (database started by stubs/SqlServer/start)
+' KeyCode.yetki_kontrol against tbKullaniciYetkisi, sorgu_sKodu_bul against tbStok (database started by stubs/SqlServer/start)
 Public Class KeyCodeTests
 
     <Fact>
@@ -14,6 +14,13 @@ Public Class KeyCodeTests
         Finally
             KeyCode.sorgula_Decimal("DELETE tbKullaniciYetkisi WHERE sKullaniciAdi = '" & kullanici & "'")
         End Try
+    End Sub
+
+    ' No code with the prefix yet: the prefix padded with zeros, so the next code is prefix + 1.
+    <Fact>
+    Public Sub SorguSKoduBul_GivesThePaddedPrefixWhenNoCodeMatches()
+        KeyCode.connection = "Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO;User ID=sa;Password=torlerio"
+        Assert.Equal("K16Y.0000", KeyCode.sorgu_sKodu_bul("tbStok", True, "K16Y.", "", 9))
     End Sub
 
 End Class

@@ -18,9 +18,9 @@ Friend Module Part004Veri
 
     Friend Sub Temizle()
         For Each t As String In New String() {"tbStokBarkodu", "tbStokSinifi", "tbStokFiyati", "tbStokFisiDetayi", "tbStokEgitimTakvimi", "tbStokAlternatif"}
-            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998'))")
+            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%' OR sAciklama LIKE 'T004S%')")
         Next
-        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998')")
+        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%' OR sAciklama LIKE 'T004S%'")
         For i As Integer = 1 To 15
             Calistir("DELETE FROM tbSSinif" & i & " WHERE sSinifKodu LIKE 'T4%'")
             Calistir("INSERT INTO tbSSinif" & i & " (sSinifKodu, sAciklama) VALUES ('T4', 'TEST SINIF " & i & "')")
@@ -380,6 +380,23 @@ Public Class Part004StockTests
             Assert.Equal("T4", frm.sec_sSinifKodu.EditValue)
             Assert.False(frm.GroupControl1.Visible)
         End Using
+    End Sub
+
+    ' frm_stok_kart_kisa: two weighed cards (T) get two codes, the second the first + 1.
+    <Fact>
+    Public Sub StokKartKisa_GivesEachWeighedCardTheNextCode()
+        Dim kodlar As New List(Of String)
+        For i As Integer = 1 To 2
+            Using frm = KisaKart()
+                frm.Show()
+                frm.MenuItem6.PerformClick()
+                kodlar.Add(frm.txt_sKodu.Text)
+                frm.txt_sAdi.Text = "T004S TARTILI " & i
+                frm.SimpleButton1.PerformClick()
+            End Using
+        Next
+        Assert.StartsWith("01", kodlar(0))
+        Assert.Equal((CInt(kodlar(0)) + 1).ToString("00000"), kodlar(1))
     End Sub
 
     ' frm_stok_kart_kisa, then frm_stok_liste_fiyat: cards saved with classes 1 to 4 and with none
