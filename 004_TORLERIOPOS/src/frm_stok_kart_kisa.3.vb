@@ -138,6 +138,7 @@ Partial Public Class frm_stok_kart_kisa
 
     Private Sub txt_sKodu_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_sKodu.TextChanged
         SimpleButton1.Enabled = txt_sKodu.Text <> ""
+        SimpleButton3.Enabled = SimpleButton1.Enabled
     End Sub
 
     Private Sub MenuItem13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem13.Click
@@ -147,7 +148,7 @@ Partial Public Class frm_stok_kart_kisa
         Me.Close()
     End Sub
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
-        SimpleButton12.PerformClick()
+        SimpleButton12_Click(sender, e)
     End Sub
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
         CheckButton1.Checked = True

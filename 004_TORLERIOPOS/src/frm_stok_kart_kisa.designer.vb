@@ -396,6 +396,7 @@ Partial Class frm_stok_kart_kisa
         SuperToolTip2.Items.Add(ToolTipSeparatorItem2)
         SuperToolTip2.Items.Add(ToolTipTitleItem4)
         Me.SimpleButton3.SuperTip = SuperToolTip2
+        Me.SimpleButton3.Enabled = False
         Me.SimpleButton3.TabIndex = 18
         Me.SimpleButton3.Text = "&Diğer Bilgileri Gir"
         '

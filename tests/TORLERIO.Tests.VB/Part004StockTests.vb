@@ -327,7 +327,9 @@ Public Class Part004StockTests
         Using frm = KisaKart()
             frm.Show()
             Assert.Contains("AD", CType(frm.txt_sBirimCinsi1.Properties.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+            Assert.False(frm.SimpleButton3.Enabled)
             frm.txt_sKodu.Text = "T004S-K1"
+            Assert.True(frm.SimpleButton3.Enabled)
             frm.txt_sBarkod.Text = "2000000000156"
             frm.txt_sAdi.Text = "T004S DEFTER"
             frm.txt_sKisaAdi.Text = "DEFTER"
@@ -432,12 +434,13 @@ Public Class Part004StockTests
         Next
     End Sub
 
-    ' frm_stok_kart_kisa: the training calendar books the sessions on the checked weekdays.
+    ' frm_stok_kart_kisa: Ders (Ctrl+D) opens the training calendar; saving books the sessions on the checked weekdays.
     <Fact>
     Public Sub StokKartKisa_BooksTheTrainingSessionsOnTheCheckedDays()
         Using frm = KisaKart()
             frm.Show()
-            frm.SimpleButton12.PerformClick()
+            frm.MenuItem1.PerformClick()
+            Assert.True(frm.GroupControl2.Visible)
             frm.txt_dteEgitimTarihi.EditValue = New Date(2026, 1, 5)   ' a Monday
             frm.txt_nSayi.EditValue = 3D
             For Each gun In New DevExpress.XtraEditors.CheckEdit() {frm.sec_bSal, frm.Sec_bPer, frm.Sec_bCum, frm.Sec_bCts, frm.Sec_bPzr}
