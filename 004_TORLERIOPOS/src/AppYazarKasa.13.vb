@@ -55,8 +55,15 @@ Partial Public Class AppYazarKasa
                 fm.islemstatus = True
                 dataset1 = fm.stok(txt_ara.Text, "Kod", "Başlar")
                 fm.Dispose()
+                ' The class codes 5 to 7 (REYON, GRUP, OZELKOD) of each row, from tbStokSinifi.
+                For Each sKolon As String In New String() {"sSinifKodu5", "sSinifKodu6", "sSinifKodu7"}
+                    dataset1.Tables(0).Columns.Add(sKolon, GetType(String))
+                Next
                 ' The routines read the text columns with Trim, UCase and "=", which throw on NULL.
                 For Each drow As DataRow In dataset1.Tables(0).Rows
+                    For Each sinif As DataRow In sorgu_ds("SELECT sSinifKodu5, sSinifKodu6, sSinifKodu7 FROM tbStokSinifi WHERE nStokID = ?", drow("nStokID")).Tables(0).Rows
+                        drow("sSinifKodu5") = sinif(0) : drow("sSinifKodu6") = sinif(1) : drow("sSinifKodu7") = sinif(2)
+                    Next
                     For Each kolon As DataColumn In dataset1.Tables(0).Columns
                         If kolon.DataType Is GetType(String) AndAlso IsDBNull(drow(kolon)) Then drow(kolon) = ""
                     Next

@@ -34,7 +34,7 @@ Public Class Part004DeviceTests
 
     ' The tests' own rows: stock codes T004K..., stock ids 9001001..., firms 900007 and 900012.
     Private Shared Sub temizle()
-        For Each sTablo In New String() {"tbStokBarkodu", "tbStokFiyati", "tbStok"}
+        For Each sTablo In New String() {"tbStokBarkodu", "tbStokFiyati", "tbStokSinifi", "tbStok"}
             calistir("DELETE FROM " & sTablo & " WHERE nStokID BETWEEN 9001001 AND 9001003")
         Next
         For Each sTablo In New String() {"tbFirmaHareketi", "tbFirmaIletisimi", "tbFirma"}
@@ -86,8 +86,10 @@ Public Class Part004DeviceTests
         Return File.ReadAllLines(Path.Combine(sKok, sYol))
     End Function
 
+    ' The class codes 5 to 7 of the weighed item go into REYON.DAT, GRUP.DAT and OZELKOD.DAT by PLU.
     <Fact>
     Public Sub INTER_WritesProductAndIndexFilesOnTheRegister()
+        calistir("INSERT INTO tbStokSinifi (nStokID, sSinifKodu5, sSinifKodu6, sSinifKodu7) VALUES (9001001, '12', '7', '345')")
         calistir_ekran("INTER", "\KASA")
         Assert.Equal(New String() {
             "1001001" & "2740041".PadRight(20) & "ELMA STARKING".PadRight(20) & "000001250" & "08" & "KG  " & "E",
@@ -96,6 +98,9 @@ Public Class Part004DeviceTests
         Assert.Equal(New String() {"2740041".PadRight(20) & "000001", "86904008".PadRight(20) & "000003", "8699004000017".PadRight(20) & "000002"}, oku("C/KASA/posgenel/BARKOD.IDX"))
         Assert.Equal(New String() {"001001000001", "001002000002", "001003000003"}, oku("C/KASA/posgenel/PLUNO.IDX"))
         Assert.Equal("2740041,08,0000001250", oku("C/KASA/posgenel/TOPTAN.DAT")(0))
+        Assert.Equal({"0010010012"}, oku("C/KASA/posgenel/REYON.DAT"))
+        Assert.Equal({"0010010007"}, oku("C/KASA/posgenel/GRUP.DAT"))
+        Assert.Equal({"001001,0345"}, oku("C/KASA/posgenel/OZELKOD.DAT"))
         calistir_ekran("INTER Değişen Stoklar", "\KASA")
         Assert.Equal(oku("C/KASA/posgenel/URUN.DAT"), oku("C/KASA/posgenel/TEKURUN.DAT"))
         Assert.Equal(3, oku("C/KASA/posgenel/BARKOD.IDX").Length)
