@@ -18,9 +18,9 @@ Friend Module Part004Veri
 
     Friend Sub Temizle()
         For Each t As String In New String() {"tbStokBarkodu", "tbStokSinifi", "tbStokFiyati", "tbStokFisiDetayi", "tbStokEgitimTakvimi", "tbStokAlternatif"}
-            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998'))")
+            Calistir("DELETE FROM " & t & " WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu LIKE 'T004S%' OR sAciklama LIKE 'T004S%')")
         Next
-        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%' OR sKodu IN ('009998', '01998')")
+        Calistir("DELETE FROM tbStok WHERE sKodu LIKE 'T004S%' OR sAciklama LIKE 'T004S%'")
         For i As Integer = 1 To 15
             Calistir("DELETE FROM tbSSinif" & i & " WHERE sSinifKodu LIKE 'T4%'")
             Calistir("INSERT INTO tbSSinif" & i & " (sSinifKodu, sAciklama) VALUES ('T4', 'TEST SINIF " & i & "')")
@@ -327,7 +327,9 @@ Public Class Part004StockTests
         Using frm = KisaKart()
             frm.Show()
             Assert.Contains("AD", CType(frm.txt_sBirimCinsi1.Properties.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+            Assert.False(frm.SimpleButton3.Enabled)
             frm.txt_sKodu.Text = "T004S-K1"
+            Assert.True(frm.SimpleButton3.Enabled)
             frm.txt_sBarkod.Text = "2000000000156"
             frm.txt_sAdi.Text = "T004S DEFTER"
             frm.txt_sKisaAdi.Text = "DEFTER"
@@ -382,12 +384,63 @@ Public Class Part004StockTests
         End Using
     End Sub
 
-    ' frm_stok_kart_kisa: the training calendar books the sessions on the checked weekdays.
+    ' frm_stok_kart_kisa: two weighed cards (T) get two codes, the second the first + 1.
+    <Fact>
+    Public Sub StokKartKisa_GivesEachWeighedCardTheNextCode()
+        Dim kodlar As New List(Of String)
+        For i As Integer = 1 To 2
+            Using frm = KisaKart()
+                frm.Show()
+                frm.MenuItem6.PerformClick()
+                kodlar.Add(frm.txt_sKodu.Text)
+                frm.txt_sAdi.Text = "T004S TARTILI " & i
+                frm.SimpleButton1.PerformClick()
+            End Using
+        Next
+        Assert.StartsWith("01", kodlar(0))
+        Assert.Equal((CInt(kodlar(0)) + 1).ToString("00000"), kodlar(1))
+    End Sub
+
+    ' frm_stok_kart_kisa, then frm_stok_liste_fiyat: cards saved with classes 1 to 4 and with none
+    ' are listed by code and by name.
+    <Fact>
+    Public Sub StokKartKisa_SavedCardsAreListedInThePriceList()
+        For Each kod In {"T004S-N1", "T004S-N2"}
+            Using frm = KisaKart()
+                frm.Show()
+                If kod = "T004S-N1" Then
+                    frm.SimpleButton4.PerformClick()
+                    For Each sec In {frm.sec_sSinifKodu1, frm.sec_sSinifKodu2, frm.sec_sSinifKodu3, frm.sec_sSinifKodu4}
+                        sec.EditValue = "T4"
+                    Next
+                    frm.btn_Kaydet.PerformClick()
+                End If
+                frm.txt_sKodu.Text = kod
+                frm.txt_sAdi.Text = kod & " KARTTAN"
+                frm.SimpleButton1.PerformClick()
+            End Using
+        Next
+        Assert.Equal("T4|T4|T4|T4|", String.Join("|", Tablo("SELECT sSinifKodu1, sSinifKodu2, sSinifKodu3, sSinifKodu4, sSinifKodu5 FROM tbStokSinifi WHERE nStokID IN (SELECT nStokID FROM tbStok WHERE sKodu = 'T004S-N1')").Rows(0).ItemArray))
+        For Each konum In {"Kod", "Ad"}
+            Using frm As New frm_stok_liste_fiyat
+                frm.connection = Baglanti
+                frm.Show()
+                frm.txt_ara.EditValue = "T004S-N"
+                frm.sec_konum.Text = konum
+                frm.sec_kriter.Text = "Başlar"
+                frm.SimpleButton3.PerformClick()
+                Assert.Equal({"T004S-N1", "T004S-N2"}, Satirlar(frm.GridView1, "sKodu"))
+            End Using
+        Next
+    End Sub
+
+    ' frm_stok_kart_kisa: Ders (Ctrl+D) opens the training calendar; saving books the sessions on the checked weekdays.
     <Fact>
     Public Sub StokKartKisa_BooksTheTrainingSessionsOnTheCheckedDays()
         Using frm = KisaKart()
             frm.Show()
-            frm.SimpleButton12.PerformClick()
+            frm.MenuItem1.PerformClick()
+            Assert.True(frm.GroupControl2.Visible)
             frm.txt_dteEgitimTarihi.EditValue = New Date(2026, 1, 5)   ' a Monday
             frm.txt_nSayi.EditValue = 3D
             For Each gun In New DevExpress.XtraEditors.CheckEdit() {frm.sec_bSal, frm.Sec_bPer, frm.Sec_bCum, frm.Sec_bCts, frm.Sec_bPzr}
