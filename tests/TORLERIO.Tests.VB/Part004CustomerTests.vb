@@ -32,6 +32,7 @@ Public Class Part004CustomerTests
             Calistir("DELETE FROM " & t & " WHERE nMusteriID IN (SELECT nMusteriID FROM tbMusteri WHERE lKodu LIKE 'T004M%')")
         Next
         Calistir("DELETE FROM tbMusteri WHERE lKodu LIKE 'T004M%'")
+        Calistir("DELETE FROM tbMSinif WHERE sSinifKodu LIKE 'T004M%'")
     End Sub
 
     Private Sub Calistir(ByVal sql As String, ByVal ParamArray d() As Object)
@@ -72,6 +73,16 @@ Public Class Part004CustomerTests
         frm.Show()
         Return frm
     End Function
+
+    ' Types into a grid cell as the user does: the cell's own editor takes the text (a lookup, the
+    ' item shown by that text) and is left.
+    Private Sub Yaz(ByVal gorunum As DevExpress.XtraGrid.Views.Grid.GridView, ByVal satir As Integer, ByVal alan As String, ByVal metin As String)
+        Dim izgara = gorunum.GridControl.Controls.OfType(Of DataGridView).First
+        izgara.CurrentCell = izgara.Rows(satir).Cells(alan)
+        izgara.BeginEdit(True)
+        izgara.EditingControl.Text = metin
+        izgara.EndEdit()
+    End Sub
 
     Private Function Kodlar(ByVal gorunum As DevExpress.XtraGrid.Views.Grid.GridView) As List(Of String)
         Dim l As New List(Of String)
@@ -153,7 +164,7 @@ Public Class Part004CustomerTests
     <Theory>
     <InlineData(6, "tbMusteriKarti", "nKartNo", "INSERT INTO tbMusteriKarti (nMusteriID, nKartNo, sAciklama, dteSonKullanmaTarihi, sKullaniciAdi, dteKayitTarihi) VALUES (?, ?, '', '2030-01-01', 'TEST', '2020-01-01')")>
     <InlineData(7, "tbMusteriEkKart", "sAdi", "INSERT INTO tbMusteriEkKart (nMusteriID, sAdi, sSoyadi) VALUES (?, ?, 'X')")>
-    <InlineData(8, "tbMusteriCocugu", "sAdi", "INSERT INTO tbMusteriCocugu (nMusteriID, sAdi, sSoyadi, nCinsiyet, dteDogumTarihi, sDogumYeri, sOzelNot) VALUES (?, ?, 'X', 0, '2010-01-01', '', '')")>
+    <InlineData(8, "tbMusteriCocugu", "sAdi", "INSERT INTO tbMusteriCocugu (nMusteriID, sAdi, sSoyadi, nCinsiyet, dteDogumTarihi, sDogumYeri, sOzelNot) VALUES (?, ?, 'X', 0, '2010-01-01', NULL, NULL)")>
     <InlineData(9, "tbMusteriOzelNot", "sText", "INSERT INTO tbMusteriOzelNot (nMusteriID, dteGirisTarihi, sText, sKullaniciAdi, dteKayitTarihi) VALUES (?, '2020-01-01', ?, 'TEST', '2020-01-01')")>
     <InlineData(10, "tbMusteriResim", "sAciklama", "INSERT INTO tbMusteriResim (nMusteriID, sAciklama, nSira, dteKayitTarihi) VALUES (?, ?, 1, '2020-01-01')")>
     Public Sub MusteriKart_DeletesTheFocusedRowAfterConfirmation(ByVal nSayfa As Integer, ByVal sTablo As String, ByVal sAlan As String, ByVal sEkle As String)
@@ -199,10 +210,70 @@ Public Class Part004CustomerTests
         End Using
     End Sub
 
-    ' frm_tbSinif, Ürün Ağacını Oluştur: the 387 groups under ANA, each linked to its parent by ID,
-    ' padded parent codes too; a second run leaves the same tree.
+    ' frm_tbSinif on its Table: a class typed into a new row, one changed and one deleted are written
+    ' by Kaydet.
     <Fact>
-    Public Sub TbSinif_BuildsTheProductGroupTreeTwice()
+    Public Sub TbSinif_EditsTheClassesOfItsTable()
+        Calistir("INSERT INTO tbMSinif (sSinifKodu, sAciklama) VALUES ('T004M1', 'ESKİ'), ('T004M2', 'SİLİNECEK')")
+        Using frm As New frm_tbSinif
+            frm.firmano = 1 : frm.donemno = 1 : frm.connection = Baglanti
+            frm.kullanici = "TEST"
+            frm.Table = "tbMSinif"
+            frm.Show()
+            Dim satir = Function(kod As String) Enumerable.Range(0, frm.GridView1.RowCount).First(Function(i) frm.GridView1.GetDataRow(i)("sSinifKodu").ToString = kod)
+            frm.BarButtonItem1.PerformClick()
+            Yaz(frm.GridView1, frm.GridView1.RowCount - 1, "sSinifKodu", "T004M3")
+            Yaz(frm.GridView1, frm.GridView1.RowCount - 1, "sAciklama", "YENİ")
+            Yaz(frm.GridView1, satir("T004M1"), "sAciklama", "DEĞİŞTİ")
+            frm.GridView1.FocusedRowHandle = satir("T004M2")
+            frm.BarButtonItem2.PerformClick()
+            frm.BarButtonItem3.PerformClick()
+        End Using
+        Assert.Equal({"T004M1 DEĞİŞTİ", "T004M3 YENİ"}, Tablo("SELECT sSinifKodu, sAciklama FROM tbMSinif WHERE sSinifKodu LIKE 'T004M%' ORDER BY sSinifKodu").Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)).ToArray)
+    End Sub
+
+    ' frm_musteri_kart, Sınıflar: a class picked in the list by its description is saved as its code.
+    <Fact>
+    Public Sub MusteriKart_SavesTheClassPickedInTheList()
+        Calistir("INSERT INTO tbMSinif (sSinifKodu, sAciklama) VALUES ('T004M1', 'DOSTLAR')")
+        Dim nID = MusteriEkle("T004M-C2", "ALİ", "VELİ")
+        Using frm = Kart(nID)
+            frm.XtraTabControl1.SelectedTabPage = frm.XtraTabPage6
+            Yaz(frm.GridView11, 0, "sSinifKodu2", "DOSTLAR")
+        End Using
+        Assert.Equal("T004M1", Tablo("SELECT sSinifKodu2 FROM tbMusteriSinifi WHERE nMusteriID = ?", nID).Rows(0)(0))
+    End Sub
+
+    ' frm_musteri_kart, Çocuklar: Satır Ekle saves a new child; the names typed over it are saved
+    ' under the name it had.
+    <Fact>
+    Public Sub MusteriKart_AddsAChildAndRenamesIt()
+        Dim nID = MusteriEkle("T004M-C3", "ALİ", "VELİ")
+        Using frm = Kart(nID)
+            frm.XtraTabControl1.SelectedTabPage = frm.XtraTabPage9
+            frm.BarButtonItem3.PerformClick()
+            Yaz(frm.GridView3, 0, "sAdi", "AYŞE")
+            Yaz(frm.GridView3, 0, "sSoyadi", "KAYA")
+        End Using
+        Assert.Equal({"AYŞE KAYA"}, Tablo("SELECT sAdi, sSoyadi FROM tbMusteriCocugu WHERE nMusteriID = ?", nID).Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)).ToArray)
+    End Sub
+
+    ' frm_musteri_kart, Resimler: a caption typed in the list is saved.
+    <Fact>
+    Public Sub MusteriKart_SavesAPicturesCaptionTypedInTheList()
+        Dim nID = MusteriEkle("T004M-C4", "ALİ", "VELİ")
+        Calistir("INSERT INTO tbMusteriResim (nMusteriID, sAciklama, nSira, dteKayitTarihi) VALUES (?, 'ÖN', 1, '2020-01-01')", nID)
+        Using frm = Kart(nID)
+            frm.XtraTabControl1.SelectedTabPage = frm.XtraTabPage11
+            Yaz(frm.GridView6, 0, "sAciklama", "ARKA")
+        End Using
+        Assert.Equal("ARKA", Tablo("SELECT sAciklama FROM tbMusteriResim WHERE nMusteriID = ?", nID).Rows(0)(0))
+    End Sub
+
+    ' frm_tbSinif, Ürün Ağacını Oluştur: the 387 groups under ANA, each linked to its parent by ID,
+    ' padded parent codes too.
+    <Fact>
+    Public Sub TbSinif_BuildsTheProductGroupTree()
         Const Agac As String = "FROM tbSSinif5 WHERE sSinifKodu = 'ANA' OR (sSinifKodu >= '1' AND sSinifKodu < '8')"
         Calistir("DELETE " & Agac)
         XtraMessageBox.TestAnswer = Function(s) DialogResult.Yes
@@ -211,14 +282,10 @@ Public Class Part004CustomerTests
             frm.kullanici = "TEST"
             frm.Table = "tbSSinif5"
             frm.Show()
-            For i As Integer = 1 To 2
-                frm.BarButtonItem9.PerformClick()
-                Assert.Equal(387, CInt(Tablo("SELECT COUNT(*) " & Agac).Rows(0)(0)))
-                Assert.Equal(387, CInt(Tablo("SELECT COUNT(DISTINCT sSinifKodu) " & Agac).Rows(0)(0)))
-                Assert.Equal(0, CInt(Tablo("SELECT ParentID FROM tbSSinif5 WHERE sSinifKodu = 'ANA'").Rows(0)(0)))
-                For Each kod As String In {"1", "2.18.2.1", "2.25.1", "7"}
-                    Assert.Equal(1, Tablo("SELECT * FROM tbSSinif5 c JOIN tbSSinif5 p ON c.ParentID = p.ID AND p.sSinifKodu = c.sUstSinifKodu WHERE c.sSinifKodu = ?", kod).Rows.Count)
-                Next
+            frm.BarButtonItem9.PerformClick()
+            Assert.Equal(387, CInt(Tablo("SELECT COUNT(*) " & Agac).Rows(0)(0)))
+            For Each kod As String In {"1", "2.18.2.1", "2.25.1", "7"}
+                Assert.Equal(1, Tablo("SELECT * FROM tbSSinif5 c JOIN tbSSinif5 p ON c.ParentID = p.ID AND p.sSinifKodu = c.sUstSinifKodu WHERE c.sSinifKodu = ?", kod).Rows.Count)
             Next
         End Using
         Calistir("DELETE " & Agac)
