@@ -128,6 +128,7 @@ Partial Public Class frm_musteri_kart
             _Satir = Nothing
         End If
     End Sub
+
     ''' <summary>
     ''' A new child is saved at once; tbMusteriCocugu_kaydet_yeni gives it a name of its own, which
     ''' the user types over in the list.

@@ -41,6 +41,10 @@ Partial Public Class frm_musteri_kart
         GridControl9.DataSource = ds_tbMusteriKefil2.Tables(0)
         GridControl10.DataSource = ds_tbMusteriNufusu.Tables(0)
         GridControl11.DataSource = ds_tbMusteriSinifi.Tables(0)
+        ' The keys of the lists that are edited in place are not typed over.
+        For Each kolon In {GridView11.Columns("nMusteriID"), GridView3.Columns("nMusteriID"), GridView6.Columns("nMusteriID"), GridView6.Columns("nMusteriResimID")}
+            kolon.OptionsColumn.AllowEdit = False
+        Next
     End Sub
 
     Private Sub BarButtonItem1_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem1.ItemClick

@@ -209,15 +209,15 @@ Partial Public Class frm_musteri_kart
         a_bag.Close()
     End Sub
 
-    ''' <summary>
-    ''' Updates one class code. The column name is built from sSinifNo, so only 1 to 15 match
-    ''' existing columns. For example, sSinifNo = 3 gives "sSinifKodu3 = ?".
-    ''' </summary>
     ' A class picked in the Sınıflar list is saved at once, in its own column.
     Private Sub GridView11_CellValueChanged(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs) Handles GridView11.CellValueChanged
         tbMusteriSinifi_kaydet_duzelt(nMusteriID, e.Value & "", Mid(e.Column.FieldName, 11))
     End Sub
 
+    ''' <summary>
+    ''' Updates one class code. The column name is built from sSinifNo, so only 1 to 15 match
+    ''' existing columns. For example, sSinifNo = 3 gives "sSinifKodu3 = ?".
+    ''' </summary>
     Private Sub tbMusteriSinifi_kaydet_duzelt(ByVal nMusteriID As String, ByVal sSinifKodu As String, ByVal sSinifNo As Integer)
         Dim a_kmt As New OleDb.OleDbCommand
         Dim a_bag As New OleDb.OleDbConnection
