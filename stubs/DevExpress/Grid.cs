@@ -328,7 +328,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         readonly HashSet<object> selected = new HashSet<object>();
         int focused = GridControl.InvalidRowHandle;
         int sortSeq;
-        bool syncing, bindPending;
+        bool syncing, bindPending, posted;
         Dictionary<string, string> pendingLayout;
         readonly Dictionary<string, Dictionary<string, string>> lookupTexts = new Dictionary<string, Dictionary<string, string>>();
 
@@ -357,7 +357,10 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 if (syncing || e.RowIndex < 0 || e.ColumnIndex < 0) return;
                 var col = Columns.ColumnByFieldName(grid.Columns[e.ColumnIndex].DataPropertyName);
-                CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(e.RowIndex, col, grid.Rows[e.RowIndex].Cells[e.ColumnIndex].Value));
+                // The value is already in the row: PostEditor from a handler does not commit it again.
+                posted = true;
+                try { CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(e.RowIndex, col, grid.Rows[e.RowIndex].Cells[e.ColumnIndex].Value)); }
+                finally { posted = false; }
                 RefreshFooter();
             };
             grid.CurrentCellDirtyStateChanged += (s, e) => { if (grid.IsCurrentCellDirty && grid.CurrentCell is DataGridViewCheckBoxCell) grid.CommitEdit(DataGridViewDataErrorContexts.Commit); };
@@ -586,7 +589,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
 
         // ---- editing ----
-        public void PostEditor() { if (grid.IsCurrentCellInEditMode) grid.EndEdit(); }
+        public void PostEditor() { if (grid.IsCurrentCellInEditMode && !posted) grid.EndEdit(); }
         public void CloseEditor() { PostEditor(); }
         public bool UpdateCurrentRow() { PostEditor(); if (GetRow(FocusedRowHandle) is DataRowView rv) rv.EndEdit(); return true; }
         public void RefreshData() { grid.Refresh(); RefreshFooter(); }
@@ -654,7 +657,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                     if (items != null)
                         gc = new DataGridViewComboBoxColumn
                         {
-                            DataSource = items, ValueMember = look.ValueMember,
+                            CellTemplate = new LookupCell(), DataSource = items, ValueMember = look.ValueMember,
                             DisplayMember = string.IsNullOrEmpty(look.DisplayMember) ? look.ValueMember : look.DisplayMember,
                             DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, FlatStyle = FlatStyle.Flat
                         };
@@ -813,6 +816,20 @@ namespace DevExpress.XtraGrid.Views.Grid
             var r = new List<string[]> { cols.Select(c => c.Caption).ToArray() };
             for (int i = 0; i < RowCount; i++) r.Add(cols.Select(c => GetRowCellDisplayText(i, c)).ToArray());
             return r;
+        }
+    }
+
+    /// <summary>A lookup column's cell: the text picked in its list is stored as that item's ValueMember (Mono's combo cell stores the text).</summary>
+    class LookupCell : DataGridViewComboBoxCell
+    {
+        public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
+        {
+            var il = ListBindingHelper.GetList(DataSource, "") as IList;
+            var props = il == null ? null : ListBindingHelper.GetListItemProperties(il);
+            PropertyDescriptor vp = props?.Find(ValueMember, true), dp = props?.Find(DisplayMember, true);
+            if (vp != null && dp != null)
+                foreach (var it in il) if (Convert.ToString(dp.GetValue(it)) == Convert.ToString(formattedValue)) return vp.GetValue(it);
+            return base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter);
         }
     }
 }
