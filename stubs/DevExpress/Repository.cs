@@ -28,12 +28,14 @@ namespace DevExpress.XtraEditors.Controls
     public partial class NotifyingCollection<T> : Collection<T>
     {
         public event EventHandler Changed;
-        void OnChanged() { Changed?.Invoke(this, EventArgs.Empty); }
+        bool adding;
+        void OnChanged() { if (!adding) Changed?.Invoke(this, EventArgs.Empty); }
         protected override void InsertItem(int index, T item) { base.InsertItem(index, item); OnChanged(); }
         protected override void SetItem(int index, T item) { base.SetItem(index, item); OnChanged(); }
         protected override void RemoveItem(int index) { base.RemoveItem(index); OnChanged(); }
         protected override void ClearItems() { base.ClearItems(); OnChanged(); }
-        public void AddRange(T[] items) { foreach (var i in items) Items.Add(i); OnChanged(); }
+        /// <summary>Adds each item through InsertItem (a grid's columns learn their view), telling the owner once.</summary>
+        public void AddRange(T[] items) { adding = true; try { foreach (var i in items) Add(i); } finally { adding = false; } OnChanged(); }
     }
     public partial class ComboBoxItemCollection : NotifyingCollection<object> { }
 

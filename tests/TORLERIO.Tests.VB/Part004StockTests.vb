@@ -183,6 +183,22 @@ Public Class Part004StockTests
         End Using
     End Sub
 
+    ' frm_stok_liste_fiyat: a hidden column ticked in the column chooser shows in the grid.
+    <Fact>
+    Public Sub StokListeFiyat_ColumnChooserShowsATickedColumn()
+        Using frm As New frm_stok_liste_fiyat
+            frm.connection = Baglanti
+            frm.Show()
+            frm.MenuItem1.PerformClick()
+            Dim secici = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "Sütunlar")
+            Dim kutu = secici.Controls.OfType(Of CheckedListBox).Single
+            kutu.SetItemChecked(kutu.Items.IndexOf(frm.colFIYAT4.Caption), True)
+            Dim sutunlar = frm.GridControl1.Controls.OfType(Of DataGridView).Single.Columns.Cast(Of DataGridViewColumn)
+            Assert.Contains(frm.colFIYAT4.Caption, sutunlar.Select(Function(c) c.HeaderText))
+            secici.Close()
+        End Using
+    End Sub
+
     Private Function StokZeka() As frm_stok
         Dim frm As New frm_stok
         frm.firmano = 1 : frm.donemno = 1 : frm.connection = Baglanti
