@@ -86,15 +86,18 @@ namespace TORLERIO
         private void analiz_envanter() { frm_stok_yordami("analiz_envanter"); }
         private void analiz_stok_hareket() { frm_stok_yordami("analiz_stok_hareket"); }
 
-        // The program's short stock card for the focused line's stock.
+        // The program's stock screen (Stok Zeka) listing the focused line's stock, opened as frm_stok
+        // opens a filtered copy of itself; a line whose stock is gone has none to show.
         private void analiz_stok_karti()
         {
             if (GridView1.RowCount == 0) return;
             DataRow dr = GridView1.GetDataRow(GridView1.FocusedRowHandle);
-            Form frm = program_formu("frm_stok_kart_kisa");
+            if (dr["sStokKodu"] == DBNull.Value) return;
+            Form frm = program_formu("frm_stok");
             if (frm == null) return;
-            frm.GetType().GetField("nStokID").SetValue(frm, dr["nStokID"]);
-            frm.GetType().GetField("sKodu").SetValue(frm, dr["sStokKodu"]);
+            frm.GetType().GetField("stokkodu").SetValue(frm, dr["sStokKodu"]);
+            frm.GetType().GetField("qstokkodu").SetValue(frm, "Eşittir");
+            frm.GetType().GetField("aktif").SetValue(frm, 1);
             if (KeyCode.yetki_kontrol(Conversions.ToString(kullanici), frm.Name, true, 0)) frm.ShowDialog();
             frm.Dispose();
         }
