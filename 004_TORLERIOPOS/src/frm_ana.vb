@@ -5,7 +5,7 @@
 Public Class frm_ana
     Inherits System.Windows.Forms.Form
 
-    Public connection, firmano, donemno, kullanici As Object
+    Public connection, connection_resmi, connection_resmi1, firmano, donemno, kullanici As Object
     Friend WithEvents MenuStrip1 As New MenuStrip
     Friend WithEvents mnuStok As New ToolStripMenuItem("Stok")
     Friend WithEvents mnuStokListeFiyat As New ToolStripMenuItem("Stok Fiyat Listesi")
@@ -42,6 +42,8 @@ Public Class frm_ana
         Me.Text = "TORLERIO POS"
         ' Ayarlar: bağlantı, kullanıcı, firma, dönem; KeyCode'un değerleri de buradan dolar.
         connection = My.Settings.connection
+        connection_resmi = My.Settings.connection_resmi
+        connection_resmi1 = My.Settings.connection_resmi1
         firmano = My.Settings.firmano
         donemno = My.Settings.donemno
         kullanici = My.Settings.kullanici
@@ -112,6 +114,7 @@ Public Class frm_ana
             frm = New TORLERIO.frm_cari_hareketler_detayli
         ElseIf sender Is mnuFaturaKalemleriSilinen Then
             frm = New TORLERIO.frm_fatura_kalemleri_silinen
+            frm.connection_resmi = connection_resmi : frm.connection_resmi1 = connection_resmi1
         ElseIf sender Is mnuStokKarlilik Then
             frm = New TORLERIO.frm_stok_karlilik_analizli
         ElseIf sender Is mnuMizan Then

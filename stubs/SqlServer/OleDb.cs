@@ -58,6 +58,7 @@ namespace SqlServer
         public override void Open()
         {
             if (State == ConnectionState.Open) throw new InvalidOperationException("The connection is already open.");
+            if (_cs.Trim() == "") throw new InvalidOperationException("The ConnectionString property has not been initialized.");
             Pg = new NpgsqlConnection(ToNpgsql(_cs));
             Session = new TSql.Session();
             try { Pg.Open(); }

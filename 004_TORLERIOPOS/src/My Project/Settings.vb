@@ -1,6 +1,6 @@
 '------------------------------------------------------------------------------
-' My.Settings of TORLERIOPOS (written by hand): the connection to the database and the
-' user, language, firm, period and depot the program starts with.
+' My.Settings of TORLERIOPOS (written by hand): the connection to the database (and to the two
+' official ones, Resmi and Resmi 1) and the user, language, firm, period and depot the program starts with.
 '------------------------------------------------------------------------------
 Namespace My
 
@@ -23,6 +23,28 @@ Namespace My
             End Get
             Set(value As String)
                 Me("connection") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO_RESMI;User ID=sa;Password=torlerio")> _
+        Public Property connection_resmi() As String
+            Get
+                Return CType(Me("connection_resmi"), String)
+            End Get
+            Set(value As String)
+                Me("connection_resmi") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=TORLERIO_RESMI1;User ID=sa;Password=torlerio")> _
+        Public Property connection_resmi1() As String
+            Get
+                Return CType(Me("connection_resmi1"), String)
+            End Get
+            Set(value As String)
+                Me("connection_resmi1") = value
             End Set
         End Property
 
