@@ -356,14 +356,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             grid.CellValueChanged += (s, e) =>
             {
                 if (syncing || e.RowIndex < 0 || e.ColumnIndex < 0) return;
-                // Mono's combo cell stores the picked item's text: a lookup cell takes that item's value.
-                var cell = grid.Rows[e.RowIndex].Cells[e.ColumnIndex];
-                Dictionary<string, string> map;
-                if (cell is DataGridViewComboBoxCell && lookupTexts.TryGetValue(grid.Columns[e.ColumnIndex].DataPropertyName, out map))
-                {
-                    var picked = map.FirstOrDefault(p => p.Value == Convert.ToString(cell.Value));
-                    if (picked.Key != null) { syncing = true; try { cell.Value = picked.Key; } finally { syncing = false; } }
-                }
                 var col = Columns.ColumnByFieldName(grid.Columns[e.ColumnIndex].DataPropertyName);
                 // The value is already in the row: PostEditor from a handler does not commit it again.
                 posted = true;
