@@ -46,6 +46,7 @@ namespace TORLERIO
                 this.PanelControl1.Controls.Add(c);
                 x += 118;
             }
+            this.SimpleButton1.Size = new System.Drawing.Size(75, 23);
             this.txt_ara.Name = "txt_ara";
             this.sec_konum.Name = "sec_konum";
             this.sec_konum.Properties.Items.AddRange(new object[] { "Kod", "Ad", "Açıklama" });

@@ -378,8 +378,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (OptionsSelection.MultiSelect && selected.Contains(RowObject(e.RowIndex))) SetFocused(e.RowIndex, true);
                 else FocusedRowHandle = e.RowIndex;
             };
-            // Mono leaves the current cell where it was when a row header is clicked.
-            grid.RowHeaderMouseClick += (s, e) => { if (e.RowIndex >= 0 && e.Button == MouseButtons.Left) FocusedRowHandle = e.RowIndex; };
+            // Mono raises no RowHeaderMouseClick and leaves the current cell where it was when a row header is clicked.
+            grid.MouseClick += (s, e) => { var h = grid.HitTest(e.X, e.Y); if (h.Type == DataGridViewHitTestType.RowHeader && h.RowIndex >= 0 && e.Button == MouseButtons.Left) FocusedRowHandle = h.RowIndex; };
             grid.VisibleChanged += (s, e) => { if (grid.Visible && bindPending) Bind(); };
             grid.DoubleClick += (s, e) => DoubleClick?.Invoke(this, e);
             grid.Click += (s, e) => Click?.Invoke(this, e);
@@ -832,6 +832,16 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (vp != null && dp != null)
                 foreach (var it in il) if (Convert.ToString(dp.GetValue(it)) == Convert.ToString(formattedValue)) return vp.GetValue(it);
             return base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter);
+        }
+        /// <summary>The editor lists the items' texts and opens on the cell's own (Mono's bound editor opens on the last pick).</summary>
+        public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
+        {
+            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+            var box = (ComboBox)DataGridView.EditingControl;
+            var texts = box.Items.Cast<object>().Select(box.GetItemText).ToArray();
+            box.DataSource = null;
+            box.Items.AddRange(texts);
+            box.SelectedIndex = Array.IndexOf(texts, Convert.ToString(initialFormattedValue));
         }
     }
 }

@@ -84,6 +84,16 @@ Public Class Part004CustomerTests
         izgara.EndEdit()
     End Sub
 
+    ' A left click on a row's header, through the grid's window messages.
+    Private Sub BasligaTikla(ByVal gorunum As DevExpress.XtraGrid.Views.Grid.GridView, ByVal satir As Integer)
+        Dim izgara = gorunum.GridControl.Controls.OfType(Of DataGridView).First
+        Dim r = izgara.GetRowDisplayRectangle(satir, False)
+        Dim yer As New IntPtr((r.Y + r.Height \ 2) << 16 Or izgara.RowHeadersWidth \ 2)
+        Dim wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        wndProc.Invoke(izgara, {Message.Create(izgara.Handle, &H201, New IntPtr(1), yer)})
+        wndProc.Invoke(izgara, {Message.Create(izgara.Handle, &H202, IntPtr.Zero, yer)})
+    End Sub
+
     Private Function Kodlar(ByVal gorunum As DevExpress.XtraGrid.Views.Grid.GridView) As List(Of String)
         Dim l As New List(Of String)
         For i As Integer = 0 To gorunum.RowCount - 1
@@ -210,8 +220,8 @@ Public Class Part004CustomerTests
         End Using
     End Sub
 
-    ' frm_tbSinif on its Table: a class typed into a new row, one changed and one deleted are written
-    ' by Kaydet.
+    ' frm_tbSinif on its Table: a class typed into a new row, one changed and one deleted (picked by a
+    ' click on its row header) are written by Kaydet.
     <Fact>
     Public Sub TbSinif_EditsTheClassesOfItsTable()
         Calistir("INSERT INTO tbMSinif (sSinifKodu, sAciklama) VALUES ('T004M1', 'ESKİ'), ('T004M2', 'SİLİNECEK')")
@@ -225,7 +235,7 @@ Public Class Part004CustomerTests
             Yaz(frm.GridView1, frm.GridView1.RowCount - 1, "sSinifKodu", "T004M3")
             Yaz(frm.GridView1, frm.GridView1.RowCount - 1, "sAciklama", "YENİ")
             Yaz(frm.GridView1, satir("T004M1"), "sAciklama", "DEĞİŞTİ")
-            frm.GridView1.FocusedRowHandle = satir("T004M2")
+            BasligaTikla(frm.GridView1, satir("T004M2"))
             frm.BarButtonItem2.PerformClick()
             frm.BarButtonItem3.PerformClick()
         End Using
