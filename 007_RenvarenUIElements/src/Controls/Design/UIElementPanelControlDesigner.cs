@@ -862,7 +862,7 @@ namespace Renvaren.UIElements.Controls.Design
 				}
 			}
 
-			if (m_mouseDragTool != null)
+			if (!cancel && m_mouseDragTool != null)
 			{
 				UIPanelDesigner pd = DesignerHost.GetDesigner(Panel) as UIPanelDesigner;
 				if (pd != null)
@@ -893,7 +893,7 @@ namespace Renvaren.UIElements.Controls.Design
 					}
 				}
 			}
-			else if (!m_mouseDragRect.IsEmpty && SelectionService != null)
+			else if (!cancel && !m_mouseDragRect.IsEmpty && SelectionService != null)
 			{
 				// Rubber-band selection picks direct children that intersect the rectangle, not
 				// only those fully inside it. The selection is left as it is when nothing is hit.
