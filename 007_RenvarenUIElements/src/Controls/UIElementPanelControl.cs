@@ -57,8 +57,8 @@ namespace Renvaren.UIElements.Controls
 		public UIElementPanelControl(PanelType panelType)
 			: base(CreatePanel(panelType))
 		{
-			// The panel type field is left at its default here, even though CreatePanel may have
-			// built a different kind of panel.
+			// The panel type field records the kind of panel that CreatePanel built.
+			m_panelType = panelType;
 			m_panel = (UIPanel)UIControl;
 			Size = m_panel.DefaultSize;
 		}
