@@ -803,6 +803,10 @@ namespace Renvaren.UIElements.Design.Behavior
 	                private void BeginResize() {
 		                IDesignerHost designerHost = m_serviceProvider.GetService(typeof(IDesignerHost)) as IDesignerHost;
 
+		                if (m_resizeComponents == null) {
+			                return;
+		                }
+
 		                ArrayList resizeElements = new ArrayList(m_resizeComponents.Length);
 
 		                // keep store of initial component layouts in case we cancel resizing operations
