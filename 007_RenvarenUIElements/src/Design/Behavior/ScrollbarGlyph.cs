@@ -451,7 +451,7 @@ namespace Renvaren.UIElements.Design.Behavior
                     if (this.ScrollbarHitRegion == ScrollbarHitRegion.Thumb)
                         thumbPos = m_thumbPos;
                     else
-                        thumbPos = ((thumbHeight - thumbSize) * this.Value / thumbValueRange);
+                        thumbPos = ((thumbHeight - thumbSize) * (this.Value - this.Minimum) / thumbValueRange);
                 }
 
                 // Keeps the thumb inside the track. During a drag the clamped offset is written
@@ -739,7 +739,7 @@ namespace Renvaren.UIElements.Design.Behavior
                     // positions give a step of 0, and offset 26 maps to 26 * 85 / 52 = 42. The
                     // Value setter then clamps the result.
                     int step = thumbValueRange / maxThumbPosition / 2;
-                    this.Value = ((m_thumbPos + step) * maxThumbPosition) / thumbValueRange;
+                    this.Value = this.Minimum + ((m_thumbPos + step) * maxThumbPosition) / thumbValueRange;
                 }
                 else
                     this.Value = 0;
