@@ -104,7 +104,7 @@ namespace Renvaren.UIElements.Design.Binding
 			this.Font = font;
 
             //Get the class info for Control
-            Type tbase = ctrl.GetType();
+            Type tbase = ctrl != null ? ctrl.GetType() : null;
 
             //Get the properties for this control
             PropertyDescriptorCollection properties = TypeDescriptor.GetProperties(ctrl);
