@@ -49,13 +49,18 @@ namespace Renvaren.UIElements.Design.Binding
                 PropertyDescriptorCollection pdc = context[dataSource, dataMember].GetItemProperties();
                 if (pdc != null)
                 {
-                    AddPropertyList(context, dataSource, list, pdc, null, showLists);
+                    AddPropertyList(context, dataSource, dataMember, list, pdc, null, showLists, new List<Type>());
                 }
             }
             return list;
         }
 
         private static void AddPropertyList(BindingContext context, Object dataSource, List<String> propertyList, PropertyDescriptorCollection pdc, string bindingPath, bool showLists)
+        {
+            AddPropertyList(context, dataSource, null, propertyList, pdc, bindingPath, showLists, new List<Type>());
+        }
+
+        private static void AddPropertyList(BindingContext context, Object dataSource, string dataMember, List<String> propertyList, PropertyDescriptorCollection pdc, string bindingPath, bool showLists, List<Type> visitedTypes)
         {
             for (int i = 0; i < pdc.Count; i++)
             {
@@ -72,14 +77,18 @@ namespace Renvaren.UIElements.Design.Binding
                 }
 
                 // Only non-string reference types are descended into, building dotted paths such
-                // as "Address.City". There is no depth limit, so properties that refer back to
-                // their own type recurse without end.
-                if (!isList && pdc[i].PropertyType != typeof(string) && !pdc[i].PropertyType.IsValueType)
+                // as "Address.City". A type already on the current path is not descended into
+                // again, so properties that refer back to their own type stop there.
+                if (!isList && pdc[i].PropertyType != typeof(string) && !pdc[i].PropertyType.IsValueType
+                    && !visitedTypes.Contains(pdc[i].PropertyType))
                 {
-                    PropertyDescriptorCollection pdi = context[dataSource, memberPath].GetItemProperties();
+                    string lookupPath = String.IsNullOrEmpty(dataMember) ? memberPath : dataMember + "." + memberPath;
+                    PropertyDescriptorCollection pdi = context[dataSource, lookupPath].GetItemProperties();
                     if (pdi != null && pdi.Count > 0)
                     {
-                        AddPropertyList(context, dataSource, propertyList, pdi, memberPath, showLists);
+                        visitedTypes.Add(pdc[i].PropertyType);
+                        AddPropertyList(context, dataSource, dataMember, propertyList, pdi, memberPath, showLists, visitedTypes);
+                        visitedTypes.RemoveAt(visitedTypes.Count - 1);
                     }
                 }
             }
