@@ -225,7 +225,7 @@ namespace Renvaren.UIElements.Design
 				if(snapLine.SnapLine.IsVertical)
 				{
 					int d = GetSmallerDistance(snapLine, bounds, canMove, canResizeLeft, canResizeRight);
-					if(Math.Abs(d) < minDistanceX)
+					if(Math.Abs(d) < Math.Abs(minDistanceX))
 					{
 						// The signed distance is stored, not its absolute value, so subtracting it
 						// below moves the edge exactly onto the line, e.g. a distance of 3 reduces
@@ -237,7 +237,7 @@ namespace Renvaren.UIElements.Design
 				else if(snapLine.SnapLine.IsHorizontal)
 				{
 					int d = GetSmallerDistance(snapLine, bounds, canMove, canResizeTop, canResizeBottom);
-					if(Math.Abs(d) < minDistanceY)
+					if(Math.Abs(d) < Math.Abs(minDistanceY))
 					{
 						minDistanceY = d;
 						hSnapLine = snapLine;
