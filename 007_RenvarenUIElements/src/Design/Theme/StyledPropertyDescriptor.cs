@@ -78,7 +78,7 @@ namespace Renvaren.UIElements.Design.Theme
         {
             // Reference comparison: assigning the style object itself is treated as a reset rather
             // than a plain store.
-            if (value == DefaultStyle)
+            if (value != null && value == DefaultStyle)
                 this.ResetValue(component);
             else
                 m_basePropertyDescriptor.SetValue(component, value);
