@@ -54,9 +54,10 @@ namespace Renvaren.UIElements.Design.Theme
         ///<returns></returns>
         public override PropertyDescriptorCollection GetProperties(Attribute[] attributes)
         {
-            // The collection is built on the first call and then cached, so the attribute filter
-            // of later calls is ignored.
-            if (m_propertyDescriptors == null)
+            // The unfiltered collection is built on the first call and then cached; filtered
+            // collections are built on each call.
+            PropertyDescriptorCollection result = m_propertyDescriptors;
+            if (result == null || attributes != null)
             {
                 PropertyDescriptorCollection baseProps = base.GetProperties(attributes);
 
@@ -73,9 +74,13 @@ namespace Renvaren.UIElements.Design.Theme
                 PropertyDescriptor[] propertyArray = new PropertyDescriptor[newProps.Count];
                 newProps.Values.CopyTo(propertyArray, 0);
                 // The collection is read-only, so callers cannot change the cached set.
-                m_propertyDescriptors = new PropertyDescriptorCollection(propertyArray, true);
+                result = new PropertyDescriptorCollection(propertyArray, true);
+                if (attributes == null)
+                {
+                    m_propertyDescriptors = result;
+                }
             }
-            return m_propertyDescriptors;
+            return result;
         }
 
         #endregion //public methods
