@@ -440,7 +440,7 @@ namespace Renvaren.UIElements.Design
             }
 
             // If there is a selected tool, create it
-            if (m_mouseDragTool != null)
+            if (!cancel && m_mouseDragTool != null)
             {
                 if (DesignerHost != null)
                     DesignerHost.Activate();
@@ -463,7 +463,7 @@ namespace Renvaren.UIElements.Design
                     DisplayError(ex);
                 }
             }
-            else if (!m_mouseDragRect.IsEmpty && SelectionService != null)
+            else if (!cancel && !m_mouseDragRect.IsEmpty && SelectionService != null)
             {
                 // A rubber band with no tool selected picks the children it intersects, because
                 // containRect is false. The current selection is left alone if none are hit.
