@@ -32,9 +32,9 @@ namespace Renvaren.UIElements.Effects
 		///</summary>
 		public float Function(float t)
 		{
-			// Returns the negated sine, so the result runs from 0 down to -1 as t goes from 0 to
-			// 1; callers get a value in -1..0, not 0..1.
-			return (float)-Math.Sin((double)t*Math.PI/2);
+			// Returns the sine, so the result runs from 0 up to 1 as t goes from 0 to
+			// 1; callers get a value in 0..1.
+			return (float)Math.Sin((double)t*Math.PI/2);
 		}
 	}
 
@@ -48,9 +48,9 @@ namespace Renvaren.UIElements.Effects
 		///</summary>
 		public float Function(float t)
 		{
-			// The 1 is subtracted inside the cosine argument (pi*t - 1), not from pi*t as a whole,
-			// so t=0 gives about -0.27 rather than -0.5.
-			return -0.5f * (float)Math.Cos(Math.PI * t - 1);
+			// The 1 is subtracted from the cosine of pi*t, so the curve maps t=0 to 0
+			// and t=1 to 1.
+			return -0.5f * ((float)Math.Cos(Math.PI * t) - 1);
 		}
 	}
 
@@ -83,9 +83,9 @@ namespace Renvaren.UIElements.Effects
 		{
 			if(t == 0)
 				return 0;
-			// 2^(-10t) + 1 starts near 2 just after t=0 and falls toward 1, so apart from the t=0
-			// case the result lies in 1..2.
-			return (float)Math.Pow(2, -10 * t) + 1;
+			// 1 - 2^(-10t) starts near 0 just after t=0 and rises toward 1, so apart from the t=0
+			// case the result lies in 0..1.
+			return -(float)Math.Pow(2, -10 * t) + 1;
 		}
 	}
 
