@@ -209,7 +209,7 @@ namespace Renvaren.UIElements.Effects
                     {
                         screenGraphics.DrawImageEx(backBufferImage, m_animationArea.X, m_animationArea.Y, m_animationArea);
                     }
-                    float nTimeTemp = math.Function(Environment.TickCount - lastCount);
+                    float nTimeTemp = math.Function((uint)Environment.TickCount - lastCount);
                     nTime = (int)((nTimeTemp * 100) / durationCoef);
                 }
                 m_bbGrp.DrawImageEx(m_dst, m_animationArea.X, m_animationArea.Y);
