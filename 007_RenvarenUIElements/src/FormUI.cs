@@ -73,6 +73,12 @@ namespace Renvaren.UIElements
 			}
 			set
 			{
+				if (_Image != value)
+				{
+					if (_Image != null && _DisposeImage)
+						_Image.Dispose();
+					_DisposeImage = false;
+				}
 				_Image = value;
 				if (AutoSize)
 					ResetAutoSizeValue();
@@ -211,11 +217,11 @@ namespace Renvaren.UIElements
 						case ImageSourceType.Stream:
 							if (inputSource is System.IO.Stream)
 							{
-								_DisposeImage = true;
 								// GDI+ keeps reading the stream for the life of the Bitmap, so the
 								// stream built here, including the MemoryStream over Base64 or
 								// byte input, must stay open until this image is disposed.
 								Image = new Bitmap((Stream)inputSource);
+								_DisposeImage = true;
 								return;
 							}
 							break;
@@ -227,8 +233,8 @@ namespace Renvaren.UIElements
 								{
 									if (File.Exists(source))
 									{
-										_DisposeImage = true;
 										Image = new Bitmap(source);
+										_DisposeImage = true;
 									}
 									else
 									{
