@@ -368,10 +368,10 @@ namespace Renvaren.UIElements.Internals
 				// turned off.
 				if( e.VirtualBuffer == null )
 				{
-					Color col = BorderColor;
+					Color col = tempBorderColor;
 					m_cornerRadius = 0;
 					if (col.A > 0 && col.A < 255)
-						col = Color.FromArgb(col.R, col.G, col.B);
+						tempBorderColor = Color.FromArgb(col.R, col.G, col.B);
 				}
 
 				if( m_borderThickness < 0 ) 
@@ -417,7 +417,7 @@ namespace Renvaren.UIElements.Internals
 				FillRectangle(e, rect, Point.Empty, true);
 			// This call only draws when the flag is clear, that is when the fill has not drawn the
 			// border itself.
-			if ((m_flags & Flags.BorderDone) != 0)
+			if ((m_flags & Flags.BorderDone) == 0)
 				DrawBorder(e, rect);
 		}
 
@@ -1083,7 +1083,7 @@ namespace Renvaren.UIElements.Internals
 					innerBottom -= roundRadius;
 				// Any part of the clip outside the inner rectangle touches a rounded corner and
 				// needs the round region.
-				if (clip.Left < innerLeft || clip.Right > innerRight || clip.Top < innerTop || clip.Bottom > innerRight)
+				if (clip.Left < innerLeft || clip.Right > innerRight || clip.Top < innerTop || clip.Bottom > innerBottom)
 				{ // round clip region visible
 					if (borderThickness > 0)
 					{ // do not draw border at round boundary
