@@ -93,8 +93,8 @@ namespace Renvaren.UIElements.Internals
 			/// </summary>
 			public IntPtr hwnd;
 			public uint message;
-			public uint wParam;
-			public uint lParam;
+			public IntPtr wParam;
+			public IntPtr lParam;
 			public uint time;
 			public int ptX;
 			public int ptY;
@@ -333,7 +333,7 @@ namespace Renvaren.UIElements.Internals
 			// msgMin and msgMax take in WM_KEYDOWN through WM_KEYUP, 0x0100 to 0x0101; remove flag
 			// 0 leaves the message queued.
 			if (PeekMessage(ref msg, hWnd, (int)WM.WM_KEYDOWN, (int)WM.WM_KEYUP, 0) != 0)
-				return (Keys)msg.wParam;
+				return (Keys)(int)msg.wParam;
 			return Keys.None;
 		}
 
