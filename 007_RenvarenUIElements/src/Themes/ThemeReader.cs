@@ -99,12 +99,12 @@ namespace Renvaren.UIElements.Themes
 										if (name != null) {
 											var newstyle = new UIStyle(m_theme);
 											UIStyle style;
-											styles.TryGetValue(name, out style);
+											styles.TryGetValue("Renvaren.UIElements." + name, out style);
 											// The style reads its content from the current reader
 											// position.
 											newstyle.Load(this);
-											// Add throws if this key is already in Styles.
-											styles.Add("Renvaren.UIElements." + name, newstyle);
+											// An existing style with this key is replaced.
+											styles["Renvaren.UIElements." + name] = newstyle;
 											if (style != null) {
 												style.Dispose();
 											}
