@@ -555,10 +555,10 @@ namespace Renvaren.UIElements.Themes
 
 		public Font ReadFont(string value) {
 			string[] arr = value.Split(new char[] { ',' });
-			// Expects "Name,Size,Style", e.g. "Tahoma,10,Bold". "Bold, Italic" adds a fourth part,
-			// so that returns null. Size must be an integer.
+			// Expects "Name,Size,Style", e.g. "Tahoma,8.25,Bold". "Bold, Italic" adds a fourth part,
+			// so that returns null. Size is read with the invariant culture, as ThemeWriter writes it.
 			if (arr != null && arr.Length == 3) {
-				int size = Convert.ToInt32(arr[1]);
+				float size = Convert.ToSingle(arr[1], System.Globalization.CultureInfo.InvariantCulture);
 				FontStyle style = (FontStyle)Enum.Parse(typeof(FontStyle), arr[2], false);
 				return new Font(arr[0], size, style);
 			}

@@ -1,6 +1,7 @@
 using System;
 using System.Text;
 using System.IO;
+using System.Globalization;
 
 using System.Xml;
 using System.Collections.Generic;
@@ -177,7 +178,7 @@ namespace Renvaren.UIElements.Themes
 		public void Write(String name, Font fnt)
 		{
 			if (fnt != null)
-				writer.WriteAttributeString("Font", string.Format("{0},{1},{2}", fnt.Name, fnt.Size, fnt.Style));
+				writer.WriteAttributeString("Font", string.Format(CultureInfo.InvariantCulture, "{0},{1},{2}", fnt.Name, fnt.Size, fnt.Style));
 		}
 
         public void WriteScalable(String name, int value)
