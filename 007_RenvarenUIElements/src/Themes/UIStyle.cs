@@ -97,12 +97,12 @@ namespace Renvaren.UIElements.Themes
                     if (string.Compare(propertyName, sv.Name) == 0)
                     {
                         // Moves the decode point back so the changed entry is decoded again;
-                        // KnownProperty is left as it was, so an entry already marked known is
-                        // skipped on that pass.
+                        // the entry is replaced by a fresh one, so it is not marked known and
+                        // styles sharing the old entry keep their value.
                         if (m_lastDecodedIndex > i)
                             m_lastDecodedIndex = i;
-                        sv.Value = value;
-                        return sv.Value;
+                        m_styleValues[i] = new StyleValue(propertyName, value);
+                        return value;
                     }
                 }
             }
@@ -410,12 +410,14 @@ namespace Renvaren.UIElements.Themes
         }
 
         /// <summary>
-        /// A new UIStyle is created on every call, and it replaces any existing value under this
-        /// name instead of returning it; the cast throws if Set returns something that is not a
-        /// UIStyle.
+        /// An existing UIStyle under this name is returned; otherwise a new UIStyle is created and
+        /// replaces any other value under this name.
         /// </summary>
         public UIStyle GetOrCreateElementStyle(Type propertyName)
         {
+            object existing = Get(propertyName.ToString());
+            if (existing is UIStyle)
+                return (UIStyle)existing;
             return (UIStyle)Set(propertyName.ToString(), new UIStyle(m_theme));
         }
 
