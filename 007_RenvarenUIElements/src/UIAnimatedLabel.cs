@@ -153,6 +153,7 @@ namespace Renvaren.UIElements
 					// is the animation resumed after the change.
 					bool restart = Pause(true);
 					m_animationType = value;
+					CalculateTimerInterval();
 					EnableScrollInLoop((m_animationType & (AnimationType.FromLeftToRight|AnimationType.FromRightToLeft|AnimationType.FromTopToBottom|AnimationType.FromBottomToTop)) != 0);
 					UpdateLayout();
 					if (restart)
