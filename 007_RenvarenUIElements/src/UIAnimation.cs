@@ -139,9 +139,9 @@ namespace Renvaren.UIElements
             e2.GridLocation = e1.GridLocation;
             e2.Layout = e1.Layout;
 
-            // This checks that e2 shares e1's parent, but unlike Show it does not check
-            // ElementContainer for null. The animated area is e1's bounds only.
-            if(duration > 0 && effect != AnimationEffect.None && parent != null && parent.Visible && e2.Parent == parent)
+            // This checks that e2 shares e1's parent and, like Show, that ElementContainer
+            // is not null. The animated area is e1's bounds only.
+            if(duration > 0 && effect != AnimationEffect.None && parent != null && parent.Visible && e2.Parent == parent && parent.ElementContainer != null)
             {
                 parent.ElementContainer.Update();
 
