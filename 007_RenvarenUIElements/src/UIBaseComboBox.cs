@@ -218,9 +218,9 @@ namespace Renvaren.UIElements
 					// below run once on the first access. It may return null when a derived class
 					// creates no content.
 					ContentElement = CreateContentElement();
-					if (TextAlignment != (Alignment)10)
+					if (_ContentElement != null && TextAlignment != (Alignment)10)
 					{
-						ContentElement.TextAlignment = TextAlignment;
+						_ContentElement.TextAlignment = TextAlignment;
 					}
 				}
 				return _ContentElement;
@@ -608,8 +608,8 @@ namespace Renvaren.UIElements
 				case DropDownAlign.Left:
 				case DropDownAlign.Top:
 					// A box starting before the working area is right-aligned instead. That call
-					// falls back to left alignment only if the popup would overflow the right
-					// edge.
+					// falls back to left alignment only for a box inside the working area, so it
+					// does not come back here.
 					if (pos < parentLeft)
 						return AlignPosition(DropDownAlign.Right, pos, comboSize, dropDownSize, parentLeft, parentRight);
 					if (pos + dropDownSize > parentRight)
@@ -623,7 +623,7 @@ namespace Renvaren.UIElements
 					return pos;
 				case DropDownAlign.Right:
 				case DropDownAlign.Bottom:
-					if (pos + dropDownSize > parentRight)
+					if (pos + dropDownSize > parentRight && pos >= parentLeft)
 						return AlignPosition(DropDownAlign.Left, pos, comboSize, dropDownSize, parentLeft, parentRight);
 
 					// Right alignment ends the popup at the box's far edge. For example, pos 500,
