@@ -853,8 +853,8 @@ namespace Renvaren.UIElements
 			int row, col;
 			if (TouchScrollDirection == ScrollDirection.Horizontal)
 			{
-				row = iIndex / this.m_rows;
-				col = iIndex % this.m_rows;
+				col = iIndex / this.m_rows;
+				row = iIndex % this.m_rows;
 			}
 			else
 			{
@@ -880,8 +880,8 @@ namespace Renvaren.UIElements
 			int row, col;
 			if (TouchScrollDirection == ScrollDirection.Horizontal)
 			{
-				row = iIndex / this.m_rows;
-				col = iIndex % this.m_rows;
+				col = iIndex / this.m_rows;
+				row = iIndex % this.m_rows;
 			}
 			else
 			{
@@ -1401,6 +1401,8 @@ namespace Renvaren.UIElements
 					for(int rowCnt = row; pos.Y < drawY.EndClipPos && rowCnt < m_rows; rowCnt++)
 					{
 						objectIndex = ToIndex(rowCnt, col);
+						if (objectIndex >= this.DataObjectCount)
+							break;
 
 						bool bSel= m_selectedIndex == objectIndex;
 						if (bSel)
@@ -1837,8 +1839,8 @@ namespace Renvaren.UIElements
             int row, col;
             if (TouchScrollDirection == ScrollDirection.Horizontal)
             {
-                row = iIndex / this.m_rows;
-                col = iIndex % this.m_rows;
+                col = iIndex / this.m_rows;
+                row = iIndex % this.m_rows;
             }
             else
             {
@@ -1952,13 +1954,13 @@ namespace Renvaren.UIElements
                     if ((cellHeight > 0))
                     {
                         // In horizontal mode the rows that fit in the content height set m_rows,
-                        // with at least 1. The columns come from integer division. Example: 10
-                        // items in 3 rows give 3 columns.
+                        // with at least 1. The columns are rounded up. Example: 10
+                        // items in 3 rows give 4 columns.
                         m_rows = elemSize.Height / cellHeight;
                         if (m_rows <= 0)
                             m_rows = 1;
-                        // m_columns is rounded down, so a partial last column is not counted.
-                        m_columns = this.DataObjectCount / m_rows;
+                        // m_columns is rounded up, so a partial last column is counted.
+                        m_columns = (this.DataObjectCount + m_rows - 1) / m_rows;
                     }
                 }
                 else
@@ -2088,7 +2090,9 @@ namespace Renvaren.UIElements
 			if(!GetCellAtPoint(p, ref row, ref column))
 				return -1;
 
-			return ToIndex(row, column);
+			// The blank cells after the last item in a partial last column match no item.
+			int index = ToIndex(row, column);
+			return index < DataObjectCount ? index : -1;
 		}
 
 		/// <summary>
