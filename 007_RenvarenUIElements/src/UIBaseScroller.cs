@@ -460,6 +460,8 @@ namespace Renvaren.UIElements
 		/// </summary>
 		protected override void OnScrollPropertyChanged()
 		{
+			m_dotsArea = Rectangle.Empty;
+			base.OnScrollPropertyChanged();
 			if(Parent != null && Parent is UIScrollView)
 			{
 				UIScrollView parent = Parent as UIScrollView;
