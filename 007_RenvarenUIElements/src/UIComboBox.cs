@@ -454,6 +454,10 @@ namespace Renvaren.UIElements
                 _ListView.BindingContext = new BindingContext();
                 _ListView.DataSource = this.DataSource;
 				_ListView.SelectedIndex = _SelectedIndex;
+				_ListView.SelectedIndexChanged -= new SelectedIndexChangedEventHandler(OnSelectedIndexChanged);
+				_ListView.Click -= new UIMouseEventHandler(OnDropDownClick);
+				_ListView.SelectedIndexChanged += new SelectedIndexChangedEventHandler(OnSelectedIndexChanged);
+				_ListView.Click += new UIMouseEventHandler(OnDropDownClick);
 			}
 		}
 		#endregion
