@@ -223,8 +223,8 @@ namespace Renvaren.UIElements
 		public override int GetHashCode()
 		{
 			// Each field is shifted by a different amount before the XOR, so swapping row and
-			// column usually changes the hash. This hash reads the raw span fields.
-			return m_row ^ RotateLeft(m_column, 8) ^ RotateLeft(m_rowSpan, 16) ^ RotateLeft(m_columnSpan, 24);
+			// column usually changes the hash. This hash reads the clamped spans, as equality does.
+			return m_row ^ RotateLeft(m_column, 8) ^ RotateLeft(RowSpan, 16) ^ RotateLeft(ColumnSpan, 24);
 		}
 
 		private int RotateLeft(int value, int nBits)
