@@ -544,9 +544,9 @@ namespace Renvaren.UIElements
 							if (ampmrl != null)
 								hour = ampmrl.SelectedValue;
 							// AM/PM selects 0 or 1. For example, hour 3 with PM selected gives 3 +
-							// 12 = 15, and hour 12 with AM gives 12, while 12 with PM gives 24 %
-							// 24 = 0.
-							hour += 12 * dtrl.SelectedValue;
+							// 12 = 15, and hour 12 with AM gives 0, while 12 with PM gives 0 +
+							// 12 = 12.
+							hour = hour % 12 + 12 * dtrl.SelectedValue;
 							hour %= 24;
 							break;
 						case DateTimeValueType.Hour:
@@ -554,7 +554,7 @@ namespace Renvaren.UIElements
 							ampmrl = GetDateTimeRoller(DateTimeValueType.AMPM);
 							if (ampmrl != null)
 							{
-								hour += 12 * ampmrl.SelectedValue;
+								hour = hour % 12 + 12 * ampmrl.SelectedValue;
 								hour %= 24;
 							}
 							break;
@@ -595,7 +595,7 @@ namespace Renvaren.UIElements
 					this.ElementContainer.Update();
 				this.ElementContainer.PaintLocked = true;
 			}
-			else if (SetRollersRange())
+			else if (SetRollersRange() && this.ElementContainer != null)
 				this.ElementContainer.Update();
 		}
 
