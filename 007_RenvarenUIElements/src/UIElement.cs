@@ -1729,6 +1729,8 @@ namespace Renvaren.UIElements
 		{
 			for (UIElement parent = Parent; parent != null; parent = parent.Parent)
 				parent.TransformFromContainer(ref containerCoordinates);
+			Point ownLocation = Bounds.Location;
+			containerCoordinates.Offset(-ownLocation.X, -ownLocation.Y);
 			return containerCoordinates;
 		}
 
@@ -2151,7 +2153,7 @@ namespace Renvaren.UIElements
 				if (wrap)
 				{
 					UIPanel panel = m_control.m_elementCtrl as UIPanel;
-					if (panel != null)
+					if (panel != null && (panel != this || ctl != null))
 						if (panel.SelectNextControl(null, forward, tabStopOnly, nested, wrap, allowOutsideControls))
 							return true;
 				}
@@ -2367,12 +2369,12 @@ namespace Renvaren.UIElements
             m_roundedCornerStyles = src.m_roundedCornerStyles;
 
 			// A style-driven appearance is shared with the source. An owned one is deep-cloned for
-			// this element after the old one is disposed.
+			// this element after this element's own old one, if any, is disposed.
 			if (src.VisualizationFromStyle)
 				m_baseAppearance = src.m_baseAppearance;
 			else
 			{
-				m_baseAppearance.Dispose();
+				DisposeAppearence();
 				m_baseAppearance = src.m_baseAppearance.Clone(this);
 			}
 		}
