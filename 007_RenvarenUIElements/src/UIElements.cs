@@ -231,8 +231,8 @@ namespace Renvaren.UIElements
 
 				if ((skipValue == GetElementAtPointSkip.Invisible) && !ctrl.ElementIsVisible)
 					continue;
-				// Disabled skip passes over controls for which IsEnabledVisible is true.
-				if ((skipValue == GetElementAtPointSkip.Disabled) && ctrl.IsEnabledVisible)
+				// Disabled skip passes over controls for which IsEnabledVisible is false.
+				if ((skipValue == GetElementAtPointSkip.Disabled) && !ctrl.IsEnabledVisible)
 					continue;
 				if ((skipValue == GetElementAtPointSkip.Transparent) && UIBrush.IsTransparentBrush(ctrl.m_baseAppearance.GetBackground(ElementState.Normal)))
 					continue;
@@ -1341,6 +1341,8 @@ namespace Renvaren.UIElements
 
 							// Restore focus
 							this.Focus();
+							if (focusedCtrl != null)
+								focusedCtrl.m_fSkipValidation = false;
 
 							// Cleared before returning so the next focus loss validates again; the
 							// finally block would clear it anyway.
