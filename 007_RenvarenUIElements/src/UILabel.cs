@@ -590,18 +590,19 @@ namespace Renvaren.UIElements
 			if (image != null && m_stateImages != null)
 			{
 				TextImageRelation imageRelation = m_stateImages.TextImageRelation;
-				Alignment imageAlign = Alignment.MiddleCenter;
+				Alignment imageAlign = m_stateImages.ImageAlignment;
 				Size imageSize = image.Size;
 
 				// Layout uses the ImageList cell size when there is a list. offpos then centres
 				// the actual image within that cell.
 				Size ctrlSize = m_stateImages.ImageList != null ? m_stateImages.ImageList.ImageSize : imageSize;
 
-				// Overlay, or missing text, always centres the image in the whole rectangle,
-				// whatever the alignment.
+				// Overlay, or missing text, places the image in the whole rectangle by the
+				// image alignment; the text keeps the whole rectangle.
 				if (imageRelation == TextImageRelation.Overlay || String.IsNullOrEmpty(txt))
 				{
-					Point p = AlignmentToLocation(imageAlign, rect, imageSize, ref text);
+					Rectangle imageArea = text;
+					Point p = AlignmentToLocation(imageAlign, rect, imageSize, ref imageArea);
                     m_stateImages.DrawImage(e, image, rect, p.X, p.Y);
 				}
 				else

@@ -252,7 +252,7 @@ namespace Renvaren.UIElements
 	{
 		#region Public properties
 		#region ImageAlignment
-		public Renvaren.Drawing.Alignment ImageAlignment;
+		public Renvaren.Drawing.Alignment ImageAlignment = Renvaren.Drawing.Alignment.MiddleCenter;
 		#endregion
 		#region ImageList
 		public ImageListEx ImageList;
