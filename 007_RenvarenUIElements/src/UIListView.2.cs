@@ -179,7 +179,7 @@ namespace Renvaren.UIElements
 							newHeight += m_listView.CellPadding.Vertical;
 							if (m_firstVisibleRow.Index > row)
 							{
-								m_firstVisibleRow.Position -= oldHeight;
+								m_firstVisibleRow.Position -= oldHeight + m_listView.CellPadding.Vertical;
 								m_firstVisibleRow.Position += newHeight;
 							}
 							else if (m_firstVisibleRow.Index == row)
@@ -187,12 +187,12 @@ namespace Renvaren.UIElements
 								m_firstVisibleRow.Height = newHeight;
 							}
 							// The total document height is corrected only while the last-row cache
-							// reaches DataObjectCount.
-							if (m_lastRow.Index == m_listView.DataObjectCount)
+							// reaches the last row.
+							if (m_lastRow.Index == m_listView.DataObjectCount - 1)
 							{
 								if (row < m_lastRow.Index)
 								{
-									m_lastRow.Position -= oldHeight;
+									m_lastRow.Position -= oldHeight + m_listView.CellPadding.Vertical;
 									m_lastRow.Position += newHeight;
 								}
 								else
