@@ -377,9 +377,10 @@ namespace Renvaren.UIElements
                 if (render.IntersectsWith(whereToRender))
                 {
 
-                    // The enabled state is refreshed at each paint, so the ends of the list always
-                    // disable the matching arrow.
-                    nb.Enabled = (m_selectedIndex > 0);
+                    // In the centred modes the enabled state is refreshed at each paint, so the ends
+                    // of the list always disable the matching arrow.
+                    if (m_navigationMode != NavigationMode.List)
+                        nb.Enabled = (m_selectedIndex > 0);
                     nb.DrawElement(e, whereToRender.Location);
                 }
                 nb = RightNavigationButton;
@@ -388,7 +389,8 @@ namespace Renvaren.UIElements
                 if (render.IntersectsWith(whereToRender))
                 {
 
-                    nb.Enabled = (m_selectedIndex < Items.Count - 1);
+                    if (m_navigationMode != NavigationMode.List)
+                        nb.Enabled = (m_selectedIndex < Items.Count - 1);
                     nb.DrawElement(e, whereToRender.Location);
                 }
                // resize bounds
@@ -797,9 +799,6 @@ namespace Renvaren.UIElements
         {
             Size bounds = ContentSize;
             int nbSize = m_navigationButtonSize < m_triangleSize ? m_triangleSize : m_navigationButtonSize;
-            // Undoes the centring offset, so item positions can be compared directly with the
-            // point.
-            pt.Offset(-m_originOffset.X, -m_originOffset.Y);
             if (m_orientation == Orientation.Horizontal)
             {
 
@@ -817,6 +816,9 @@ namespace Renvaren.UIElements
                 }
 			    if (pt.X >= 0 && pt.X < bounds.Width)
 			    {
+                    // Undoes the centring offset, so item positions can be compared directly with the
+                    // point.
+                    pt.Offset(-m_originOffset.X, -m_originOffset.Y);
 
                     int n = Items.Count;
 				    for (int i=0; i<n; i++)
@@ -846,6 +848,7 @@ namespace Renvaren.UIElements
                 }
 			    if (pt.Y >= 0 && pt.Y < bounds.Height)
 			    {
+                    pt.Offset(-m_originOffset.X, -m_originOffset.Y);
 
                     int n = Items.Count;
 				    for (int i=0; i<n; i++)
