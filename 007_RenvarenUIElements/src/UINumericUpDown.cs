@@ -287,12 +287,18 @@ namespace Renvaren.UIElements
 					{
 						m_SelectionLength = value.ToString().Length;
 					}
+					decimal oldValue = m_value;
 					if (value < m_minimum)
 					{
 						m_minimum = value;
 					}
 					m_maximum = value;
 					ValidateValue();
+					if (m_value != oldValue)
+					{
+						UpdateText();
+						OnValueChanged(EventArgs.Empty);
+					}
 				}
 			}
 		}
@@ -305,12 +311,18 @@ namespace Renvaren.UIElements
 			{
 				if (m_minimum != value)
 				{
+					decimal oldValue = m_value;
 					if (value > m_maximum)
 					{
 						m_maximum = value;
 					}
 					m_minimum = value;
 					ValidateValue();
+					if (m_value != oldValue)
+					{
+						UpdateText();
+						OnValueChanged(EventArgs.Empty);
+					}
 				}
 			}
 		}
