@@ -743,7 +743,7 @@ namespace Renvaren.UIElements
 					}
 					else
 					{
-						sz = gx.MeasureString("Q", m_labelFont, false);
+						sz = gx.MeasureString(labelText, m_labelFont, false);
 					}
 				}
 				m_row.m_labelWidth = (short)sz.Width;
