@@ -197,6 +197,7 @@ namespace Renvaren.UIElements
 				p.Y = pageIndex * height;
 			}
 
+			m_selectedPageIndex = pageIndex;
 			SetScrollPosition(p, animationDelay);
 		}
 
@@ -230,8 +231,7 @@ namespace Renvaren.UIElements
 			{
 				int oldIndex = m_selectedPageIndex;
 				// The stored index is recomputed from the scroll offset only once the gesture has
-				// come to rest. Within this class this is the only place the field is written, so
-				// SelectPage alone leaves it unchanged.
+				// come to rest. SelectPage also writes the field when code selects a page.
 				m_selectedPageIndex = ScrollPosToIndex();
 
 				// The index can point past the children when AllowNewPage adds an extra empty
@@ -253,8 +253,10 @@ namespace Renvaren.UIElements
 		{
 			base.OnScrollPropertyChanged();
 			// After any scroll property changes, the view is moved back to the stored page without
-			// animation. If the index is unchanged, SelectPage returns early and nothing moves.
-			SelectPage(m_selectedPageIndex, 0);
+			// animation. The field is cleared first so SelectPage does not return early.
+			int index = m_selectedPageIndex;
+			m_selectedPageIndex = -1;
+			SelectPage(index, 0);
 		}
 
 		internal override void SetDefaultChildBehavior(UIElement element)
