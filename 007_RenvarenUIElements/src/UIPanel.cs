@@ -435,9 +435,9 @@ namespace Renvaren.UIElements
                 }
                 if (parent == null)
                     return false;
-                // When the scrolling ancestor is this panel itself, no scroll is attempted and
-                // false is returned.
-                return parent != this ? ((UIPanel)parent).EnsureVisible(children) : false;
+                // When the scrolling ancestor is this panel itself, the direct child holding the
+                // descendant is brought into view.
+                return parent != this ? ((UIPanel)parent).EnsureVisible(children) : EnsureVisible(children.Bounds);
             }
             return EnsureVisible(children.Bounds);
         }
@@ -605,6 +605,7 @@ namespace Renvaren.UIElements
             Size result = Size.Empty;
             // The result is the bottom-right extent of all children placed at the origin with
             // their measured sizes.
+            if (m_children != null)
             foreach (UIElement element in m_children)
             {
                 Size sbuild = element.Measure(gx, availableSize);
