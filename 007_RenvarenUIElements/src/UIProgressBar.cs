@@ -336,7 +336,7 @@ namespace Renvaren.UIElements
 		/// <summary>
 		/// Determines if to display the text in the control.
 		/// </summary>
-		[DefaultValue(false), Description("This property determines if to display the text in the control."), Category("Text")]
+		[DefaultValue(true), Description("This property determines if to display the text in the control."), Category("Text")]
         public bool ShowText
         {
             get { return m_showText; }
@@ -1468,6 +1468,14 @@ namespace Renvaren.UIElements
         }
         private bool GetBarRectangle(int pos, System.Drawing.Rectangle barRect, ref System.Drawing.Rectangle bar)
         {
+            // The rectangle is computed for pos, and the current Value is restored afterwards. A
+            // pos outside the range, left by a range change, gives none, so the whole bar repaints.
+            if (pos < m_minimum || pos > m_maximum)
+                return false;
+            int curValue = m_value;
+            m_value = pos;
+            try
+            {
             if ( _barStyle == ProgressBarBarStyle.Blocks || _barStyle == ProgressBarBarStyle.ContinuousBlocks)
             {
                 bar = barRect;
@@ -1484,6 +1492,11 @@ namespace Renvaren.UIElements
                 CalculateBarRectangle(ref bar, false);
             }
             return true;
+            }
+            finally
+            {
+                m_value = curValue;
+            }
         }
 
         private bool GetMarqueeBarRectangle(System.Drawing.Rectangle barRect, ref System.Drawing.Rectangle bar)
@@ -1543,7 +1556,7 @@ namespace Renvaren.UIElements
 			System.Drawing.Rectangle barRect = GetBarRectangle();
 			System.Drawing.Rectangle oldBar = System.Drawing.Rectangle.Empty;
             System.Drawing.Rectangle newBar = System.Drawing.Rectangle.Empty;
-            // Both rectangles come from the current Value, so the union is just the current bar.
+            // The rectangles come from the old and new values, and their union is repainted.
             // When either one is empty, the whole bar area is repainted instead.
             if( GetBarRectangle(oldPos, barRect, ref oldBar) && GetBarRectangle(m_value,barRect, ref newBar) )
             {
