@@ -532,9 +532,9 @@ namespace Renvaren.UIElements
 			int			minHeight = Constants.DPIScaleY(80);
 			RollerBkgnd	rb;
 
-			// The space taken by the border, padding and title is removed first, so the roller
+			// The space taken by the border and title is removed first, so the roller
 			// image gets only the inner height. That height is never below 80 DPI-scaled pixels.
-			rollerHeight -= (2 * BorderOffset + Padding.Vertical);
+			rollerHeight -= 2 * BorderOffset;
 
 			if (ShowRollerTitles == true)
 				rollerHeight -= TitleHeight;
