@@ -267,7 +267,7 @@ namespace Renvaren.UIElements
 			{
 				if(m_titleFont != value)
 				{
-					m_titleFont = value;
+					m_titleFont = (value == null) ? null : (Font)value.Clone();
 					if (IsValid)
 					{
 						foreach (UIRoller r in Rollers)
