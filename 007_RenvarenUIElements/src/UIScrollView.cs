@@ -551,11 +551,11 @@ namespace Renvaren.UIElements
 					// The view origin takes up visible space, so the usable height is reduced by
 					// it before computing the largest scroll offset.
 					contentSize.Height -= m_viewOrigin.Y;
-					int max = m_documentSize.Height;
-					// When the document is no taller than the view, max stays equal to the
-					// document height instead of becoming zero or negative.
-					if (max > contentSize.Height)
-						max -= contentSize.Height;
+					int max = m_documentSize.Height - contentSize.Height;
+					// When the document is no taller than the view, max becomes zero instead
+					// of negative.
+					if (max < 0)
+						max = 0;
 
 					if (m_snapMode == ScrollSnapMode.SnapToGrid)
 					{
@@ -574,9 +574,9 @@ namespace Renvaren.UIElements
 				else
 				{
 					contentSize.Width -= m_viewOrigin.X;
-					int max = m_documentSize.Width;
-					if (max > contentSize.Width)
-						max -= contentSize.Width;
+					int max = m_documentSize.Width - contentSize.Width;
+					if (max < 0)
+						max = 0;
 
 					if (m_snapMode == ScrollSnapMode.SnapToGrid)
 					{
