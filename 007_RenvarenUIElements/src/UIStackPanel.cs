@@ -200,8 +200,8 @@ namespace Renvaren.UIElements
 
 					childHeight = ceh.Height;
 
-					if (height < child.Height)
-						height = child.Height;
+					if (height < childHeight)
+						height = childHeight;
 				}
 
 				// position children
