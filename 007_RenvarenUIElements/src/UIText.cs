@@ -176,9 +176,9 @@ namespace Renvaren.UIElements
                 // disposed and the same object must not be disposed while it is being kept.
                 if (!Object.ReferenceEquals(m_font, value))
                 {
-                    // The setter owns the previous font and disposes it, so a caller must not go
-                    // on using the old Font after assigning a new one.
-                    if (m_font != null)
+                    // The setter owns the previous font and disposes it unless it is the shared
+                    // default, so a caller must not go on using the old Font after assigning a new one.
+                    if (m_font != null && !UIControl.DefaultFont.Equals(m_font))
                         m_font.Dispose();
                     m_font = value;
 
