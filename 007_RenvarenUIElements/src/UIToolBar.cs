@@ -237,9 +237,9 @@ namespace Renvaren.UIElements
 				uint maxTicks = (uint)(startTicks + animationTime);
 				int oldPos = m_scrollPos;
 				animationTime = (uint)t.Function(animationTime);
-				// oldPos equals m_scrollPos here, so relCoef is zero and each tick leaves the
-				// position unchanged.
-				double relCoef = (double)(oldPos - m_scrollPos) / (double)(animationTime);
+				// The step factor is scaled by the eased total time, so the position moves from
+				// oldPos towards zero over the delay.
+				double relCoef = (double)(newPos - oldPos) / (double)(animationTime);
 				uint curTicks;
 				while (maxTicks > (curTicks = (uint)Environment.TickCount))
 				{
