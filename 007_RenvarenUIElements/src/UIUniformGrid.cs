@@ -89,7 +89,7 @@ namespace Renvaren.UIElements
 			{
 				if (m_firsColum != value)
 				{
-					if (m_firsColum < 0)
+					if (value < 0)
 					{
 						throw new ArgumentException("Value must be a positive number.");
 					}
@@ -125,7 +125,7 @@ namespace Renvaren.UIElements
 			{
 				if (m_colums != value)
 				{
-					if (m_colums < 1)
+					if (value < 1)
 					{
 						throw new ArgumentException("Value must be a positive number.");
 					}
@@ -164,7 +164,7 @@ namespace Renvaren.UIElements
 			{
 				if (value != m_rows)
 				{
-					if (m_rows < 1)
+					if (value < 1)
 					{
 						throw new ArgumentException("Value must be a positive number.");
 					}
