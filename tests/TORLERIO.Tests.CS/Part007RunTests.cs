@@ -135,6 +135,8 @@ namespace TORLERIO.Tests
 				other.Focus();
 				h.FindForm().SelectNextControl(other, true, true, true, true);   // Tab into the control
 				Assert.Same(first, h.FocusedElement);
+				first.Enabled = second.Enabled = false;   // nothing left to focus: Tab wraps once, finds nothing and returns
+				h.Tab();
 			}, first, second);
 		}
 
@@ -334,6 +336,9 @@ namespace TORLERIO.Tests
 				bar.Increment(60);
 				Assert.Contains("60", bar.DisplayText);
 				bar.Increment(60);
+				bar.ShowText = false;   // then only the changed part of the bar repaints
+				bar.Value = 40;
+				bar.Minimum = 100;      // up to the maximum, past the value, which follows it
 			}, bar);
 			Assert.Equal(100, bar.Value);
 		}

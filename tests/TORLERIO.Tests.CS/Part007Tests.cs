@@ -129,7 +129,50 @@ namespace TORLERIO.Tests
 				roller.Set(new System.DateTime(2023, 2, 14), 0);
 				Assert.Equal(28, day.StringData.Length);
 				Assert.Equal(new System.DateTime(2023, 2, 14), roller.Value.Date);
+
+				UIDateTimeRoller time = new UIDateTimeRoller { CustomFormat = "HH:mm tt", Layout = new ElementLayout(HAlignment.Left, VAlignment.Top, Thickness.Empty, new Size(260, 200)) };
+				panel.Children.Add(time);
+				time.Set(new System.DateTime(2024, 3, 5, 15, 10, 0), 0);   // a 24-hour wheel beside the AM/PM one
+				Assert.Equal(15, time.Value.Hour);
 			}
+		}
+
+		[Fact]
+		public void AUniformGridRefusesZeroColumnsOrRowsAndKeepsItsOwn()
+		{
+			UIUniformGrid grid = new UIUniformGrid();
+			int columns = grid.Columns, rows = grid.Rows;
+			Assert.Throws<System.ArgumentException>(() => grid.Columns = 0);
+			Assert.Throws<System.ArgumentException>(() => grid.Rows = 0);
+			Assert.Equal(columns, grid.Columns);
+			Assert.Equal(rows, grid.Rows);
+		}
+
+		[Fact]
+		public void AHalfTransparentBorderIsDrawnOpaqueWithoutAnOffscreenBuffer()
+		{
+			using (Bitmap bmp = new Bitmap(20, 20))
+			using (Graphics g = Graphics.FromImage(bmp))
+			{
+				g.Clear(Color.White);
+				UIPaintEventArgs e = UIPaintEventArgs.Create(g, new Rectangle(0, 0, 20, 20), null);
+				new UIBrush(Color.Transparent, Color.FromArgb(128, 255, 0, 0), 2).Draw(e, new Rectangle(0, 0, 20, 20));
+				Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(0, 0).ToArgb());
+				Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(10, 10).ToArgb());
+			}
+		}
+
+		[Fact]
+		public void ExchangingElementsOfAPanelNotYetShownSwapsThemAtOnce()
+		{
+			UIPanel panel = new UIPanel();
+			UILabel a = Label("A"), b = Label("B");
+			b.Visible = false;
+			panel.Children.Add(a);
+			panel.Children.Add(b);
+			UIAnimation.Exchange(a, b, AnimationEffect.MoveLeft);
+			Assert.False(a.Visible);
+			Assert.True(b.Visible);
 		}
 
 		class Kisi : INotifyPropertyChanged
