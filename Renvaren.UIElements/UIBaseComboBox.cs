@@ -218,7 +218,7 @@ namespace Renvaren.UIElements
 					// below run once on the first access. It may return null when a derived class
 					// creates no content.
 					ContentElement = CreateContentElement();
-					if (_ContentElement != null && TextAlignment != (Alignment)10)
+					if (_ContentElement != null && TextAlignment != Alignment.MiddleLeft)
 					{
 						_ContentElement.TextAlignment = TextAlignment;
 					}
