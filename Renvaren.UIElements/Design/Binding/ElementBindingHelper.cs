@@ -55,11 +55,6 @@ namespace Renvaren.UIElements.Design.Binding
             return list;
         }
 
-        private static void AddPropertyList(BindingContext context, Object dataSource, List<String> propertyList, PropertyDescriptorCollection pdc, string bindingPath, bool showLists)
-        {
-            AddPropertyList(context, dataSource, null, propertyList, pdc, bindingPath, showLists, new List<Type>());
-        }
-
         private static void AddPropertyList(BindingContext context, Object dataSource, string dataMember, List<String> propertyList, PropertyDescriptorCollection pdc, string bindingPath, bool showLists, List<Type> visitedTypes)
         {
             for (int i = 0; i < pdc.Count; i++)
