@@ -287,18 +287,14 @@ namespace Renvaren.UIElements
 					{
 						m_SelectionLength = value.ToString().Length;
 					}
-					decimal oldValue = m_value;
 					if (value < m_minimum)
 					{
 						m_minimum = value;
 					}
 					m_maximum = value;
-					ValidateValue();
-					if (m_value != oldValue)
-					{
-						UpdateText();
-						OnValueChanged(EventArgs.Empty);
-					}
+					// Value clamps the current value into the new range; when it moves, the text
+					// follows and ValueChanged is raised.
+					Value = Math.Max(m_minimum, Math.Min(m_value, m_maximum));
 				}
 			}
 		}
@@ -311,18 +307,12 @@ namespace Renvaren.UIElements
 			{
 				if (m_minimum != value)
 				{
-					decimal oldValue = m_value;
 					if (value > m_maximum)
 					{
 						m_maximum = value;
 					}
 					m_minimum = value;
-					ValidateValue();
-					if (m_value != oldValue)
-					{
-						UpdateText();
-						OnValueChanged(EventArgs.Empty);
-					}
+					Value = Math.Max(m_minimum, Math.Min(m_value, m_maximum));
 				}
 			}
 		}
