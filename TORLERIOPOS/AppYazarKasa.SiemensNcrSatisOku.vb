@@ -110,6 +110,7 @@ Partial Public Class AppYazarKasa
         myCmd.CommandTimeout = 0
         myCmd.Connection = myConnection
 
+        Try
         Do While txtStrmRD.Peek() > -1
             nKayitSayisi = nKayitSayisi + 1
             sOkunanSatir = txtStrmRD.ReadLine
@@ -216,8 +217,10 @@ Partial Public Class AppYazarKasa
             intersatiskayit(fisDosya, sBelgeNo, sOdemeTipi, nSatirNo, CDate(dFaturaTarihi), fisNo, Donustur, sMagaza, nBelgeTipi, nMusteriID, sStokKodu, sIsyeriRumuzu, sSaticiRumuzu, sSeriNo, "", 0, nTutar, nBirimF, nTutarNet, "", 0, 0, nBirimFiyati, nKDVOrani, nOdemeTipi, nBrut, 0, CDate(dTESLIMTARIHI), nStatus, sKullanici, CInt(baslaIade), 1)
 
         Loop
+        Finally
         txtStrmRD.Close()
         dlg.Close()
+        End Try
         sKapanisTipi = "N"
         nTutarBrut = nGunBasiOncekiToplam
         nBelgeTipi = 9
@@ -337,13 +340,14 @@ Partial Public Class AppYazarKasa
         myCmd.CommandTimeout = 0
         myCmd.Connection = myConnection
 
+        Try
         Do While txtStrmRD.Peek() > -1
             nKayitSayisi = nKayitSayisi + 1
             sOkunanSatir = txtStrmRD.ReadLine
             ' Only lines with "S" in column 32 are booked. Other lines are skipped but still
             ' counted, so sBelgeNo keeps counting every line.
             If Trim(sOkunanSatir.Substring(32, 1)) = "S" Then
-                If fisNo <> Trim(sOkunanSatir.Substring(23, 4)) And nKayitSayisi > 1 Then
+                If fisNo <> Trim(sOkunanSatir.Substring(23, 4)) And fisDosya <> "" Then
                     sKapanisTipi = "N"
 
                     nTutarBrut = nGunBasiOncekiToplam
@@ -443,8 +447,10 @@ Partial Public Class AppYazarKasa
 
             End If
         Loop
+        Finally
         txtStrmRD.Close()
         dlg.Close()
+        End Try
         sKapanisTipi = "N"
         nTutarBrut = nGunBasiOncekiToplam
         nBelgeTipi = 9
