@@ -29,6 +29,7 @@ Partial Public Class AppYazarKasa
         ' any of them runs.
         ds_Inter.Tables(0).Clear()
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "İnter Pos Taksit Dosyası Oluşturuluyor...")
+        Try
         Dim x As Integer = 0
         For Each m In dataset1.Tables(0).Rows
             ' Only prices strictly between 0 and 1,000,000,000 are considered.
@@ -147,11 +148,13 @@ Partial Public Class AppYazarKasa
             End If
             x = x + 1
         Next
+        Finally
         cNewfile.Close()
         vPath.Items.Clear()
         vPath.Dispose()
         vPath = Nothing
         Progress.HideProgress()
+        End Try
     End Sub
 
     ''' <summary>
@@ -205,6 +208,7 @@ Partial Public Class AppYazarKasa
         Dim cReyonNewfile As StreamWriter = File.AppendText(REYON)
         Dim cGrupNewfile As StreamWriter = File.AppendText(GRUP)
         Dim cOzelNewfile As StreamWriter = File.AppendText(OZELKOD)
+        Try
 
 
         ' The view must hold the columns BARKOD, PLU, SATIR and OZELKOD, since each one is looked
@@ -310,6 +314,7 @@ Partial Public Class AppYazarKasa
             Next
         End If
 
+        Finally
         cNewfile1.Close()
         cPLUNewfile1.Close()
         cReyonNewfile.Close()
@@ -318,6 +323,7 @@ Partial Public Class AppYazarKasa
         vPath.Items.Clear()
         vPath.Dispose()
         vPath = Nothing
+        End Try
     End Sub
 
     ''' <summary>
