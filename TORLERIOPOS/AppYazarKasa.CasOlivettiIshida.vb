@@ -25,6 +25,7 @@ Partial Public Class AppYazarKasa
         Else
         End If
         Dim sw As IO.StreamWriter = IO.File.AppendText(sDosyaYolu)
+        Try
         ' sayi is a class field, so it is reset here and each file numbers its records from 1.
         sayi = 0
         Dim veri As String = ""
@@ -41,7 +42,7 @@ Partial Public Class AppYazarKasa
                     ' gaps.
                     sayi = sayi + 1
                     ' Right-aligns the counter in four characters, for example 7 becomes "   7"
-                    ' and 42 becomes "  42". These branches cover counts from 1 to 999.
+                    ' and 42 becomes "  42". Counts from 1000 are written without padding.
                     If sayi < 10 Then
                         barkodtuzenle = "   "
                         barkodtuzenle = barkodtuzenle & sayi
@@ -51,6 +52,8 @@ Partial Public Class AppYazarKasa
                     ElseIf sayi < 1000 Then
                         barkodtuzenle = " "
                         barkodtuzenle = barkodtuzenle & sayi
+                    Else
+                        barkodtuzenle = "" & sayi
                     End If
 
                     Dim barkod As String = Trim(dr.Item("sBarkod"))
@@ -127,8 +130,10 @@ Partial Public Class AppYazarKasa
         Next
         sw.WriteLine(veri)
 
+        Finally
         sw.Close()
         Progress.HideProgress()
+        End Try
 
     End Sub
     Private Sub dosyaolusturOLIVETTILP15(ByVal path As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String)
@@ -152,6 +157,7 @@ Partial Public Class AppYazarKasa
 
         End If
         Dim sw As IO.StreamWriter = IO.File.AppendText(file1)
+        Try
         Dim satirsayi As Integer = 0
         Progress.ShowProgress(Me.dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         sira = 0
@@ -170,6 +176,8 @@ Partial Public Class AppYazarKasa
                     ElseIf satirsayi < 1000 Then
                         barkodtuzenle = " "
                         barkodtuzenle = barkodtuzenle & satirsayi
+                    Else
+                        barkodtuzenle = "" & satirsayi
                     End If
 
                     Dim barkod As String = Trim(dr.Item("sBarkod"))
@@ -223,16 +231,18 @@ Partial Public Class AppYazarKasa
                         ' FIYAT2 for type "2", and not from fyt. The price field is 8 wide.
                         fiyatyaz = sayiuzunlukkontrol(FormatNumber(dr("FIYAT" & sFiyatTipi & ""), 2).Replace(".", "").Replace(",", ""), 8, "0")
                         ' The fields are tab-separated, and the padded title is written twice.
-                        sw.WriteLine(barkodtuzenle + vbTab + sTitle + vbTab + sTitle + vbTab & fiyatyaz & vbTab & "  0" & vbTab & "   0" & vbTab & "0" + dr.Item("sBarkod") & vbTab & "00" & vbTab & "  0" & vbTab)
+                        sw.WriteLine(barkodtuzenle + vbTab + sTitle + vbTab + sTitle + vbTab & fiyatyaz & vbTab & "  0" & vbTab & "   0" & vbTab & "0" + Trim(dr.Item("sBarkod")) & vbTab & "00" & vbTab & "  0" & vbTab)
                     End If
                 End If
             End If
             sira = sira + 1
             Progress.Progress(sira, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & dr("sKodu").ToString & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & dr("sAciklama").ToString)
         Next
+        Finally
         sw.Close()
 
         Progress.HideProgress()
+        End Try
     End Sub
     Private Sub dosyaolusturishida(ByVal spath As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String, Optional ByVal bToledo As Boolean = False)
         Dim sayifaz As String = ""
@@ -255,6 +265,7 @@ Partial Public Class AppYazarKasa
         End If
         ' The old file has already been deleted, so the file is written from empty.
         Dim sw As IO.StreamWriter = IO.File.AppendText(sDosyaYolu)
+        Try
 
         sayi = 0
         ' A wait form is shown along with the progress window, and it is closed after the progress
@@ -354,10 +365,12 @@ Partial Public Class AppYazarKasa
             sira = sira + 1
             Progress.Progress(sira, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & dr("sKodu").ToString & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & dr("sAciklama").ToString)
         Next
+        Finally
         sw.Close()
 
         Progress.HideProgress()
         DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm()
+        End Try
 
 
     End Sub
