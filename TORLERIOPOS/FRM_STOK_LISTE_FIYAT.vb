@@ -44,9 +44,10 @@ Partial Public Class frm_stok_liste_fiyat
     Private Sub frm_stok_liste_fiyat_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' CreateSubKey builds any missing part of the path. This creates the key that Load later
         ' reads, under one subkey per form name.
-        Dim setting As RegistryKey = Registry.CurrentUser.CreateSubKey("Software").CreateSubKey("FENNOVEL").CreateSubKey("Ara").CreateSubKey(Me.Name.ToString)
-        setting.SetValue("Konum", sec_konum.Text)
-        setting.SetValue("Kriter", sec_kriter.Text)
+        Using software As RegistryKey = Registry.CurrentUser.CreateSubKey("Software"), fennovel As RegistryKey = software.CreateSubKey("FENNOVEL"), ara As RegistryKey = fennovel.CreateSubKey("Ara"), setting As RegistryKey = ara.CreateSubKey(Me.Name.ToString)
+            setting.SetValue("Konum", sec_konum.Text)
+            setting.SetValue("Kriter", sec_kriter.Text)
+        End Using
     End Sub
     Private Sub frm_cari_faturalar_acik_Load(sender As Object, e As EventArgs) Handles Me.Load
         colFIYAT1.Caption = sFiyat1Aciklama
@@ -251,9 +252,12 @@ Partial Public Class frm_stok_liste_fiyat
         cmd.Connection = connStr
         connStr.Open()
         Dim ds As New DataSet()
-        ' The table is named "TABLE1", but callers read it as Tables(0).
-        Dim count As Integer = da.Fill(ds, "TABLE1")
-        connStr.Close()
+        Try
+            ' The table is named "TABLE1", but callers read it as Tables(0).
+            Dim count As Integer = da.Fill(ds, "TABLE1")
+        Finally
+            connStr.Close()
+        End Try
         Return ds
 
     End Function
