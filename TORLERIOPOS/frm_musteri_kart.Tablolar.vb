@@ -42,6 +42,7 @@ Partial Public Class frm_musteri_kart
         Dim Baglan As New OleDb.OleDbConnection
         cmd.Connection = Baglan
         Baglan.ConnectionString = connection
+        Try
         If Baglan.State = ConnectionState.Closed Then Baglan.Open()
         cmd.CommandText = sorgu_query("SET DATEFORMAT DMY " & _
             "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " & _
@@ -49,12 +50,16 @@ Partial Public Class frm_musteri_kart
             "(nMusteriID, sAdi, sSoyadi, nCinsiyet, dteDogumTarihi, sDogumYeri, sOzelNot) " & _
             "VALUES     ('" & Replace(nMusteriID, "'", "''") & "', SUBSTRING(CAST(NEWID() AS NVARCHAR(36)), 0, 9), SUBSTRING(CAST(NEWID() AS NVARCHAR(36)), 0, 9), " & nCinsiyet & ", '" & dteDogumTarihi & "', '" & Replace(sDogumYeri, "'", "''") & "', '" & Replace(sOzelNot, "'", "''") & "')")
         cmd.ExecuteNonQuery()
-        Baglan.Close()
+        Finally
+            Baglan.Close()
+            cmd.Dispose()
+        End Try
     End Sub
 
     Private Sub tbMusteriCocugu_kaydet_duzelt(ByVal nMusteriID As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sOzelNot As String, ByVal sCocukAdi As String, ByVal sCocukSoyadi As String)
         Dim cmd As New OleDb.OleDbCommand
         Dim Baglan As New OleDb.OleDbConnection
+        Try
         cmd.Connection = Baglan
         Baglan.ConnectionString = connection
         If Baglan.State = ConnectionState.Closed Then Baglan.Open()
@@ -69,12 +74,16 @@ Partial Public Class frm_musteri_kart
                                       "sOzelNot = '" & Replace(sOzelNot, "'", "''") & "' " & _
                                       "Where nMusteriID = '" & Replace(nMusteriID, "'", "''") & "' and sAdi = '" & Replace(sCocukAdi, "'", "''") & "' and sSoyadi = '" & Replace(sCocukSoyadi, "'", "''") & "' ")
         cmd.ExecuteNonQuery()
-        Baglan.Close()
+        Finally
+            Baglan.Close()
+            cmd.Dispose()
+        End Try
     End Sub
 
     Private Sub tbMusteriCocugu_kaydet_Sil(ByVal nMusteriID As String, ByVal sAdi As String, ByVal sSoyadi As String, ByVal nCinsiyet As Long, ByVal dteDogumTarihi As Date, ByVal sDogumYeri As String, ByVal sOzelNot As String)
         Dim cmd As New OleDb.OleDbCommand
         Dim Baglan As New OleDb.OleDbConnection
+        Try
         cmd.Connection = Baglan
         Baglan.ConnectionString = connection
         If Baglan.State = ConnectionState.Closed Then Baglan.Open()
@@ -82,12 +91,16 @@ Partial Public Class frm_musteri_kart
             "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " & _
             "Delete From    tbMusteriCocugu  Where nMusteriID = '" & Replace(nMusteriID, "'", "''") & "' and sAdi = '" & Replace(sAdi, "'", "''") & "' and sSoyadi = '" & Replace(sSoyadi, "'", "''") & "' ")
         cmd.ExecuteNonQuery()
-        Baglan.Close()
+        Finally
+            Baglan.Close()
+            cmd.Dispose()
+        End Try
     End Sub
 
     Private Sub tbMusteriResim_kaydet_duzelt(ByVal nMusteriResimID As Long, ByVal nMusteriID As String, ByVal sAciklama As String, ByVal nSira As Integer, ByVal sKullaniciAdi As String, ByVal dteKayitTarihi As Date)
         Dim cmd As New OleDb.OleDbCommand
         Dim Baglan As New OleDb.OleDbConnection
+        Try
         cmd.Connection = Baglan
         Baglan.ConnectionString = connection
         If Baglan.State = ConnectionState.Closed Then Baglan.Open()
@@ -98,11 +111,15 @@ Partial Public Class frm_musteri_kart
           "nSira = " & nSira & _
           " Where nMusteriID = '" & Replace(nMusteriID, "'", "''") & "' and nMusteriResimID = '" & nMusteriResimID & "' ")
         cmd.ExecuteNonQuery()
-        Baglan.Close()
+        Finally
+            Baglan.Close()
+            cmd.Dispose()
+        End Try
     End Sub
     Private Sub tbMusteriResim_kaydet_Sil(ByVal nMusteriID As String, ByVal nMusteriResimID As Integer)
         Dim cmd As New OleDb.OleDbCommand
         Dim Baglan As New OleDb.OleDbConnection
+        Try
         cmd.Connection = Baglan
         Baglan.ConnectionString = connection
         If Baglan.State = ConnectionState.Closed Then Baglan.Open()
@@ -110,7 +127,10 @@ Partial Public Class frm_musteri_kart
             "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED " & _
             "Delete From    tbMusteriResim  Where nMusteriID = '" & Replace(nMusteriID, "'", "''") & "' and nMusteriResimID = " & nMusteriResimID & " ")
         cmd.ExecuteNonQuery()
-        Baglan.Close()
+        Finally
+            Baglan.Close()
+            cmd.Dispose()
+        End Try
     End Sub
 
 
@@ -319,8 +339,13 @@ Partial Public Class frm_musteri_kart
         "SELECT     ISNULL(COUNT(*), 0) AS KAYIT " & _
         " FROM         tbMusteri " & qWhere & "")
 
-        Dim kayit_ = cmd_.ExecuteScalar
-        Baglanti_.Close()
+        Dim kayit_
+        Try
+            kayit_ = cmd_.ExecuteScalar
+        Finally
+            Baglanti_.Close()
+            cmd_.Dispose()
+        End Try
         Return kayit_
     End Function
 
@@ -337,8 +362,13 @@ Partial Public Class frm_musteri_kart
         "SELECT     ISNULL(COUNT(*), 0) AS KAYIT " & _
         " FROM         " & Tablo & "  " & qWhere & "")
 
-        Dim kayit_ = cmd_.ExecuteScalar
-        Baglanti_.Close()
+        Dim kayit_
+        Try
+            kayit_ = cmd_.ExecuteScalar
+        Finally
+            Baglanti_.Close()
+            cmd_.Dispose()
+        End Try
         Return kayit_
     End Function
 
@@ -421,8 +451,12 @@ Partial Public Class frm_musteri_kart
                                        "WHERE nMusteriID ='" & Replace(nMusteriID, "'", "''") & "'")
         cmd_.Connection = Baglanti_
         Baglanti_.Open()
-        kayit = da_.Fill(ds_tbMusteri, "Table1")
-        Baglanti_.Close()
+        Try
+            kayit = da_.Fill(ds_tbMusteri, "Table1")
+        Finally
+            Baglanti_.Close()
+            cmd_.Dispose()
+        End Try
 
     End Sub
 
@@ -441,8 +475,12 @@ Partial Public Class frm_musteri_kart
                                        "WHERE nMusteriID ='" & Replace(nMusteriID, "'", "''") & "' ")
         cmd_.Connection = Baglanti_
         Baglanti_.Open()
-        kayit = da_.Fill(ds_tbMusteriKefil1, "Table1")
-        Baglanti_.Close()
+        Try
+            kayit = da_.Fill(ds_tbMusteriKefil1, "Table1")
+        Finally
+            Baglanti_.Close()
+            cmd_.Dispose()
+        End Try
 
     End Sub
 
@@ -460,8 +498,12 @@ Partial Public Class frm_musteri_kart
         parametre_ekle(cmd_, nMusteriID)
         cmd_.Connection = Baglanti_
         Baglanti_.Open()
-        da_.Fill(ds, "Table1")
-        Baglanti_.Close()
+        Try
+            da_.Fill(ds, "Table1")
+        Finally
+            Baglanti_.Close()
+            cmd_.Dispose()
+        End Try
     End Sub
 
     Sub Dataload_tbMusteriKefil2(ByVal nMusteriID As String)
@@ -521,8 +563,12 @@ Partial Public Class frm_musteri_kart
         cmd.Connection = connStr
         connStr.Open()
         Dim ds As New DataSet()
-        da.Fill(ds, "TABLE1")
-        connStr.Close()
+        Try
+            da.Fill(ds, "TABLE1")
+        Finally
+            connStr.Close()
+            cmd.Dispose()
+        End Try
         Return ds
     End Function
 
