@@ -301,6 +301,7 @@ Partial Public Class frm_stok_kart_kisa
         sqlcmd.Connection = baglanti
         baglanti.ConnectionString = connection
         ' A new connection is opened for each inserted row.
+        Try
         If baglanti.State = ConnectionState.Closed Then baglanti.Open()
         sqlcmd.CommandText = sorgu_query("SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED SET DATEFORMAT DMY INSERT INTO tbStokEgitimTakvimi " & _
                       "                      (nStokID, sDepo, nPersonelID, sDepartmanKodu, dteEgitimTarihi, dteEgitimSaati1, dteEgitimSaati2, lMaliyet,lUcret,sAciklama,dteKayitTarihi, sKullaniciAdi, dteSonUpdateTarihi, sSonKullaniciAdi) VALUES    " & _
@@ -321,7 +322,11 @@ Partial Public Class frm_stok_kart_kisa
         sqlcmd.Parameters.AddWithValue("@sSonKullaniciAdi", If(sSonKullaniciAdi, ""))
 
         sqlcmd.ExecuteNonQuery()
+        Finally
         baglanti.Close()
+        sqlcmd.Dispose()
+        baglanti.Dispose()
+        End Try
         sqlcmd = Nothing
         baglanti = Nothing
     End Sub
