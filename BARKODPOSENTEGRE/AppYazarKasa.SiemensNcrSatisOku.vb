@@ -98,8 +98,7 @@ Partial Public Class AppYazarKasa
 
 
         ' This pass only counts lines of exactly 140 characters for the wait dialog. The
-        ' second pass parses every line, and a shorter line makes Substring throw
-        ' ArgumentOutOfRangeException, which is not caught here.
+        ' second pass parses every line and skips a shorter one.
         While sr3.Peek > -1
             satir = sr3.ReadLine()
             Try
@@ -128,15 +127,17 @@ Partial Public Class AppYazarKasa
         oCmd.Connection = oConnx
 
         Dim dsatir As String
+        Try
         While sr2.Peek > -1
 
 
             i1 = i1 + 1
             dsatir = sr2.ReadLine()
-            ' A change in the receipt number (columns 17-22) ends the previous receipt. i1 > 1
-            ' keeps the first line from flushing the starting values. A non-numeric field
-            ' makes CDbl throw.
-            If Not (FisNo = CDbl(Trim(dsatir.Substring(17, 6)))) And i1 > 1 Then
+            If Len(dsatir) < 140 Then Continue While
+            ' A change in the receipt number (columns 17-22) ends the previous receipt. deneme1
+            ' stays empty until a line is read, which keeps the first line from flushing the
+            ' starting values. A non-numeric field makes CDbl throw.
+            If Not (FisNo = CDbl(Trim(dsatir.Substring(17, 6)))) And deneme1 <> "" Then
 
 
                 sNakit = "N"
@@ -259,9 +260,8 @@ Partial Public Class AppYazarKasa
 
             nIskontoTutar = nIskontoTutar / 100
             ' This is the discount over the amount in columns 51-59. For example, 000000001250
-            ' gives 12.50, and 12.50 / 50 = 0.25. A zero amount makes this Decimal division
-            ' throw DivideByZeroException.
-            nIskontoTutarYuzde = nIskontoTutar / nMalBedeliNetKDV
+            ' gives 12.50, and 12.50 / 50 = 0.25. A zero in columns 51-59 counts as one piece.
+            nIskontoTutarYuzde = If(nMalBedeliNetKDV = 0, nIskontoTutar, nIskontoTutar / nMalBedeliNetKDV)
             nIskontoYuzdeBirim = nIskontoTutarYuzde
             nIskontoBirim = nIskontoTutar
 
@@ -342,8 +342,10 @@ Partial Public Class AppYazarKasa
                 1)
 
         End While
+        Finally
         sr2.Close()
         fm2.Close()
+        End Try
 
 
         sNakit = "N"
@@ -511,8 +513,7 @@ Partial Public Class AppYazarKasa
 
 
         ' This pass only counts lines of exactly 78 characters for the wait dialog. The second
-        ' pass reads every line, and a line shorter than the columns it reads makes Substring
-        ' throw.
+        ' pass reads every line and skips a shorter one.
         While sr3.Peek > -1
             satir = sr3.ReadLine()
             Try
@@ -541,17 +542,19 @@ Partial Public Class AppYazarKasa
         oCmd.Connection = oConnx
 
         Dim dsatir As String
+        Try
         While sr2.Peek > -1
 
 
             i1 = i1 + 1
             dsatir = sr2.ReadLine()
 
-            If Trim(dsatir.Substring(32, 1)) = "S" Then
+            If Len(dsatir) >= 78 AndAlso Trim(dsatir.Substring(32, 1)) = "S" Then
 
                 ' The receipt number is in columns 23-26, and the break is only checked on "S"
-                ' lines. i1 > 1 keeps the first line from flushing the starting values.
-                If Not (FisNo = CDbl(Trim(dsatir.Substring(23, 4)))) And i1 > 1 Then
+                ' lines. deneme1 stays empty until an S line is read, which keeps the first S
+                ' line from flushing the starting values.
+                If Not (FisNo = CDbl(Trim(dsatir.Substring(23, 4)))) And deneme1 <> "" Then
 
 
                     sNakit = "N"
@@ -662,11 +665,11 @@ Partial Public Class AppYazarKasa
                 sBarkod = Trim(dsatir.Substring(43, 16))
 
 
-                ' A barcode longer than 5 characters whose first two match the first two of
+                ' A barcode longer than 6 characters whose first two match the first two of
                 ' sGramaj is cut to the 5 characters from position 2. For example, with
                 ' sGramaj "27", "2712345001234" becomes "12345". viewDataCase then selects the
                 ' other quantity field.
-                If sBarkod.Length > 5 Then
+                If sBarkod.Length > 6 Then
                     If Trim(sBarkod.Substring(0, 2)) = Microsoft.VisualBasic.Left(sGramaj, 2) Then
                         sBarkod = Trim(sBarkod.Substring(2, 5))
 
@@ -772,8 +775,10 @@ Partial Public Class AppYazarKasa
 
 
         End While
+        Finally
         sr2.Close()
         fm2.Close()
+        End Try
 
 
         sNakit = "N"
