@@ -126,7 +126,7 @@ Partial Public Class AppYazarKasa
                         ' A prefix equal to sGramaj takes the 5 characters right after the
                         ' 3-character prefix as the code.
                         sbarkodu = Trim(result2.Substring(3, 5))
-                    ElseIf Trim(result2.Substring(0, 3)) = 5 Then
+                    ElseIf Trim(result2.Substring(0, 3)) = 500 Then
                         sbarkodu = Trim(result2.Substring(7, 6))
                     ElseIf Trim(result2.Substring(0, 3)) = 100 Then 'hugin normalde 33 idi,daha sonra dürüm için 100 yapıldı.
                         sbarkodu = Trim(result2.Substring(6, 8))
@@ -148,12 +148,12 @@ Partial Public Class AppYazarKasa
                     smiktari2 = Trim(strline1.Substring(62, 8))
                     smiktari2 += "."
                     smiktari2 += Trim(strline1.Substring(70, 2))
-                    ntutar = CDec(ntutar)
+                    ntutar = Decimal.Parse(ntutar, System.Globalization.CultureInfo.InvariantCulture)
                     ' The value from columns 62-71 is divided by the price from columns 72-79 to
                     ' get the quantity. For example, "25"."00" over 12.500 gives 2, and 12.500 × 2
                     ' gives back 25.00 as the line amount. A zero price makes the division throw,
                     ' so the line goes to the catch and is reported.
-                    smiktari2 = CDec(smiktari2) / ntutar
+                    smiktari2 = Decimal.Parse(smiktari2, System.Globalization.CultureInfo.InvariantCulture) / ntutar
                     netutar = CDec(ntutar) * CDec(smiktari2)
                     sAdet = smiktari2
                     sFiyat = netutar
@@ -314,10 +314,10 @@ Partial Public Class AppYazarKasa
                         slutfenmiktari2 = Trim(strline1.Substring(51, 8))
                         slutfenmiktari2 += "."
                         slutfenmiktari2 += Trim(strline1.Substring(59, 2))
-                        ntutar = CDec(ntutar)
+                        ntutar = Decimal.Parse(ntutar, System.Globalization.CultureInfo.InvariantCulture)
                         ' Same derivation as the EAN import: the amount from columns 51-60 divided
                         ' by the price from columns 61-69 gives the quantity.
-                        slutfenmiktari2 = CDec(slutfenmiktari2) / ntutar
+                        slutfenmiktari2 = Decimal.Parse(slutfenmiktari2, System.Globalization.CultureInfo.InvariantCulture) / ntutar
                         netutar = CDec(ntutar) * CDec(slutfenmiktari2)
                         sAdet = slutfenmiktari2
                         sFiyat = netutar
