@@ -107,6 +107,7 @@ Partial Public Class AppYazarKasa
 
 
 
+        Try
         For Each row As DataRow In dataset1.Tables(0).Rows
 
             ' Rows priced at 0 or below, or at 1,000,000,000 or more, are skipped.
@@ -213,7 +214,7 @@ Partial Public Class AppYazarKasa
 
                         ' The result depends on the current culture. Where "," is the decimal
                         ' mark, 12,50 becomes "1250" before being brought to 9 characters.
-                        sFiyat = sayiuzunlukkontrol(FormatNumber(sFiyat, 2).Replace(",", ""), 9, "0")
+                        sFiyat = sayiuzunlukkontrol(FormatNumber(sFiyat, 2, , , TriState.False).Replace(",", ""), 9, "0")
 
                         sBarkod = degeruzunlukkontrol(Trim(sBarkod), 20)
                         sAciklamaa = degeruzunlukkontrol(Trim(sAciklamaa), 20)
@@ -250,8 +251,9 @@ Partial Public Class AppYazarKasa
 
                         newrow("PLU") = Plu
 
-                        ' For a repeated PLU, satir still holds the line number of the earlier row
+                        ' For a repeated PLU, satir is set to the line number of the earlier row
                         ' with that PLU.
+                        satir = sayiuzunlukkontrol(cmb.Items.IndexOf(Plu) + 1, 6, "0")
                         newrow("SATIR") = satir
 
 
@@ -299,6 +301,15 @@ Partial Public Class AppYazarKasa
 
             x = x + 1
         Next row
+        Catch ex As Exception
+            objWriter.Close()
+            objWriter2.Close()
+            objWriter3.Close()
+            objWriter7.Close()
+            sqlconn.Close()
+            SplashScreenManager.CloseForm()
+            Throw
+        End Try
 
         sqlconn.Close()
 
