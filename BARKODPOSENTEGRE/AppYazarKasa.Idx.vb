@@ -157,7 +157,7 @@ Partial Public Class AppYazarKasa
                         Dim STeskontanim = UCase(Microsoft.VisualBasic.Right(drItem("nStokID"), 6))
                         STeskontanim = sayiuzunlukkontrol(STeskontanim, 6, "0")
                         'Fiyat
-                        strIndirim = sayiuzunlukkontrol(FormatNumber(Fiyat, 2).Replace(",", ""), 10, "0")
+                        strIndirim = sayiuzunlukkontrol(FormatNumber(Fiyat, 2, , , TriState.False).Replace(",", ""), 10, "0")
                         Dim strETiket As String = ""
                         Dim strGrupKodu = ""
                         Dim strOzelKod As String = ""
