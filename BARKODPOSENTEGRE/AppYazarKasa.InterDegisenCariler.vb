@@ -148,7 +148,7 @@ Partial Public Class AppYazarKasa
 
                         ' Assumes a comma decimal separator: 12.5 gives "12,50", then "1250", then
                         ' "000001250".
-                        objValue = sayiuzunlukkontrol(FormatNumber(objValue, 2).Replace(",", ""), 9, "0")
+                        objValue = sayiuzunlukkontrol(FormatNumber(objValue, 2, , , TriState.False).Replace(",", ""), 9, "0")
 
 
                         ssatirbarok = degeruzunlukkontrol(Trim(ssatirbarok), 20)
