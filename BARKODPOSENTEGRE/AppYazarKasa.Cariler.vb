@@ -72,6 +72,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Dim bssorgu As OleDbCommand
         Dim conn As New OleDbConnection
+        Try
         conn.ConnectionString = connection
         bssorgu = New OleDbCommand
         ' A timeout of 0 lets the command wait without limit.
@@ -101,9 +102,8 @@ Partial Public Class AppYazarKasa
             ' CInt throws when nOzelIskontosu is DBNull, so every exported customer needs a value
             ' there.
             sayi2 = sayiuzunlukkontrol(CInt(DR("nOzelIskontosu")), "" & 2 & "", "0")
-            ' A value that is neither empty nor numeric leaves ehliyetno as it was for the
-            ' previous row. On the first row that is the unpadded "1".
-            If Trim(DR("sEhliyetNo")) = "" Then
+            ' A value that is empty or not numeric gets the same default as an empty one.
+            If Trim(DR("sEhliyetNo")) = "" OrElse Not IsNumeric(DR("sEhliyetNo")) Then
                 ehliyetno = sayiuzunlukkontrol_deger("1", "" & 2 & "", "0")
             Else
                 If IsNumeric(DR("sEhliyetNo")) Then
@@ -117,8 +117,8 @@ Partial Public Class AppYazarKasa
             FirmaID = Trim(DR("nFirmaID"))
             enText4 = sayiuzunlukkontrol(FirmaID, "" & 6 & "", "0")
             ' Field widths in order: record type "1", firm ID 6, code 20, name 20, address 60, tax
-            ' office 15, tax number 15, discount 2, sEhliyetNo 2.
-            sw.WriteLine("" & 1 & "" & enText4 & "" & sKodu & "" & sAciklama & "" & sAdres1 & "" & sVergiDairesi & "" & sVergiNo & "" & sayi2 & "" & ehliyetno, enText3)
+            ' office 15, tax number 15, discount 2, sEhliyetNo 2, "C" 20.
+            sw.WriteLine("" & 1 & "" & enText4 & "" & sKodu & "" & sAciklama & "" & sAdres1 & "" & sVergiDairesi & "" & sVergiNo & "" & sayi2 & "" & ehliyetno & "" & enText3)
 
             bssorgu.CommandText = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED INSERT INTO  BTBLINTERPOSIDX (BARKOD, PLU, SATIR) VALUES     (?,?,?)"
             ' The command is reused for every row, so the parameters are cleared first. OLE DB
@@ -159,6 +159,12 @@ Partial Public Class AppYazarKasa
             sw1.WriteLine(a & b)
         Next
         sw1.Close()
+        Finally
+            sw.Close()
+            sw1.Close()
+            sw2.Close()
+            conn.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -201,6 +207,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Dim bssorgu As OleDbCommand
         Dim conn As New OleDbConnection
+        Try
         conn.ConnectionString = connection
         bssorgu = New OleDbCommand
         bssorgu.CommandTimeout = 0
@@ -259,6 +266,10 @@ Partial Public Class AppYazarKasa
         sw.Close()
 
         Progress.HideProgress()
+        Finally
+            sw.Close()
+            conn.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' Writes one comma-separated line per customer: code, name, balance.
@@ -268,7 +279,11 @@ Partial Public Class AppYazarKasa
         Dim sAciklama = ""
         Dim lBakiye = ""
         Dim myName As String
-        myName = "" + sPath + ": " + sFile
+        Dim ayrac = ":"
+        If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then
+            ayrac = ""
+        End If
+        myName = "" + sPath + ayrac + sFile
         Dim sFileInfo As New System.IO.FileInfo(myName)
         If sFileInfo.Exists Then
             sFileInfo.Delete()
@@ -281,9 +296,9 @@ Partial Public Class AppYazarKasa
         For Each DR As DataRow In ds.Tables(0).Rows
             sKodu = degeruzunlukkontrol(Trim(DR("sKodu").ToString), "" & 20 & "")
             sAciklama = degeruzunlukkontrol(Trim(DR("sAciklama")).ToString, "" & 60 & "")
-            ' Commas are removed from the formatted balance so it cannot add fields to the
-            ' comma-separated line.
-            lBakiye = sayiuzunlukkontrol_deger((FormatNumber(sorgu_sayi(DR("lBakiye"), 0), 2).Replace(",", "")), "" & 10 & "", " ")
+            ' The balance is formatted with a point as decimal separator and no group separator,
+            ' so it cannot add fields to the comma-separated line.
+            lBakiye = sayiuzunlukkontrol_deger(sorgu_sayi(DR("lBakiye"), 0).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture), "" & 10 & "", " ")
 
             sw.WriteLine("" & sKodu & "," & "" & sAciklama & "," & "" & lBakiye & "")
             sayi = sayi + 1
@@ -329,6 +344,7 @@ Partial Public Class AppYazarKasa
         Connection1.ConnectionString = "Provider=SQLOLEDB.1;Integrated Security=SSPI;Persist Security Info=False;Initial Catalog=SambaData2;" + sFile + ";Current Language=Türkçe;Application Name=SambaPos"
         cmd.Connection = Connection1
         Dim maxSayac = 0
+        Try
         For Each DR As DataRow In ds.Tables(0).Rows
             sKodu = degeruzunlukkontrol(Trim(DR("sKodu").ToString), "" & 20 & "")
             sAciklama = degeruzunlukkontrol(Trim(DR("sAciklama")).ToString, "" & 20 & "")
@@ -396,6 +412,9 @@ Partial Public Class AppYazarKasa
 
         Next
         Connection1.Close()
+        Finally
+            Connection1.Close()
+        End Try
         Progress.HideProgress()
         '<-- SambaPos için eklendi
     End Sub
