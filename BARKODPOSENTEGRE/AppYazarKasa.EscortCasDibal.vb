@@ -82,6 +82,7 @@ Partial Public Class AppYazarKasa
         ds_Inter.Tables(0).Clear()
         Dim srcbarkod As String
         DevExpress.XtraSplashScreen.SplashScreenManager.ShowForm(GetType(WaitForm1), False, True)
+        Try
         Dim Progress As Integer = 0
         For Each irow In dataset1.Tables(0).Rows
             ' Rows failing this test are skipped but still counted in Progress.
@@ -207,7 +208,13 @@ Partial Public Class AppYazarKasa
             dosyaolusturESCORT_IDX(0, sPath, sFile)
             dosyaolusturESCORT_IDX(1, sPath, sFile)
         End If
-        DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm()
+        Finally
+            connexcel.Close()
+            objWriterURUN.Close()
+            objWriterBarkod.Close()
+            objWriterPluno.Close()
+            DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm()
+        End Try
     End Sub
     ''' <summary>
     ''' Writes one tab-separated line per row whose trimmed barcode has exactly 5 digits.
@@ -236,6 +243,7 @@ Partial Public Class AppYazarKasa
         objWriterDAT = System.IO.File.AppendText(path)
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
+        Try
         Dim p As Integer = 0
         For Each irow In dataset1.Tables(0).Rows
             ' Unlike the other exports, a price of 0 passes this test.
@@ -312,8 +320,10 @@ Partial Public Class AppYazarKasa
             ' Progress advances for every row, skipped ones included, so it reaches Rows.Count.
             Progress.Progress(p, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & irow("sKodu").ToString & "" & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & "" & irow("sAciklama").ToString)
         Next
+        Finally
         objWriterDAT.Close()
         Progress.HideProgress()
+        End Try
     End Sub
     ''' <summary>
     ''' Same line layout as dosyaolusturCASLP1 without barcode mode, but a price of 0 is excluded
@@ -339,6 +349,7 @@ Partial Public Class AppYazarKasa
         objWriterDAT = System.IO.File.AppendText(path2)
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
+        Try
         Dim p As Integer = 0
         For Each irow In dataset1.Tables(0).Rows
             If irow("FIYAT1") > 0 And irow("FIYAT1") < 1000000000 Then
@@ -399,8 +410,10 @@ Partial Public Class AppYazarKasa
             p += 1
             Progress.Progress(p, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & irow("sKodu").ToString & "" & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & "" & irow("sAciklama").ToString)
         Next
+        Finally
         objWriterDAT.Close()
         Progress.HideProgress()
+        End Try
     End Sub
 
 End Class
