@@ -67,6 +67,8 @@ Partial Public Class AppYazarKasa
                     ElseIf sayi < 1000 Then
                         sira = " "
                         sira = sira & sayi
+                    Else
+                        sira = "" & sayi
                     End If
 
 
@@ -199,6 +201,8 @@ Partial Public Class AppYazarKasa
                     ElseIf sayac < 1000 Then
                         sira = " "
                         sira = sira & sayac
+                    Else
+                        sira = "" & sayac
                     End If
 
 
@@ -249,8 +253,8 @@ Partial Public Class AppYazarKasa
                         ' "2" reads FIYAT2. This replaces the value chosen from lFiyat/FIYAT1
                         ' above.
                         fiyat = sayiuzunlukkontrol(FormatNumber(dRow("FIYAT" & sFiyatTipi & ""), 2).Replace(".", "").Replace(",", ""), 8, "0")
-                        ' The barcode field is "0" followed by the raw sBarkod value.
-                        objectWriter.WriteLine(sira & vbTab & aciklama & vbTab & aciklama & vbTab & fiyat & vbTab & "  " & "0" & vbTab & "   " & "0" & vbTab & "0" + dRow("sBarkod") & vbTab & "0" & "0" & vbTab & "  " & "0" & vbTab)
+                        ' The barcode field is "0" followed by the trimmed sBarkod value.
+                        objectWriter.WriteLine(sira & vbTab & aciklama & vbTab & aciklama & vbTab & fiyat & vbTab & "  " & "0" & vbTab & "   " & "0" & vbTab & "0" + Trim(dRow("sBarkod")) & vbTab & "0" & "0" & vbTab & "  " & "0" & vbTab)
                     End If
 
 
@@ -299,6 +303,7 @@ Partial Public Class AppYazarKasa
         ' This splash form stays open until CloseForm at the end of the method.
         SplashScreenManager.ShowForm(GetType(WaitForm1), False, True)
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
+        Try
         Dim say As Integer = 0
 
         For Each dRow As DataRow In dataset1.Tables(0).Rows
@@ -388,9 +393,11 @@ Partial Public Class AppYazarKasa
             say = say + 1
             Progress.Progress(say, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) + dRow("sKodu").ToString() + vbTab + KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) + dRow("sAciklama").ToString())
         Next
+        Finally
         objectWriter.Close()
         Progress.HideProgress()
         SplashScreenManager.CloseForm()
+        End Try
     End Sub
 #End Region
 End Class
