@@ -37,6 +37,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim i As Integer = 0
+        Try
         For Each _Drow In dataset1.Tables(0).Rows
             ' Rows priced outside 0 to 1000 (exclusive) are skipped but still advance the progress
             ' counter.
@@ -69,7 +70,7 @@ Partial Public Class AppYazarKasa
                             ' With a two-character sGramaj such as "27" and barcode "12345", the
                             ' code is "2712345000000".
                             _Str = sGramaj
-                            _Str = _Str + _Drow("sBarkod")
+                            _Str = _Str + Trim(_Drow("sBarkod"))
                             _Str = _Str + "000000"
                         End If
                         ' Only these six uppercase Turkish letters are mapped. Other non-ASCII
@@ -110,8 +111,10 @@ Partial Public Class AppYazarKasa
             ' to ShowProgress.
             Progress.Progress(i, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) + _Drow("sKodu").ToString + Chr(9) + KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) + _Drow("sAciklama").ToString)
         Next
+        Finally
         fs2.Close()
         Progress.HideProgress()
+        End Try
     End Sub
 
     Private Sub dosyaolustur_AveryBarkel(ByVal path As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String)
@@ -134,6 +137,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim i As Integer = 0
+        Try
         For Each _Drow In dataset1.Tables(0).Rows
             If _Drow("FIYAT1") > 0 And _Drow("FIYAT1") < 1000 Then
                 Dim j As Integer
@@ -187,10 +191,10 @@ Partial Public Class AppYazarKasa
                         _Urun = degeruzunlukkontrol(Microsoft.VisualBasic.Right(_Drow("nStokID"), 9), 9)
 
                         ' The price is padded to width 12 before the separators change, so the
-                        ' final length can differ. Under a culture with "," grouping and "."
-                        ' decimals, 1234.5 becomes "1,234.50" and then "1234,50". The result
-                        ' depends on the current culture's separators.
-                        _Sonuc = sayiuzunlukkontrol_deger(FormatNumber(Fiyat, 2), 12, " ")
+                        ' final length can differ. The price is formatted with "," grouping and "."
+                        ' decimals, so 1234.5 becomes "1,234.50" and then "1234,50", whatever the
+                        ' current culture's separators are.
+                        _Sonuc = sayiuzunlukkontrol_deger(CDbl(Fiyat).ToString("N2", System.Globalization.CultureInfo.InvariantCulture), 12, " ")
                         _Sonuc = _Sonuc.Replace(",", "")
                         _Sonuc = _Sonuc.Replace(".", ",")
                         ' Fields are colon-separated: product id, code, 50-character name, price.
@@ -203,8 +207,10 @@ Partial Public Class AppYazarKasa
             i = i + 1
             Progress.Progress(i, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) + _Drow("sKodu").ToString + Chr(9) + KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) + _Drow("sAciklama").ToString)
         Next
+        Finally
         fs2.Close()
         Progress.HideProgress()
+        End Try
     End Sub
     Private Sub dosyaolusturDIGISM80(ByVal path As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String)
         Dim _Drow As DataRow
@@ -225,6 +231,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim i As Integer = 0
+        Try
         For Each _Drow In dataset1.Tables(0).Rows
             ' This format allows far larger prices than the other two.
             If _Drow("FIYAT1") > 0 And _Drow("FIYAT1") < 1000000000 Then
@@ -291,8 +298,10 @@ Partial Public Class AppYazarKasa
             i = i + 1
             Progress.Progress(i, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) + _Drow("sKodu").ToString + Chr(9) + KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) + _Drow("sAciklama").ToString)
         Next
+        Finally
         fs2.Close()
         Progress.HideProgress()
+        End Try
         '========================================  DİĞİ SM 80 İÇİN ÖZEL AKTARM DAHİL EDİLDİ=====================================================================
 
         DevExpress.XtraEditors.XtraMessageBox.Show(KeyCode.Sorgu_sDil("Terazi Dosyası Oluşturuldu  : ", KeyCode.sDil) + fil_path, KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Information)
