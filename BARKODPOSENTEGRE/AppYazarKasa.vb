@@ -257,9 +257,9 @@ Partial Public Class AppYazarKasa
                         urunismi = UCase(Trim(dr("sAciklama").ToString))
                         ' Colour, and size when present, are appended with backslash separators
                         ' after a shortened description.
-                        If Trim(dr("sRenkAdi").ToString) <> "" And Trim(dr!sBeden) = "" Then
+                        If Trim(dr("sRenkAdi").ToString) <> "" And Trim(dr!sBeden.ToString) = "" Then
                             urunismi = UCase(Microsoft.VisualBasic.Left(Trim(dr("sAciklama").ToString), 35)) & "\" & Microsoft.VisualBasic.Left((Trim(dr!sRenkAdi)), 5)
-                        ElseIf Trim(dr("sRenkAdi").ToString) <> "" And Trim(dr!sBeden) <> "" Then
+                        ElseIf Trim(dr("sRenkAdi").ToString) <> "" And Trim(dr!sBeden.ToString) <> "" Then
                             urunismi = UCase(Microsoft.VisualBasic.Left(Trim(dr("sAciklama").ToString), 33)) & "\" & Microsoft.VisualBasic.Left((Trim(dr!sRenkAdi)), 4) & "\" & Microsoft.VisualBasic.Left((Trim(dr!sBeden)), 3)
                         End If
                         sBirim1 = UCase(dr("sBirimCinsi1"))
@@ -333,7 +333,7 @@ Partial Public Class AppYazarKasa
 
                             ' TOPTAN rows are comma-separated: barcode, a two-digit purchase tax
                             ' with the dot removed, then "0" joined to the padded price.
-                            If Trim(dr!sAlisKdvTipi) <> "" Then toptanTxt.WriteLine(Trim(strbarkod) & "," & sayiuzunlukkontrol(Replace(Microsoft.VisualBasic.Left(dr!sAlisKdvTipi, 2), ".", ""), 2, "0") & ",0" & fiyat)
+                            If Trim(dr!sAlisKdvTipi.ToString) <> "" Then toptanTxt.WriteLine(Trim(strbarkod) & "," & sayiuzunlukkontrol(Replace(Microsoft.VisualBasic.Left(dr!sAlisKdvTipi, 2), ".", ""), 2, "0") & ",0" & fiyat)
                         End If
 
                         ' An index row is added for every barcode, including those whose product
@@ -401,7 +401,7 @@ Partial Public Class AppYazarKasa
 
         fileReyon = New FileInfo(sDOSYAREYON)
         fileOzelKodTxt = New FileInfo(sDOSYAOZELKOD)
-        fileGrupTxt = New FileInfo(sDOSYAOZELKOD)
+        fileGrupTxt = New FileInfo(sDOSYAGRUP)
         fileToptanTxt = New FileInfo(sDOSYATOPTAN)
 
         ' Copies overwrite the terminal files. A staged file that does not exist is skipped
