@@ -95,6 +95,7 @@ Partial Public Class AppYazarKasa
         SplashScreenManager.ShowForm(GetType(WaitForm1), False, True)
         Dim i As Integer = 0
 
+        Try
         For Each RowDetail As System.Data.DataRow In dataset1.Tables(0).Rows
             ' Only a price above 0 and below 1,000,000,000 is exported. This check runs before a
             ' "P" unit sets FIYAT1 to 0 in dataset1 itself.
@@ -262,6 +263,15 @@ Partial Public Class AppYazarKasa
             End If
             i = i + 1
         Next
+        Catch ex As Exception
+            objWriter_da.Close()
+            objWriter_barkod.Close()
+            objWriter_Plu.Close()
+            objWriter_TOPTAN.Close()
+            islemBaglantisi.Close()
+            SplashScreenManager.CloseForm()
+            Throw
+        End Try
 
         ' The writers are closed here so all lines are flushed before the files are copied.
         islemBaglantisi.Close()
