@@ -91,8 +91,7 @@ Partial Public Class AppYazarKasa
             sKontrolSatiri = txtStrmRD2.ReadLine
             Try
                 ' This pass only counts lines of exactly 140 characters for the wait dialog. The
-                ' main loop does not skip other lengths, and a shorter line makes Substring throw
-                ' there.
+                ' main loop skips a shorter line.
                 If Len(sKontrolSatiri) = 140 Then nKayitSayisi = nKayitSayisi + 1 : HataliKayit = HataliKayit + 1
             Catch ex As Exception
                 XtraMessageBox.Show(dosya.ToString & Sorgu_sDil("İsimli Dosyada ", sDil) & CStr(HataliKayit) & Sorgu_sDil(" Kayıtlı Satır Hatalı,Lütfen Kontrol Ediniz", sDil), Sorgu_sDil("Dikkat", sDil), MessageBoxButtons.OK, MessageBoxIcon.Question)
@@ -114,11 +113,13 @@ Partial Public Class AppYazarKasa
         Do While txtStrmRD.Peek() > -1
             nKayitSayisi = nKayitSayisi + 1
             sOkunanSatir = txtStrmRD.ReadLine
+            If Len(sOkunanSatir) < 140 Then Continue Do
             ' A receipt closes when the receipt number in columns 17-22 differs from the previous
-            ' line's. The nKayitSayisi > 1 test keeps the first line from closing a receipt that
-            ' was never opened. This block must run before fisNo, fisDosya and the dates are
-            ' overwritten below, because the closing records carry the previous receipt's values.
-            If fisNo <> Trim(sOkunanSatir.Substring(17, 6)) And nKayitSayisi > 1 Then
+            ' line's. fisDosya stays empty until a line is booked, which keeps the first line from
+            ' closing a receipt that was never opened. This block must run before fisNo, fisDosya
+            ' and the dates are overwritten below, because the closing records carry the previous
+            ' receipt's values.
+            If fisNo <> Trim(sOkunanSatir.Substring(17, 6)) And fisDosya <> "" Then
                 sKapanisTipi = "N"
 
                 nTutarBrut = nGunBasiOncekiToplam
@@ -346,7 +347,7 @@ Partial Public Class AppYazarKasa
             sOkunanSatir = txtStrmRD.ReadLine
             ' Only lines with "S" in column 32 are booked. Other lines are skipped but still
             ' counted, so sBelgeNo keeps counting every line.
-            If Trim(sOkunanSatir.Substring(32, 1)) = "S" Then
+            If Len(sOkunanSatir) >= 78 AndAlso Trim(sOkunanSatir.Substring(32, 1)) = "S" Then
                 If fisNo <> Trim(sOkunanSatir.Substring(23, 4)) And fisDosya <> "" Then
                     sKapanisTipi = "N"
 
@@ -385,7 +386,7 @@ Partial Public Class AppYazarKasa
 
                 ' A weighed-item code starts with the first two characters of sGramaj. For
                 ' example, with sGramaj "27", the code "2712345012345" becomes "12345".
-                If sStokKodu.Length > 5 Then
+                If sStokKodu.Length > 6 Then
                     If Trim(sStokKodu.Substring(0, 2)) = Strings.Left(sGramaj, 2) Then
                         sStokKodu = Trim(sStokKodu.Substring(2, 5))
                         bGramajli = True
