@@ -67,6 +67,7 @@ Partial Public Class AppYazarKasa
 
         'DOSYA OLUSTUR
         Dim db2 As New OleDb.OleDbConnection
+        Try
         db2.ConnectionString = connection
         Dim command2 As New OleDb.OleDbCommand
         ' A timeout of 0 makes the commands wait without limit.
@@ -180,7 +181,12 @@ Partial Public Class AppYazarKasa
             objWriter_CARINO.WriteLine(o & oo)
 
         Next
+        Finally
         objWriter_CARINO.Close()
+        objWriter_CARIKOD.Close()
+        objWriter.Close()
+        db2.Close()
+        End Try
 
     End Sub
 #End Region
@@ -223,6 +229,7 @@ Partial Public Class AppYazarKasa
 
         'DOSYA OLUSTUR
         Dim db2 As New OleDb.OleDbConnection
+        Try
         db2.ConnectionString = connection
         Dim command2 As New OleDb.OleDbCommand
         command2.CommandTimeout = 0
@@ -284,9 +291,11 @@ Partial Public Class AppYazarKasa
             i += 1
 
         Next
+        Finally
         db2.Close()
 
         objWriter.Close()
+        End Try
 
 
         Progress.HideProgress()
@@ -303,7 +312,9 @@ Partial Public Class AppYazarKasa
         Dim lCariKodu As String = ""
         Dim sCariAciklama As String = ""
         Dim sNot As String = ""
-        Dim aPath As String = yol("" & sPath & ":" & sFile)
+        Dim sPath2 As String = ":"
+        If sPath = "\\tsclient\C" Or sPath = "\\tsclient\D" Or sPath = "\\tsclient\E" Or sPath = "\\tsclient\F" Then sPath2 = ""
+        Dim aPath As String = yol("" & sPath & sPath2 & sFile)
         Dim File As New System.IO.FileInfo(aPath)
         If File.Exists Then
             File.Delete()
@@ -373,6 +384,7 @@ Partial Public Class AppYazarKasa
         Dim i As Int32
         i = 0
 
+        Try
         For Each row As DataRow In ds.Tables(0).Rows
 
             sCariKodu = degeruzunlukkontrol(Trim(row.Item("sKodu").ToString), 20)
@@ -440,7 +452,9 @@ Partial Public Class AppYazarKasa
             i += 1
             Progress.Progress(i, Sorgu_sDil("Kodu:", sDil) & row("sKodu").ToString & vbTab & Sorgu_sDil("Adı:", sDil) & row("sAciklama").ToString)
         Next
+        Finally
         connection.Close()
+        End Try
         Progress.HideProgress()
     End Sub
 #End Region
