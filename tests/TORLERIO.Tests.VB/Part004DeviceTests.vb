@@ -176,6 +176,8 @@ Public Class Part004DeviceTests
         Assert.StartsWith("A" & "900007".PadRight(20) & "Ali Veli Ltd", wincor)
         calistir_ekran("Business Mobile Cariler", "\bm\cariler.csv")
         Assert.Contains("0004C1".PadRight(20) & "," & "Ali Veli Ltd".PadRight(60) & ",   1249.50", oku("C/bm/cariler.csv"))
+        calistir_ekran("Business Mobile Cariler", "\bm\cariler.csv", "\\tsclient\C")
+        Assert.Contains("0004C1".PadRight(20) & "," & "Ali Veli Ltd".PadRight(60) & ",   1249.50", oku("tsclient/C/bm/cariler.csv"))
         Using baglanti As New SqlServer.OleDbConnection("Provider=SQLOLEDB;Data Source=localhost;Initial Catalog=SambaData2;User ID=sa;Password=torlerio")
             baglanti.Open()
             Dim sil As New SqlServer.OleDbCommand("DELETE FROM Customers WHERE Id = 900007", baglanti)
