@@ -78,6 +78,7 @@ Partial Public Class AppYazarKasa
 
         ' The wait form stays up until CloseForm at the end of the method.
         DevExpress.XtraSplashScreen.SplashScreenManager.ShowForm(GetType(WaitForm1), False, True)
+        Try
         Dim iSayac As Integer = 0
         For Each row In dataset1.Tables(0).Rows
             If row("FIYAT1") > 0 And row("FIYAT1") < 1000000000 Then
@@ -227,7 +228,13 @@ Partial Public Class AppYazarKasa
         End If
 
 
-        DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm()
+        Finally
+            sqlcon.Close()
+            swfileurun.Close()
+            swFileBarkod.Close()
+            swfileplu.Close()
+            DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm()
+        End Try
     End Sub
 
     ''' <summary>
@@ -262,6 +269,7 @@ Partial Public Class AppYazarKasa
         swfileTerazi = File.AppendText(sTempFile1)
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
+        Try
         Dim iSayac As Integer = 0
         For Each row In dataset1.Tables(0).Rows
             If row("FIYAT1") > -1 And row("FIYAT1") < 1000000000 Then
@@ -345,8 +353,10 @@ Partial Public Class AppYazarKasa
             Progress.Progress(iSayac, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & row("sKodu").ToString & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & row("sAciklama").ToString)
 
         Next
+        Finally
         swfileTerazi.Close()
         Progress.HideProgress()
+        End Try
     End Sub
 
     ''' <summary>
@@ -378,6 +388,7 @@ Partial Public Class AppYazarKasa
         swfileTerazi = File.AppendText(sTempFile1)
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
+        Try
         Dim iSayac As Integer = 0
         For Each row In dataset1.Tables(0).Rows
             If row("FIYAT1") > 0 And row("FIYAT1") < 1000000000 Then
@@ -452,7 +463,9 @@ Partial Public Class AppYazarKasa
             Progress.Progress(iSayac, KeyCode.Sorgu_sDil("StokKodu:", KeyCode.sDil) & row("sKodu").ToString & vbTab & KeyCode.Sorgu_sDil("Adı:", KeyCode.sDil) & row("sAciklama").ToString)
 
         Next
+        Finally
         swfileTerazi.Close()
         Progress.HideProgress()
+        End Try
     End Sub
 End Class
