@@ -30,6 +30,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim sayac As Integer = 0
+        Try
         For Each drow As DataRow In dataset1.Tables(0).Rows
             If drow("FIYAT1") > 0 And drow("FIYAT1") < 1000 Then
                 If IsNumeric(drow("sBarkod")) Then
@@ -57,7 +58,7 @@ Partial Public Class AppYazarKasa
                             ' The scale barcode is sGramaj, then the 5 stock digits, then six
                             ' zeros. A two-digit sGramaj "27" with "12345" gives "2712345000000".
                             sBarkod = sGramaj
-                            sBarkod += drow("sBarkod")
+                            sBarkod += Trim(drow("sBarkod"))
                             sBarkod += "000000"
 
                         End If
@@ -107,8 +108,10 @@ Partial Public Class AppYazarKasa
             Progress.Progress(sayac, Sorgu_sDil("StokKodu:", KeyCode.sDil) & drow("sKodu").ToString() & vbTab & Sorgu_sDil("Adı:", KeyCode.sDil) & drow("sAciklama").ToString())
 
         Next
+        Finally
         sTerazifile.Close()
         Progress.HideProgress()
+        End Try
     End Sub
     Private Sub dosyaolustur_AveryBarkel(ByVal path As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String)
         Dim sBarkod As String = ""
@@ -130,6 +133,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim sayac As Integer = 0
+        Try
         For Each drow As DataRow In dataset1.Tables(0).Rows
             If drow("FIYAT1") > 0 And drow("FIYAT1") < 1000 Then
                 If IsNumeric(drow("sBarkod")) Then
@@ -199,8 +203,10 @@ Partial Public Class AppYazarKasa
             Progress.Progress(sayac, Sorgu_sDil("StokKodu:", KeyCode.sDil) & drow("sKodu").ToString() & vbTab & Sorgu_sDil("Adı:", KeyCode.sDil) & drow("sAciklama").ToString())
 
         Next
+        Finally
         sTerazifile.Close()
         Progress.HideProgress()
+        End Try
     End Sub
 
     Private Sub dosyaolusturDIGISM80(ByVal path As String, ByVal sFile As String, ByVal sFiyatTipi As String, ByVal sGramaj As String)
@@ -222,6 +228,7 @@ Partial Public Class AppYazarKasa
         sayi = 0
         Progress.ShowProgress(dataset1.Tables(0).Rows.Count, "Terazi Dosyası Oluşturuluyor...")
         Dim sayac As Integer = 0
+        Try
         For Each drow As DataRow In dataset1.Tables(0).Rows
             ' This layout allows much higher prices than the other two.
             If drow("FIYAT1") > 0 And drow("FIYAT1") < 1000000000 Then
@@ -293,8 +300,10 @@ Partial Public Class AppYazarKasa
             Progress.Progress(sayac, Sorgu_sDil("StokKodu:", KeyCode.sDil) & drow("sKodu").ToString() & vbTab & Sorgu_sDil("Adı:", KeyCode.sDil) & drow("sAciklama").ToString())
 
         Next
+        Finally
         sTerazifile.Close()
         Progress.HideProgress()
+        End Try
         XtraMessageBox.Show(Sorgu_sDil("Terazi Dosyası Oluşturuldu  : ", KeyCode.sDil) & path_, Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Information)
         ' The batch file is only built and run if the user answers Yes.
         If XtraMessageBox.Show(Sorgu_sDil("Teraziye Göndermek İstiyormusunuz..?", KeyCode.sDil), Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
