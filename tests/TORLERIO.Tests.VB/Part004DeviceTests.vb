@@ -137,8 +137,11 @@ Public Class Part004DeviceTests
     <InlineData("Toledo", "2740041000000  ELMA STARKING           00001250 40041")>
     <InlineData("Bizerba", "2740041000000  ELMA STARKING           00001250")>
     <InlineData("Avery Berkel", "9001001  :2740041        :ELMA STARKING                                     :       12,50")>
+    <InlineData("Bizerba", "2740041000000  ELMA STARKING           00001250", "40041 ")>
     <InlineData("DIGI SM-80", "WHFA00001" & vbTab & "B1250" & vbTab & "C17" & vbTab & "E5" & vbTab & "F27400410000001" & vbTab & "G997" & vbTab & "H000" & vbTab & "K000" & vbTab & "Q7400" & vbTab)>
-    Public Sub Scales_WriteTheWeighedItemInTheirLayout(ByVal sCihaz As String, ByVal sSatir As String)
+    Public Sub Scales_WriteTheWeighedItemInTheirLayout(ByVal sCihaz As String, ByVal sSatir As String, Optional ByVal sBarkod As String = "40041")
+        ' A fixed-width barcode column gives the code with padding spaces.
+        If sBarkod <> "40041" Then calistir("UPDATE tbStokBarkodu SET sBarkod = ? WHERE nStokID = 9001001", sBarkod)
         calistir_ekran(sCihaz, "\terazi\plu.txt")
         Dim satirlar = oku("C/terazi/plu.txt")
         Assert.Equal(sSatir, satirlar(0))
