@@ -29,6 +29,9 @@ Public Class Part004DeviceTests
         stok(9001002, "T004K2", "Çay Rize", "ADET", "18", "8699004000017", 1234.5D)
         stok(9001003, "T004K3", "Su", "ADET", "8", "86904008", 2D)
         calistir("INSERT INTO tbStokFiyati (nStokID, sFiyatTipi, lFiyat) VALUES (9001002, '2', 1300)")
+        ' The device list reads tbStok without ORDER BY: SQL Server gives it in the order of its clustered key,
+        ' PostgreSQL in the order the rows lie on disk, which moves as the tests delete and add rows.
+        calistir("CLUSTER tbStok USING tbstok_pkey")
         ekran.Show()
     End Sub
 
