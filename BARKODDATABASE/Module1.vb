@@ -38,7 +38,7 @@ Public Module Module1
     Private Declare Function GetProcAddressRegister Lib "kernel32" Alias "GetProcAddress" (ByVal hModule As Long, ByVal lpProcName As String) As Long ' Note ANSI Version
     Private Declare Function CreateThreadForRegister Lib "kernel32" Alias "CreateThread" (ByVal lpThreadAttributes As Long, ByVal dwStackSize As Long, ByVal lpStartAddress As Long, ByVal lpParameter As Long, ByVal dwCreationFlags As Long, ByVal lpThreadID As Long) As Long
     Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Long, ByVal dwMilliseconds As Long) As Long
-    Private Declare Function GetExitCodeThread Lib "kernel32" (ByVal hThread As Long, ByVal lpExitCode As Long) As Long
+    Private Declare Function GetExitCodeThread Lib "kernel32" (ByVal hThread As Long, ByRef lpExitCode As Long) As Long
     Private Declare Function TerminateThread Lib "kernel32" (ByVal hThread As Long, ByVal dwExitCode As Long) As Long
     Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Long) As Long
     Private Declare Function FreeLibraryRegister Lib "kernel32" Alias "FreeLibrary" (ByVal hLibModule As Long) As Long
@@ -103,9 +103,14 @@ Public Module Module1
                         lResult = stActiveXComponentRegistrationFailed
                     Else
                         ' A True comparison converts to -1, so any nonzero value means the
-                        ' thread ended in time. The thread's exit code is not read on this
-                        ' path.
-                        lResult = stActiveXComponentRegistrationSuccessful
+                        ' thread ended in time. Its exit code is what DllRegisterServer
+                        ' returned: zero (S_OK) on success.
+                        GetExitCodeThread(lHwndTry, lThreadExitCode)
+                        If lThreadExitCode = NOERRORS Then
+                            lResult = stActiveXComponentRegistrationSuccessful
+                        Else
+                            lResult = stActiveXComponentRegistrationFailed
+                        End If
                     End If
                 End If
             End If

@@ -20,6 +20,11 @@ Public Class Part001Tests
         Assert.Equal(stRegisterStatus.stFileCouldNotBeLoadedIntoMemorySpace, CType(Register(Path.Combine(sKlasor, "yok.so")), stRegisterStatus))
         ' A library without DllRegisterServer: the kernel32 stand-in itself.
         Assert.Equal(stRegisterStatus.stNotAValidActiveXComponent, CType(Register(Path.Combine(sKlasor, "libkernel32.so")), stRegisterStatus))
+        ' A DllRegisterServer that returns an error in time: its mark's path is taken by a folder.
+        Dim sKopya = Path.Combine(Path.GetTempPath(), "libregbasarisiz.so")
+        File.Copy(Path.Combine(sKlasor, "libregtest.so"), sKopya, True)
+        Directory.CreateDirectory(sKopya & ".mark")
+        Assert.Equal(stRegisterStatus.stActiveXComponentRegistrationFailed, CType(Register(sKopya), stRegisterStatus))
     End Sub
 
     <Fact>
