@@ -692,8 +692,9 @@ Partial Public Class AppYazarKasa
                 miktar1 = Trim(dsatir.Substring(62, 6))
 
                 ' When columns 62-67 end in "10", a barcode cut by sGramaj reads the quantity
-                ' from columns 62-67, and any other reads columns 60-63. Otherwise nBirim
-                ' keeps the previous S line's value, which is 0 before the first one.
+                ' from columns 62-67, and any other reads columns 60-63. Otherwise the line
+                ' is one piece.
+                nBirim = 1
                 If Microsoft.VisualBasic.Right(miktar1, 2) = "10" Then
                     If Not viewDataCase Then
                         nBirim = CDec(Trim(dsatir.Substring(60, 4)))
