@@ -295,7 +295,7 @@ Partial Public Class AppYazarKasa
             sFirmaKodu = sayiuzunlukkontrol(cFirmaKodu, 6, "0") '000016 kodlarını üretiyor
             ' The empty branch skips the customer. Nothing is written, no index row is added and
             ' the counter does not advance.
-            If sorgu_sayi(row.Item("lKrediLimiti"), 0) > 0 And sorgu_sayi(row.Item("sAdres1"), 0) >= row.Item("lKrediLimiti") Then
+            If sorgu_sayi(row.Item("lKrediLimiti"), 0) > 0 And sorgu_sayi(row.Item("lBakiye"), 0) >= row.Item("lKrediLimiti") Then
 
             Else
                 ' Line layout: "1", firm ID(6), code(20), name(20), address(60), tax office(15),
