@@ -361,9 +361,6 @@ Partial Public Class AppYazarKasa
 
                                                                 nToplamYapildi = True
                                                                 nTopIslemCiro = nIskonto_hepsifis
-                                                                If kasa = "escort" Then
-                                                                    nTopIslemCiro = nIskonto_hepsifis / 100
-                                                                End If
                                                                 nToplamKontrol = nToplamKontrol + 1
                                                                 satirno = nToplamKontrol
 
@@ -422,10 +419,6 @@ Partial Public Class AppYazarKasa
                                                                 ' total, no total row is written for this line.
                                                                 If nToplamYapildi = True Then
                                                                     nTopIslemCiro = nIskonto_hepsifis
-
-                                                                    If kasa = "escort" Then
-                                                                        nTopIslemCiro = nIskonto_hepsifis / 100
-                                                                    End If
                                                                 Else
                                                                     nTopIslemCiro = Trim(line.Substring(30, 10))
 
@@ -452,7 +445,7 @@ Partial Public Class AppYazarKasa
                                                                     nOdemeTutari = Trim(line.Substring(30, 10))
                                                                     If nislem_tur = 1 Then
                                                                         nOdemeTutari = nOdemeTutari * -1
-                                                                        nTopIslemCiro = nTopIslemCiro * -1
+                                                                        nTopIslemCiro = -Math.Abs(nTopIslemCiro)
                                                                     End If
 
                                                                     If kasa = "escort" Then
@@ -480,13 +473,13 @@ Partial Public Class AppYazarKasa
 
                                                                         End If
 
-                                                                        If kasa = "escort" Then
+                                                                        If kasa = "escort" And nToplamYapildi = False Then
                                                                             nOdemeTutari = nOdemeTutari / 100
                                                                         End If
 
                                                                         If nislem_tur = 1 Then
                                                                             nOdemeTutari = nOdemeTutari * -1
-                                                                            nTopIslemCiro = nTopIslemCiro * -1
+                                                                            nTopIslemCiro = -Math.Abs(nTopIslemCiro)
                                                                         End If
                                                                         nToplamKontrol = nToplamKontrol + 1
                                                                         satirno = nToplamKontrol
