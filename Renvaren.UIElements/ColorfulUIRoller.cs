@@ -266,7 +266,7 @@ namespace Renvaren.UIElements.Themes
                     int count = glassW;
                     while (count-- > 0)
                     {
-                        *pd++ = (uint)pg[0] << 16 | (uint)pg[1] << 8 | pg[2];
+                        *pd++ = (uint)pg[2] << 16 | (uint)pg[1] << 8 | pg[0];
                         pg += 3;
                     }
                     pDst += dstStride;
