@@ -73,7 +73,7 @@ namespace Renvaren.UIElements.Design
 						CodeExpression expr = SerializeToExpression(manager, value);
 						// The cast makes the generated argument match the UIElement type that
 						// GetGridPosition is called with.
-						if(expr != null && uielmType != null && !uielmType.IsAssignableFrom(value.GetType()))
+						if(expr != null && uielmType != null && uielmType.IsAssignableFrom(value.GetType()))
 							expr = new CodeCastExpression(uielmType, expr);
 						if(expr != null)
 						{
