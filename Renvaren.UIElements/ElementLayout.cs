@@ -153,8 +153,8 @@ namespace Renvaren.UIElements {
 
         /// <summary>
         /// Offsets rect from its starting origin per alignment, then clamps negative width or
-        /// height to zero; because the struct is passed by value to callers, _Size and _Margin
-        /// writes here stay on the caller's copy.
+        /// height to zero; because the struct is passed by value to callers, _Size writes here
+        /// stay on the caller's copy.
         /// </summary>
         private void ModifyRect(ref Rectangle rect, Size parent) {
 			HAlignment	align	=	_HorizontalAlign;
@@ -192,9 +192,6 @@ namespace Renvaren.UIElements {
                         break;
                     case VAlignment.Center:
                         rect.Y += (parent.Height - _Size.Height) / 2;
-                        // Vertical centring clears top and bottom margins on this copy, while
-                        // horizontal centring leaves its margins untouched.
-                        _Margin.Bottom = _Margin.Top = 0;
                         break;
                     case VAlignment.Stretch:
                         rect.Y += _Margin.Top;
