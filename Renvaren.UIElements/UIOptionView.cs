@@ -422,9 +422,9 @@ namespace Renvaren.UIElements
                 {
                     value = Color.Transparent;
                 }
-                if (SelectedRowTemplate.BorderColor != value)
+                if (RowTemplate.BorderColor != value)
                 {
-                    SelectedRowTemplate.BorderColor = value;
+                    RowTemplate.BorderColor = value;
                     Invalidate();
                 }
             }
@@ -484,10 +484,10 @@ namespace Renvaren.UIElements
         [Category("Appearance - Section")]
         public int SectionRoundedCornerRadius
         {
-            get { return m_rowTmp.RoundedCornerRadius; }
+            get { return RowTemplate.RoundedCornerRadius; }
             set
             {
-                m_rowTmp.RoundedCornerRadius = value;
+                RowTemplate.RoundedCornerRadius = value;
                 Invalidate();
             }
         }
