@@ -62,6 +62,23 @@ namespace TORLERIO.Tests
 		}
 
 		[Fact]
+		public void AVerticallyCentredElementKeepsItsTopAndBottomMargins()
+		{
+			UIPanel panel = new UIPanel();
+			using (Host(panel, 200, 100))
+			{
+				UILabel a = new UILabel { Text = "A", Layout = new ElementLayout(HAlignment.Left, VAlignment.Center, new Thickness(5, 10, 5, 20), new Size(50, 20)) };
+				panel.Children.Add(a);
+				Assert.Equal(10, a.Layout.TopMargin);
+				Assert.Equal(20, a.Layout.BottomMargin);
+				ElementLayout top = a.Layout;
+				top.VerticalAlignment = VAlignment.Top;
+				a.Layout = top;
+				Assert.Equal(10, a.Bounds.Top);
+			}
+		}
+
+		[Fact]
 		public void ASavedThemeLoadsBackWithItsStyles()
 		{
 			string name = Path.Combine(Path.GetTempPath(), "tema007_" + System.Guid.NewGuid().ToString("N"));
@@ -138,6 +155,26 @@ namespace TORLERIO.Tests
 		}
 
 		[Fact]
+		public void ARollerShowsItsGlassInItsOwnColours()
+		{
+			UIPanel panel = new UIPanel();
+			using (Host(panel, 300, 300))
+			{
+				UIRoller roller = new UIRoller();
+				panel.Children.Add(roller);
+				Bitmap background = (Bitmap)roller.NormalBackground.Image;
+				System.Reflection.Assembly library = typeof(UIRoller).Assembly;
+				string name = System.Array.Find(library.GetManifestResourceNames(), n => n.EndsWith(".RollerGlass.png"));
+				using (Stream s = library.GetManifestResourceStream(name))
+				using (Bitmap glass = new Bitmap(s))
+				{
+					int y = glass.Height / 2;   // the glass lies in the middle, one pixel down
+					Assert.Equal(glass.GetPixel(20, y).ToArgb(), background.GetPixel(20, y + (background.Height - glass.Height) / 2 + 1).ToArgb());
+				}
+			}
+		}
+
+		[Fact]
 		public void AUniformGridRefusesZeroColumnsOrRowsAndKeepsItsOwn()
 		{
 			UIUniformGrid grid = new UIUniformGrid();
@@ -173,6 +210,38 @@ namespace TORLERIO.Tests
 			UIAnimation.Exchange(a, b, AnimationEffect.MoveLeft);
 			Assert.False(a.Visible);
 			Assert.True(b.Visible);
+		}
+
+		[Fact]
+		public void AnOptionViewKeepsTheSectionBorderColourItIsGiven()
+		{
+			using (UIOptionView view = new UIOptionView())
+			{
+				view.SectionBorderColor = Color.Red;
+				Assert.Equal(Color.Red, view.SectionBorderColor);
+				Assert.Equal(Color.Red, view.RowTemplate.BorderColor);   // the rows drawn with it
+			}
+		}
+
+		[Fact]
+		public void AnOptionViewOfAThemeWithItsOwnOptionViewLookTakesACornerRadius()
+		{
+			UITheme current = UIThemeManager.CurrentTheme;
+			UITheme theme = new UITheme();
+			theme.GetStyle(new UIOptionView()).NormalBackground.BackColor = Color.Beige;
+			UIThemeManager.CurrentTheme = theme;
+			try
+			{
+				using (UIOptionView view = new UIOptionView())
+				{
+					view.SectionRoundedCornerRadius = 6;
+					Assert.Equal(6, view.SectionRoundedCornerRadius);
+				}
+			}
+			finally
+			{
+				UIThemeManager.CurrentTheme = current;
+			}
 		}
 
 		class Kisi : INotifyPropertyChanged
