@@ -66,7 +66,7 @@ namespace Renvaren.UIElements.Example
 			{
 				UIRadioButton radio = At(new UIRadioButton(), r == "Nakit" ? 10 : 120, 175, 110, 24);
 				radio.Text = r;
-				radio.Name = r;   // a radio unchecks the others of its group by name
+				radio.Name = r;
 				radio.CheckedChanged += delegate { if (radio.Checked) Log("radio " + radio.Text); };
 				c.Add(radio);
 			}

@@ -198,7 +198,7 @@ namespace Renvaren.UIElements
 		}
 
 		protected virtual bool ShouldSerializeCheckAlign() {
-			return m_boxAlignment != Alignment.TopLeft;
+			return m_boxAlignment != Alignment.MiddleLeft;
 		}
 
 		/// <summary>
@@ -368,9 +368,9 @@ namespace Renvaren.UIElements
 			if (Parent != null && Parent is Renvaren.UIElements.UIPanel) {
 				var enm = ((Renvaren.UIElements.UIPanel)Parent).Children;
 				foreach (UIElement ui in enm) {
-					// Siblings are matched by name, so a button sharing this one's name is never
-					// unchecked; only direct children of a UIPanel parent are visited.
-					if (ui is UIRadioButton && ui.Name != this.Name)
+					// Every other radio button of the group is unchecked; only direct children of a
+					// UIPanel parent are visited.
+					if (ui is UIRadioButton && ui != this)
 						if (this.m_Group ==((UIRadioButton) ui).Group)
 							((UIRadioButton) ui).Checked = false;
 				}
