@@ -118,7 +118,7 @@ namespace Renvaren.UIElements
 					}
 					else
 					{
-						bool check = button.Check;
+						bool check = bOldCheck;
 						// Mouse down already set Check to true, so the toggle is based on the
 						// state saved before the press. Example: checked before, true at mouse
 						// down, false after mouse up.
