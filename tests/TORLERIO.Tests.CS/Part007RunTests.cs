@@ -195,8 +195,11 @@ namespace TORLERIO.Tests
 			UICheckBox check = new UICheckBox();
 			UISwitchButton sw = new UISwitchButton();
 			UIRadioButton a = new UIRadioButton(), b = new UIRadioButton();
-			a.Name = "a";   // the designer names each element; a radio unchecks the others by name
+			a.Name = "a";   // the designer names each element
 			b.Name = "b";
+			List<string> radioChanges = new List<string>();
+			a.CheckedChanged += delegate { radioChanges.Add("a " + a.Checked); };
+			b.CheckedChanged += delegate { radioChanges.Add("b " + b.Checked); };
 			OnForm(h =>
 			{
 				h.Click(check);
@@ -208,6 +211,38 @@ namespace TORLERIO.Tests
 			Assert.True(sw.Checked);
 			Assert.False(a.Checked);
 			Assert.True(b.Checked);
+			Assert.Equal(new[] { "a True", "a False", "b True" }, radioChanges);
+		}
+
+		[Fact]
+		public void RadiosMadeInCodeWithoutNamesCheckOneAtATime()
+		{
+			UIRadioButton a = new UIRadioButton(), b = new UIRadioButton();
+			List<string> radioChanges = new List<string>();
+			a.CheckedChanged += delegate { radioChanges.Add("a " + a.Checked); };
+			b.CheckedChanged += delegate { radioChanges.Add("b " + b.Checked); };
+			OnForm(h =>
+			{
+				h.Click(a);
+				h.Click(b);
+				Assert.False(a.Checked);
+				Assert.True(b.Checked);
+				a.Checked = true;
+			}, a, b);
+			Assert.True(a.Checked);
+			Assert.False(b.Checked);
+			Assert.Equal(new[] { "a True", "a False", "b True", "b False", "a True" }, radioChanges);
+		}
+
+		[Fact]
+		public void ARadiosBoxAlignmentIsSavedUnlessItIsTheDefault()
+		{
+			UIRadioButton radio = new UIRadioButton();
+			System.ComponentModel.PropertyDescriptor align = System.ComponentModel.TypeDescriptor.GetProperties(radio)["CheckAlign"];
+			Assert.Equal(Renvaren.Drawing.Alignment.MiddleLeft, radio.CheckAlign);
+			Assert.False(align.ShouldSerializeValue(radio));
+			radio.CheckAlign = Renvaren.Drawing.Alignment.TopLeft;
+			Assert.True(align.ShouldSerializeValue(radio));
 		}
 
 		[Fact]
@@ -309,6 +344,27 @@ namespace TORLERIO.Tests
 				Assert.True(segments.Items[1].Check);
 			}, segments);
 			Assert.Equal(new[] { "Gün", "Hafta" }, checkedItems);
+		}
+
+		[Fact]
+		public void InCheckBoxModeEachClickTogglesASegmentAndReportsIt()
+		{
+			UISegmentedButtons segments = new UISegmentedButtons();
+			segments.ButtonMode = ButtonMode.SegmentedCheckBox;
+			foreach (string s in new string[] { "Gün", "Hafta", "Ay" })
+				segments.Items.Add(new UIBarItem { Text = s });
+			List<string> changes = new List<string>();
+			segments.ItemCheckChanged += delegate(object s, UIBaseButtonBar.UIBarItemEventArgs e) { changes.Add(e.Item.Text + " " + e.Item.Check); };
+			OnForm(h =>
+			{
+				h.Click(segments, new Point(200 / 6, 13));
+				h.Click(segments, new Point(200 * 5 / 6, 13));
+				h.Click(segments, new Point(200 / 6, 13));
+				Assert.False(segments.Items[0].Check);
+				Assert.False(segments.Items[1].Check);
+				Assert.True(segments.Items[2].Check);
+			}, segments);
+			Assert.Equal(new[] { "Gün True", "Ay True", "Gün False" }, changes);
 		}
 
 		[Fact]
