@@ -147,9 +147,9 @@ Partial Public Class AppYazarKasa
             Data = Trim(Mid(aData, 9, 2))
 
             ' Every field below is read by a fixed offset, and Substring(30, 10) and Substring(39,
-            ' 1) end exactly at character 40. Any other length is reported and the line is
-            ' skipped.
-            If aData.Length = 40 Then
+            ' 1) end exactly at character 40. Any other length, or a type code that is not a
+            ' number, is reported and the line is skipped.
+            If aData.Length = 40 And IsNumeric(Data) Then
 
                 ' Header types: 1 and 24 set correction type P, 2 and 21 set K, and 21 and 24 mark
                 ' a return with dIslemTipi 1. Each header clears the running total and the fully

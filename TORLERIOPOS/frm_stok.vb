@@ -34,6 +34,7 @@ Partial Public Class frm_stok
         Dim where, having, where_dep, where_alisveris As String
         where = ""
         having = ""
+        count = ""
         where_dep = ""
         where_alisveris = ""
         where = "WHERE (stok.skodu is not null ) "

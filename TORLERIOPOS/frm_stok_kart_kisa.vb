@@ -142,7 +142,8 @@ Partial Public Class frm_stok_kart_kisa
             con.Open()
         End If
         ' With implicit transactions on, the insert below opens a transaction, and that
-        ' transaction stays open until the COMMIT further down.
+        ' transaction stays open until the COMMIT further down, or the ROLLBACK when it fails.
+        Try
         cmd.CommandText = "set implicit_transactions on "
         cmd.ExecuteNonQuery()
         If nFiyatlandirma = 0 Then
@@ -185,6 +186,15 @@ Partial Public Class frm_stok_kart_kisa
         ' Switches implicit transactions back off before the connection is closed.
         cmd.CommandText = "set implicit_transactions off "
         cmd.ExecuteNonQuery()
+        Catch
+            ' A failed insert is rolled back and its connection closed, so it holds no locks;
+            ' the error still goes on to the caller.
+            cmd.Parameters.Clear()
+            cmd.CommandText = "IF @@TRANCOUNT > 0 ROLLBACK TRAN"
+            cmd.ExecuteNonQuery()
+            con.Close()
+            Throw
+        End Try
         con.Close()
         cmd = Nothing
         con = Nothing
