@@ -74,7 +74,7 @@ Partial Public Class AppYazarKasa
             ' The record type is characters 9 and 10 of the line. It is kept as a String in an
             ' untyped variable, so comparing it with a number converts it numerically: " 4", "4 "
             ' and "04" all match 4.
-            txttarih = Trim(slineindex.Substring(8, 2)) 'record type
+            txttarih = Trim(Mid(slineindex, 9, 2)) 'record type
             nKysSyc = nKysSyc + 1
             Try
                 ' A type that cannot be read as a number throws here. It is caught below, and
@@ -112,11 +112,11 @@ Partial Public Class AppYazarKasa
             nToplamKontrol = nToplamKontrol + 1
             line = sr.ReadLine()
 
-            tarih = Trim(line.Substring(8, 2)) 'record type
+            tarih = Trim(Mid(line, 9, 2)) 'record type
 
-            ' Only 40-character lines are imported, which keeps every fixed offset below, up to
-            ' Substring(39, 1), inside the line.
-            If line.Length = 40 Then
+            ' Only 40-character lines with a numeric type are imported, which keeps every fixed
+            ' offset below, up to Substring(39, 1), inside the line.
+            If line.Length = 40 And IsNumeric(tarih) Then
                 If tarih = 1 Then
                     ' Each header type (1, 2, 24, 21) resets the running item total and the
                     ' total-done flag, so nothing carries over from the previous receipt.
@@ -599,8 +599,8 @@ Partial Public Class AppYazarKasa
                     End If
                 End If
             Else
-                ' Lines of any other length are skipped after this warning. The number shown is
-                ' the running row counter, not the line's position in the file.
+                ' Lines of any other length or type are skipped after this warning. The number
+                ' shown is the running row counter, not the line's position in the file.
                 XtraMessageBox.Show(KeyCode.Sorgu_sDil("Hatalı İndex Satırı: ", KeyCode.sDil) & nToplamKontrol, KeyCode.Sorgu_sDil("Dikkat", KeyCode.sDil), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
 
