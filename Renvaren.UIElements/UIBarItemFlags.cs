@@ -29,7 +29,7 @@ namespace Renvaren.UIElements
 		Disabled = 0x02,
 		Hidden = 0x04,
 		/// <summary>
-		/// Next free bit is 0x10.
+		/// Next free bit is 0x20.
 		/// </summary>
 		AutoCheck = 0x08,
 		Check = 0x10,
