@@ -224,12 +224,14 @@ Public Class Part004DeviceTests
         Return liste
     End Function
 
-    ' An ESCORT receipt of today (amounts in hundredths) discounted in full, read with nIslem 2.
+    ' An ESCORT receipt of today (amounts in hundredths) discounted in full, read with nIslem 2;
+    ' a line with no type is skipped.
     Private Sub escort_fisi_oku()
         oku_ekran("ESCORT Satış Oku", "C:\satis\escort.txt", New String() {
             satir(40, 8, "01", 15, "001", 23, "0042", 28, "000123"),
             satir(40, 8, "03", 15, Today.ToString("dd\/MM\/yyyy"), 28, "14:30:00"),
             satir(40, 8, "22", 15, "0007"),
+            satir(40, 15, "SATIR TIPI YOK"),
             satir(40, 8, "04", 15, "000002", 21, "001002", 28, "01", 30, "0000002500"),
             satir(40, 8, "04", 15, "000001", 21, "001003", 28, "01", 30, "0000000200"),
             satir(40, 8, "06", 15, "IND", 25, "--", 30, "0000002700"),

@@ -220,6 +220,19 @@ Public Class Part004StockTests
             Assert.Equal({"T004S-C1"}, Satirlar(frm.GridView1, "sKodu"))
             Assert.Equal(5D, CDec(frm.GridView1.GetDataRow(0)("PESIN")))
         End Using
+        ' A search with no criteria takes only the first nKayitSinir rows; a later search by criteria takes all.
+        Dim sinir = KeyCode.nKayitSinir
+        KeyCode.nKayitSinir = 1
+        Try
+            Using frm = StokZeka()
+                frm.Show()
+                Assert.Equal(1, frm.GridView1.RowCount)
+                frm.stokkodu = "T004S-C" : frm.qstokkodu = "Başlar"
+                Assert.Equal(2, frm.stokAlternatif().Tables(0).Rows.Count)
+            End Using
+        Finally
+            KeyCode.nKayitSinir = sinir
+        End Try
     End Sub
 
     ' frm_stok: the inventory of the focused item per depot.
@@ -363,6 +376,14 @@ Public Class Part004StockTests
         Dim fiyatlar = Tablo("SELECT sFiyatTipi, lFiyat FROM tbStokFiyati WHERE nStokID = ? ORDER BY sFiyatTipi", stok(0))
         Dim beklenen As String() = {KeyCode.sFiyat1 & "=15.5", KeyCode.sFiyatA & "=9"}
         Assert.Equal(beklenen.OrderBy(Function(f) f).ToArray, fiyatlar.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & CDec(r(1)).ToString("0.##", Globalization.CultureInfo.InvariantCulture)).ToArray)
+        ' A price too large for its column: the save fails and leaves no transaction open.
+        Using frm = KisaKart()
+            frm.Show()
+            frm.txt_sKodu.Text = "T004S-K2"
+            frm.txt_lFiyat1.EditValue = 1000000000000000D
+            Assert.ThrowsAny(Of Exception)(Sub() frm.SimpleButton1.PerformClick())
+        End Using
+        Assert.Equal(0, Tablo("SELECT pid FROM pg_stat_activity WHERE datname = current_database() AND state LIKE 'idle in transaction%'").Rows.Count)
     End Sub
 
     ' frm_stok_kart_kisa: "Son" shows the last codes; the chosen one becomes the code.
